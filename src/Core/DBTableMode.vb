@@ -1,0 +1,6 @@
+Namespace Core
+    Public Enum DBTableMode
+        [New]
+        Existing
+    End Enum
+End Namespace

@@ -1,0 +1,7 @@
+Namespace Edit
+    Public Enum EditMode
+        Plain
+        ExternalLookup
+        ExternalChild
+    End Enum
+End Namespace
