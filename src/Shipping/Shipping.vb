@@ -100,7 +100,7 @@ Namespace Shipping
                 ByRef Cookie As String, _
                 ByVal ParamArray methods() As String)
 
-                Dim url As String = "http://www.fedex.com/ratefinder/shipInfo"
+                Dim url As String = EnterpriseCommon.Configuration.Config.GetSetting("FedExRateUrl", "http://www.fedex.com/ratefinder/shipInfo")
                 Dim res As String
                 Dim response As String
 
@@ -248,7 +248,7 @@ SetErrors:
                 ' UPS needs no session; the cookie is local and discarded.
                 Dim cookie As String = ""
                 Try
-                    response = ReadUrl(String.Format("http://www.ups.com/using/services/rave/qcostcgi.cgi?accept_UPS_license_agreement=yes" + _
+                    response = ReadUrl(String.Format(EnterpriseCommon.Configuration.Config.GetSetting("UpsRateUrl", "http://www.ups.com/using/services/rave/qcostcgi.cgi") + "?accept_UPS_license_agreement=yes" + _
                         "&10_action=3&13_product={0}&14_origCountry={1}&15_origPostal={2}" + _
                         "&19_destPostal={3}&22_destCountry={4}&23_weight={5}&49_residential=1", _
                         Code, ShipInfo.CountryFrom, ShipInfo.ZipFrom, _

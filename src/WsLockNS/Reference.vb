@@ -24,7 +24,7 @@ Namespace WsLockNS
         '''<remarks/>
         Public Sub New()
             MyBase.New
-            Me.Url = Global.EnterpriseClient.My.MySettings.Default.EnterpriseClient_WsLockNS_LockService
+            Me.Url = Global.EnterpriseClient.Settings.Default.EnterpriseClient_WsLockNS_LockService
             If (Me.IsLocalFileSystemWebService(Me.Url) = true) Then
                 Me.UseDefaultCredentials = true
                 ' This must follow the line above, which set the flag to True through the shadowed

@@ -29,7 +29,7 @@ Namespace WsMetaInfoNS
         '''<remarks/>
         Public Sub New()
             MyBase.New
-            Me.Url = Global.EnterpriseClient.My.MySettings.Default.EnterpriseClient_WsMetaInfoNS_MetaInfoService
+            Me.Url = Global.EnterpriseClient.Settings.Default.EnterpriseClient_WsMetaInfoNS_MetaInfoService
             If (Me.IsLocalFileSystemWebService(Me.Url) = true) Then
                 Me.UseDefaultCredentials = true
                 ' This must follow the line above, which marked the flag True through the shadowed

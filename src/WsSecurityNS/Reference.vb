@@ -43,7 +43,7 @@ Namespace WsSecurityNS
         ''' </summary>
         Public Sub New()
             MyBase.New
-            Me.Url = Global.EnterpriseClient.My.MySettings.Default.EnterpriseClient_WsSecurityNS_SecurityService
+            Me.Url = Global.EnterpriseClient.Settings.Default.EnterpriseClient_WsSecurityNS_SecurityService
             If (Me.IsLocalFileSystemWebService(Me.Url) = true) Then
                 Me.UseDefaultCredentials = true
                 Me.useDefaultCredentialsSetExplicitly = false

@@ -36,7 +36,7 @@ Namespace WsTranslationNS
             MyBase.New
             ' The address comes from application settings and is set before the credential check,
             ' which reads it.
-            Me.Url = Global.EnterpriseClient.My.MySettings.Default.EnterpriseClient_WsTranslationNS_TranslationService
+            Me.Url = Global.EnterpriseClient.Settings.Default.EnterpriseClient_WsTranslationNS_TranslationService
             ' A service on the local host with a port of 1024 or above gets the default Windows
             ' credentials automatically. The flag stays false so that a later switch to a remote
             ' URL can turn them off again.

@@ -1,0 +1,59 @@
+' Stand-in for the product's web services: the link from the services to the server stand-in
+' (stubs/EnterpriseServer), and the conversions every service shares.
+Imports System.Web.Services.Protocols
+Imports EnterpriseCommon.Core
+
+Friend Module ServerLink
+    ''' <summary>The SOAP namespaces of the client's proxies (src/Ws*NS).</summary>
+    Public Const DataNs As String = "http://www.enterprise.example/enterprise-web-services"
+    Public Const SecurityNs As String = "http://services.example/enterprise-web-services"
+
+    Private s_Accessor As IDataAccessor
+
+    ''' <summary>
+    ''' ServerDataAccessor wrapped in RestrictedDataAccessor, as src/Core/DB.vb builds it for direct access;
+    ''' one for the site. Its checks read SessionData, which is kept per ASP.NET session.
+    ''' </summary>
+    Public ReadOnly Property Accessor As IDataAccessor
+        Get
+            SyncLock GetType(ServerLink)
+                If s_Accessor Is Nothing Then
+                    Dim restricted As New EnterpriseServer.Security.RestrictedDataAccessor
+                    restricted.DataAccessor = New EnterpriseServer.Core.ServerDataAccessor
+                    s_Accessor = restricted
+                End If
+                Return s_Accessor
+            End SyncLock
+        End Get
+    End Property
+
+    ''' <summary>Runs a web method's body; an exception leaves as the fault the client's UnwrapException reverses.</summary>
+    Public Function Run(Of T)(ByVal body As Func(Of T)) As T
+        Try
+            Return body()
+        Catch ex As Exception
+            Throw Fault(ex)
+        End Try
+    End Function
+
+    Public Sub Run(ByVal body As Action)
+        Run(Function()
+                body()
+                Return True
+            End Function)
+    End Sub
+
+    Public Function Fault(ByVal ex As Exception) As SoapException
+        Return EnterpriseCommon.ErrorHandling.ExceptionTransport.CreateSoapException(ex)
+    End Function
+
+    ''' <summary>isList on the wire is "type = DBTableType.Table" (src/WS/WsDataAccessor.vb).</summary>
+    Public Function TableType(ByVal isList As Boolean) As DBTableType
+        Return If(isList, DBTableType.Table, DBTableType.EditView)
+    End Function
+
+    Public Function ToFilterSet(ByVal jagged As String()()) As FilterSet
+        If jagged Is Nothing Then Return Nothing
+        Return FilterSet.CreateFromJaggedArray(jagged)
+    End Function
+End Module

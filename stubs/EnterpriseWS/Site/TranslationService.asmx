@@ -1,0 +1,2 @@
+<%-- Stand-in for the product's TranslationService web service; the class is in EnterpriseWS.dll (stubs/EnterpriseWS). --%>
+<%@ WebService Language="VB" Class="EnterpriseWS.TranslationService" %>

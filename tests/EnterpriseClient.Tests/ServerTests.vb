@@ -1,0 +1,117 @@
+' Tests of the server stand-in's jobs through the program's own joins: DB.DataAccessor loaded by path,
+' edit states (EditFacade) and views (ViewFacade), on the Order business object.
+Imports EnterpriseClient.Core
+Imports EnterpriseClient.Edit
+Imports EnterpriseClient.Views
+Imports EnterpriseCommon.Core
+
+<TestFixture>
+Public Class ServerTests
+
+    <SetUp>
+    Public Sub SetUp()
+        ResetDatabase()
+        Assert.IsTrue(LogIn())
+    End Sub
+
+    Private Shared Function Numbers(ByVal rows As IEnumerable) As String()
+        Return rows.Cast(Of DataRowView)().Select(Function(r) CStr(r("OrderNumber"))).ToArray()
+    End Function
+
+    <Test>
+    Public Sub LogInChecksThePassword()
+        Assert.IsFalse(LogIn("ADMIN", "wrong"))
+        Assert.IsFalse(SessionData.ActiveInstance.LoggedIn)
+        Assert.IsFalse(DB.IsAccessible("Order"))
+        Assert.IsTrue(LogIn())
+        Assert.AreEqual("DEMO", SessionData.ActiveInstance.SessionFilters("CompanyID"))
+        Assert.IsTrue(SessionData.ActiveInstance.Permissions("Order"))
+        Assert.IsTrue(DB.IsAccessible("Order"))
+    End Sub
+
+    <Test>
+    Public Sub ListIsPagedAndSorted()
+        Dim list As IDataEditState = OpenList("Order", "OrderHeader")
+        Dim view As IView = ViewFacade.CreateView(list, "OrderHeader")
+        Dim approx As Integer
+        Assert.AreEqual({"100007", "100006", "100005"}, Numbers(view.ExecuteSelect("OrderNumber DESC", 0, 3, approx)))
+        Assert.AreEqual({"100004", "100003", "100002"}, Numbers(view.ExecuteSelect("OrderNumber DESC", 3, 3, approx)))
+        Assert.AreEqual({"100001", "100002", "100003"}, Numbers(view.ExecuteSelect("OrderNumber", 0, 3, approx)))
+        Assert.AreEqual(7, list.BusinessObject.DataPump.GetPositionInfo("OrderHeader").ApproxRecords)
+        Assert.Throws(Of ArgumentException)(Sub() view.ExecuteSelect("OrderNumber; DROP TABLE x", 0, 3, approx))
+    End Sub
+
+    <Test>
+    Public Sub EditedOrderIsSavedAndReadBack()
+        Dim order As IDataEditState = OpenOrder("100003")
+        Assert.AreEqual(3, order.BusinessObject.DataSet.Tables("OrderDetail").Rows.Count)
+        order.RowView("Notes") = "call before delivery"
+        order.Accept()
+        Dim again As IBusinessObject = DB.GetBusinessObject("Order", RecordKey("OrderNumber", "100003"), DBTableType.EditView, DBTableMode.Existing)
+        Assert.AreEqual("call before delivery", again.DataSet.Tables("OrderHeader").Rows(0)("Notes"))
+    End Sub
+
+    <Test>
+    Public Sub NewOrderGetsTheNextNumber()
+        Dim order As IDataEditState = OpenOrder()
+        Assert.AreEqual("DEFAULT", order.RowView("OrderNumber"))
+        Assert.AreEqual(DateTime.Today, order.RowView("OrderDate"))
+        order.RowView("CustomerID") = "ACME"
+        Dim line As New Hashtable From {{"ItemID", "WIDGET"}, {"OrderQty", 2.0}, {"ItemUnitPrice", 12.5D}}
+        ViewFacade.CreateView(order, "OrderDetail").AddNew(line)
+        order.Flush()
+        Assert.AreEqual("100008", order.Key.FilterSet("OrderNumber"))
+        Dim saved As IBusinessObject = DB.GetBusinessObject("Order", RecordKey("OrderNumber", "100008"), DBTableType.EditView, DBTableMode.Existing)
+        Assert.AreEqual("ACME", saved.DataSet.Tables("OrderHeader").Rows(0)("CustomerID"))
+        Assert.AreEqual("WIDGET", saved.DataSet.Tables("OrderDetail").Rows(0)("ItemID"))
+    End Sub
+
+    <Test>
+    Public Sub DeletedOrderIsGone()
+        Dim list As IDataEditState = OpenList("Order", "OrderHeader")
+        Dim view As IView = ViewFacade.CreateView(list, "OrderHeader")
+        Dim approx As Integer
+        view.ExecuteSelect("OrderNumber", 0, 3, approx)
+        Assert.AreEqual(1, view.ExecuteDelete(RecordKey("OrderNumber", "100001")))
+        Assert.AreEqual({"100002", "100003", "100004"}, Numbers(view.ExecuteSelect("OrderNumber", 0, 3, approx)))
+        Assert.Throws(Of DataException)(Sub() OpenOrder("100001"))
+    End Sub
+
+    <Test>
+    Public Sub LockHeldByAnotherUserIsRefused()
+        Dim order As IDataEditState = OpenOrder("100003")
+        Assert.IsTrue(order.Lock("ADMIN", "OrderHeader", True))
+        Assert.IsFalse(order.Lock("CLERK", "OrderHeader", True))
+        Assert.IsTrue(order.Lock("ADMIN", "OrderHeader", True))
+        Assert.IsTrue(order.Lock("ADMIN", "OrderHeader", False))
+        Assert.IsTrue(order.Lock("CLERK", "OrderHeader", True))
+    End Sub
+
+    <Test>
+    Public Sub ObjectWithoutPermissionIsRefused()
+        Assert.IsTrue(LogIn("CLERK", "clerk"))
+        Assert.IsFalse(DB.IsAccessible("Order"))
+        Assert.Throws(Of EnterpriseCommon.Security.AccessDeniedException)(Sub() OpenOrder("100003"))
+    End Sub
+
+    <Test>
+    Public Sub StoredProceduresRunByName()
+        Dim bo As IBusinessObject = DB.GetBusinessObject("Order", RecordKey("OrderNumber", "100003"), DBTableType.EditView, DBTableMode.Existing)
+        Dim args As FilterSet = RecordKey("OrderNumber", "100003")
+        args("CommandText") = "UPDATE [OrderHeader] SET Memorize=1 WHERE " & FilterSet.CreateFromPrimaryKey(bo.DataSet.Tables(0).Rows(0)).ToSqlFilter()
+        bo.DataPump.ExecuteStoredProc("enterprise.SysExec", Nothing, Nothing, args, Nothing, Nothing, True, 0)
+        bo.Fill(Nothing)
+        Assert.IsTrue(bo.DataSet.Tables(0).Rows(0)("Memorize"))
+        Assert.Throws(Of StoredProcedureException)(Sub() bo.DataPump.ExecuteStoredProc("enterprise.NoSuchProcedure", Nothing, Nothing, args, Nothing, Nothing, True, 0))
+    End Sub
+
+    <Test>
+    Public Sub TranslatorReadsTheTranslationTable()
+        Dim t As ITranslator = DB.DataAccessor.GetTranslator()
+        Assert.AreEqual("Sales Order", t.Translate("Order"))
+        Assert.AreEqual("fallback", t.Translate("NoSuchText", "fallback"))
+        Dim ds As New DataSet
+        t.Translate(ds)
+        Assert.Greater(ds.Tables("Translation").Rows.Count, 0)
+    End Sub
+End Class
