@@ -1,5 +1,5 @@
 Namespace Exceptions
-    ''' <summary>The exception types that ExceptionTransport rebuilds as themselves from a SOAP fault.</summary>
+    ''' <summary>The library's own exception types; ExceptionTransport looks fault types up here first.</summary>
     Public NotInheritable Class KnownExceptions
         Private Sub New()
         End Sub

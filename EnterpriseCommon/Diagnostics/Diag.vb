@@ -7,7 +7,7 @@ Namespace Diagnostics
         ''' <summary>Logs the calling method with its arguments.</summary>
         Public Sub Trace(ByVal ParamArray args() As Object)
             Dim m = New Global.System.Diagnostics.StackFrame(1).GetMethod()
-            Dim name As String = If(m Is Nothing, "?", m.DeclaringType.Name & "." & m.Name)
+            Dim name As String = If(m Is Nothing, "?", If(m.DeclaringType Is Nothing, "", m.DeclaringType.Name & ".") & m.Name)
             Write("trace", name & "(" & String.Join(", ", args.Select(Function(a) Convert.ToString(a))) & ")")
         End Sub
 

@@ -61,10 +61,6 @@ Namespace ErrorHandling
                         End Function
 
             Select Case typeName
-                Case GetType(StoredProcedureException).FullName
-                    Return New StoredProcedureException(message)
-                Case GetType(InternalErrorException).FullName
-                    Return New InternalErrorException(message)
                 Case GetType(AccessDeniedException).FullName
                     Return New AccessDeniedException(field("ObjectName"), CType([Enum].Parse(GetType(AccessType), field("Access")), AccessType), _
                         Boolean.Parse(field("ObjectWide")))
@@ -73,7 +69,7 @@ Namespace ErrorHandling
                     Return New ValidationException(Nothing, field("DetailMessage"), CType([Enum].Parse(GetType(ProblemType), field("ProblemType")), ProblemType), _
                         field("TableName"), names)
             End Select
-            ' Another exception type: rebuilt when it is known here and takes a message.
+            ' Any other exception type (StoredProcedureException...) is rebuilt from its message when it is known here.
             Dim t As Type = FindType(typeName)
             If t IsNot Nothing AndAlso GetType(Exception).IsAssignableFrom(t) AndAlso t.GetConstructor(New Type() {GetType(String)}) IsNot Nothing Then
                 Return CType(Activator.CreateInstance(t, message), Exception)
@@ -83,6 +79,8 @@ Namespace ErrorHandling
 
         Private Shared Function FindType(ByVal name As String) As Type
             If String.IsNullOrEmpty(name) Then Return Nothing
+            Dim known As Type = Exceptions.KnownExceptions.Types.FirstOrDefault(Function(k) k.FullName = name)
+            If known IsNot Nothing Then Return known
             For Each asm In AppDomain.CurrentDomain.GetAssemblies()
                 Dim t As Type = asm.GetType(name, False)
                 If t IsNot Nothing Then Return t

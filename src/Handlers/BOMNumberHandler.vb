@@ -36,8 +36,9 @@ Namespace Handlers
                 ' This expects at least one table with one row; an empty result set throws here.
                 row("WorkOrderBOMDescription") = result.Tables(0).Rows(0)("ItemDescription")
                 row("WorkOrderBOMUnitCost") = result.Tables(0).Rows(0)("ItemCost")
-                row("WorkOrderBOMUnitLabor") = result.Tables(0).Rows(0)("OtherCost")
-                row("WorkOrderBOMOtherCost") = result.Tables(0).Rows(0)("LaborCost")
+                ' Slip mended: labor and other cost were copied crosswise (UnitLabor <- OtherCost).
+                row("WorkOrderBOMUnitLabor") = result.Tables(0).Rows(0)("LaborCost")
+                row("WorkOrderBOMOtherCost") = result.Tables(0).Rows(0)("OtherCost")
 
                 ' The cascades run after all four values are set, so dependents see the complete
                 ' set.

@@ -1,7 +1,9 @@
+Imports EnterpriseClient.Core
 Imports EnterpriseClient.Shipping
+Imports EnterpriseCommon.Core
 
 ' Shipping rates against the ShippingRates stand-in (stubs/ShippingRates), started here on the localhost port of
-' the FedExRateUrl setting in App.config (AppSettings is read-only under Mono, so the port cannot be chosen at run
+' the FedExRateUrl setting in App.config (AppSettings is read-only under Mono, so the port is not picked at run
 ' time). Route 10001 -> 94105 is 8 zone steps (10.00); FedEx adds 1% of the 200.00 declared value.
 <TestFixture>
 Public Class ShippingTests
@@ -47,5 +49,18 @@ Public Class ShippingTests
         Assert.AreEqual("overweight", err)
         Assert.AreEqual(0D, Rate("Ground", 10, "941", err))
         Assert.AreEqual("The destination postal code is invalid.", err)
+    End Sub
+
+    ' Order 100003: UPS Ground, 10 lb, 62701 -> 73301 gives 6 + 5 + 1.25; the company's flat handling 5 is added.
+    ' Run as the edit state runs it, without its Fill(Nothing) reload, which would drop the client-side result.
+    <Test>
+    Public Sub RecalcOrderShippingSetsFreightAndHandling()
+        ResetDatabase()
+        Assert.IsTrue(LogIn())
+        Dim bo As IBusinessObject = DB.GetBusinessObject("Order", RecordKey("OrderNumber", "100003"), DBTableType.EditView, DBTableMode.Existing)
+        Dim header As DataRow = bo.DataSet.Tables("OrderHeader").Rows(0)
+        bo.PerformAction("RecalcOrderShipping", header)
+        Assert.AreEqual(17.25D, CDec(header("Freight")))
+        Assert.AreEqual(5D, CDec(header("Handling")))
     End Sub
 End Class

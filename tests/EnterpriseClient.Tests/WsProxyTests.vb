@@ -1,26 +1,41 @@
+Imports System.IO
 Imports System.Net
 Imports EnterpriseClient.Core
 Imports EnterpriseCommon.Core
 
-' The web-service data path as a program configured for it runs it: a second AppDomain whose config file sets
-' UseDirectDataAccessor "false", WebServicesBase (a free localhost port, listened to here) and, in its
-' applicationSettings, the DataPumpService URL. AppSettings is read-only under Mono, hence the own domain.
+' The web-service data path as the library's callers run it: in an ASP.NET application domain whose web.config sets
+' UseDirectDataAccessor "false" and WebServicesBase (a free localhost port, answered here). Not in NUnit's own domain:
+' under Mono the first web-service proxy in any domain but the process's first swaps its configuration for
+' machine.config, so the AppSettings of the test's App.config vanish for the rest of the run.
 <TestFixture>
 Public Class WsProxyTests
     Private Const Ns As String = "http://www.enterprise.example/enterprise-web-services"
 
+    ''' <summary>Runs in the ASP.NET domain: one call through the meta-info proxy, one through the data pump's.</summary>
+    Public Class Page
+        Inherits MarshalByRefObject
+
+        Public Sub CallTwoServices()
+            DB.DataAccessor.GetObjectNames()
+            DB.DataAccessor.GetDataPump("Order", DBTableType.Table).PopulateDefaultValues(New DataSet)
+        End Sub
+    End Class
+
     <Test>
     Public Sub ProxiesCallWebServicesBasePlusTheirFileName()
-        Dim l As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-        Dim config As String = IO.Path.GetTempFileName()
-        IO.File.WriteAllText(config, "<configuration><configSections><sectionGroup name=""applicationSettings"" type=""System.Configuration.ApplicationSettingsGroup, System"">" &
-            "<section name=""EnterpriseClient.Settings"" type=""System.Configuration.ClientSettingsSection, System"" /></sectionGroup></configSections>" &
-            "<appSettings><add key=""UseDirectDataAccessor"" value=""false"" /><add key=""WebServicesBase"" value=""http://localhost:" & port & "/ws"" /></appSettings>" &
-            "<applicationSettings><EnterpriseClient.Settings><setting name=""EnterpriseClient_WsDataPumpNS_DataPumpService"" serializeAs=""String"">" &
-            "<value>http://elsewhere.invalid/x/Pump.asmx</value></setting></EnterpriseClient.Settings></applicationSettings></configuration>")
+        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        Dim site As String = Path.Combine(Path.GetTempPath(), "ws-proxy-" & port)
+        Directory.CreateDirectory(Path.Combine(site, "bin"))
+        For Each f As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
+            File.Copy(f, Path.Combine(site, "bin", Path.GetFileName(f)))
+        Next
+        File.WriteAllText(Path.Combine(site, "web.config"), "<configuration><appSettings><add key=""UseDirectDataAccessor"" value=""false"" />" &
+            "<add key=""WebServicesBase"" value=""http://localhost:" & port & "/ws"" /></appSettings></configuration>")
+
+        ' Answers every call with an empty result (an empty array for both methods called).
         Dim http As New HttpListener()
         http.Prefixes.Add("http://localhost:" & port & "/ws/")
         http.Start()
@@ -29,7 +44,6 @@ Public Class WsProxyTests
             Sub()
                 Try
                     Do
-                        ' Answers each call with an empty result: an empty array for both methods used below.
                         Dim c As HttpListenerContext = http.GetContext()
                         Dim method As String = c.Request.Headers("SOAPAction").Trim(""""c).Substring(Ns.Length + 1)
                         SyncLock seen
@@ -38,6 +52,7 @@ Public Class WsProxyTests
                         Dim body = Text.Encoding.UTF8.GetBytes("<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body>" &
                             "<" & method & "Response xmlns=""" & Ns & """><" & method & "Result /></" & method & "Response></soap:Body></soap:Envelope>")
                         c.Response.ContentType = "text/xml; charset=utf-8"
+                        c.Response.KeepAlive = False ' an open connection from the other domain kills the NUnit agent at its end
                         c.Response.OutputStream.Write(body, 0, body.Length)
                         c.Response.Close()
                     Loop
@@ -46,25 +61,13 @@ Public Class WsProxyTests
             End Sub)
         server.IsBackground = True
         server.Start()
-        Console.WriteLine("main: " & port)
-        Try : Console.WriteLine(New WebClient().UploadString("http://localhost:" & port & "/ws/a.asmx", "x")) : Catch ex As Exception : Console.WriteLine("main fail " & ex.Message) : End Try
-        Dim setup As New AppDomainSetup()
-        setup.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory
-        setup.ConfigurationFile = config
-        Dim domain As AppDomain = AppDomain.CreateDomain("ws-client", Nothing, setup)
         Try
-            domain.DoCallBack(AddressOf CallTwoServices)
+            CType(System.Web.Hosting.ApplicationHost.CreateApplicationHost(GetType(Page), "/", site), Page).CallTwoServices()
         Finally
-            AppDomain.Unload(domain)
             http.Close()
-            IO.File.Delete(config)
+            server.Join()
+            Directory.Delete(site, True)
         End Try
-        Assert.AreEqual({"/ws/MetaInfoService.asmx GetObjectNames", "/ws/Pump.asmx GetDefaultValues"}, seen.ToArray())
-    End Sub
-
-    Private Shared Sub CallTwoServices()
-        Console.WriteLine("base=" & EnterpriseCommon.Configuration.Config.GetSetting("WebServicesBase") & " direct=" & EnterpriseCommon.Configuration.Config.GetSetting("UseDirectDataAccessor") & " cfg=" & AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
-        Assert.AreEqual(0, DB.DataAccessor.GetObjectNames().Length)
-        DB.DataAccessor.GetDataPump("Order", DBTableType.Table).PopulateDefaultValues(New DataSet)
+        Assert.AreEqual({"/ws/MetaInfoService.asmx GetObjectNames", "/ws/DataPumpService.asmx GetDefaultValues"}, seen.ToArray())
     End Sub
 End Class

@@ -44,6 +44,8 @@ CREATE TABLE [InventoryItems] (
     ItemID VARCHAR(36) NOT NULL, ItemDescription VARCHAR(80), ItemUOM VARCHAR(15), ItemWeight FLOAT,
     Price DECIMAL(19,4), ItemCost DECIMAL(19,4), Taxable BOOLEAN, TaxGroupID VARCHAR(36),
     GLItemSalesAccount VARCHAR(36),
+    OtherCost DECIMAL(19,4), LaborCost DECIMAL(19,4), ItemFamilyID VARCHAR(36), ItemCategoryID VARCHAR(36),
+    ItemPricingCode VARCHAR(36),
     PRIMARY KEY (CompanyID, DivisionID, DepartmentID, ItemID));
 
 CREATE TABLE [OrderHeader] (

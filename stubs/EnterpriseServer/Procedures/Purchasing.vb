@@ -1,0 +1,167 @@
+' Stand-in for the product's server: the stored procedures of purchasing and inventory (vendors, items,
+' purchase receiving and unposting, debit memos, assemblies and stock transfers). Stock lives in
+' InventoryByWarehouse (item, warehouse, bin; sales.schema.sql).
+Imports EnterpriseCommon.Util
+
+Namespace Procedures
+    Public Class PurchasingProcedures
+
+        ''' <summary>The header of a purchase for the vendor: terms, currency, discount, taxes, warehouse, ship
+        ''' method, NetDays, and the vendor's address as the shipping address when VendorAddress is true, else
+        ''' the address of the vendor's warehouse.</summary>
+        <StoredProcedure("enterprise.Vendor_PopulateVendorInfo")>
+        Public Shared Sub PopulateVendorInfo(ByVal ctx As ProcedureContext)
+            Dim vendorAddress As Boolean = Not ctx.Input.ContainsKey("VendorAddress") OrElse Convert.ToBoolean(ctx.Input("VendorAddress"))
+            Dim ship As String = ""
+            For Each part As String In {"Name", "Address1", "Address2", "Address3", "City", "State", "Zip"}
+                ship &= ", CASE WHEN @p4 = 1 THEN v.Vendor" & part & " ELSE w.Warehouse" & part & " END AS Shipping" & part
+            Next
+            ctx.Result = New DataSet()
+            ctx.Result.Tables.Add(ctx.Query("SELECT v.TermsID, v.CurrencyID, v.DiscountPers, v.TaxGroupID, v.WarehouseID, " &
+                "v.TaxIDNo AS TaxExemptID, v.ShipMethodID, v.GLPurchaseAccount, COALESCE(t.NetDays, 0) AS NetDays" & ship &
+                " FROM VendorInformation v" &
+                " LEFT JOIN Terms t ON t.CompanyID = v.CompanyID AND t.DivisionID = v.DivisionID AND t.DepartmentID = v.DepartmentID AND t.TermsID = v.TermsID" &
+                " LEFT JOIN Warehouses w ON w.CompanyID = v.CompanyID AND w.DivisionID = v.DivisionID AND w.DepartmentID = v.DepartmentID AND w.WarehouseID = v.WarehouseID" &
+                " WHERE v.CompanyID = @p0 AND v.DivisionID = @p1 AND v.DepartmentID = @p2 AND v.VendorID = @p3",
+                Key(ctx, "VendorID", If(vendorAddress, 1, 0))))
+        End Sub
+
+        ''' <summary>An item's description and costs (no row for an unknown item).</summary>
+        <StoredProcedure("enterprise.Inventory_PopulateItemInfoSimple")>
+        Public Shared Sub PopulateItemInfoSimple(ByVal ctx As ProcedureContext)
+            ctx.Result = New DataSet()
+            ctx.Result.Tables.Add(ctx.Query("SELECT ItemDescription, COALESCE(ItemCost, 0) AS ItemCost, COALESCE(OtherCost, 0) AS OtherCost, " &
+                "COALESCE(LaborCost, 0) AS LaborCost FROM InventoryItems" & KeyWhere & " AND ItemID = @p3", Key(ctx, "ItemID")))
+        End Sub
+
+        ''' <summary>Receives every line of a posted, not yet received purchase in full (ReceivedQty = OrderQty).</summary>
+        <StoredProcedure("enterprise.Purchase_Receive")>
+        Public Shared Sub ReceivePurchase(ByVal ctx As ProcedureContext)
+            Dim header As DataTable = ctx.Query("SELECT Posted, Received FROM PurchaseHeader" & KeyWhere & " AND PurchaseNumber = @p3", Key(ctx, "PurchaseNumber"))
+            If header.Rows.Count = 0 Then
+                ctx.Message = "The purchase does not exist."
+            ElseIf Not IsTrue(header.Rows(0)("Posted")) Then
+                ctx.Message = "The purchase is not posted."
+            ElseIf IsTrue(header.Rows(0)("Received")) Then
+                ctx.Message = "The purchase is already received."
+            Else
+                ctx.Execute("UPDATE PurchaseDetail SET ReceivedQty = OrderQty" & KeyWhere & " AND PurchaseNumber = @p3", Key(ctx, "PurchaseNumber"))
+            End If
+        End Sub
+
+        ''' <summary>Puts the received quantities of a purchase into stock (the line's warehouse, else the
+        ''' header's; bin '' when none) and marks it received. Success stays 0 when done, 1 when there was
+        ''' nothing to post.</summary>
+        <StoredProcedure("enterprise.Receiving_Post")>
+        Public Shared Sub PostReceiving(ByVal ctx As ProcedureContext)
+            Dim k As Object() = Key(ctx, "PurchaseNumber")
+            Dim header As DataTable = ctx.Query("SELECT WarehouseID, Received FROM PurchaseHeader" & KeyWhere & " AND PurchaseNumber = @p3", k)
+            If header.Rows.Count = 0 OrElse IsTrue(header.Rows(0)("Received")) Then
+                ctx.Output("Success") = 1
+                Return
+            End If
+            For Each line As DataRow In ctx.Query("SELECT ItemID, WarehouseID, WarehouseBinID, ReceivedQty FROM PurchaseDetail" & KeyWhere &
+                    " AND PurchaseNumber = @p3 AND ReceivedQty > 0 AND ItemID IS NOT NULL", k).Rows
+                AddStock(ctx, line("ItemID"), If(IsDBNull(line("WarehouseID")), header.Rows(0)("WarehouseID"), line("WarehouseID")),
+                         If(IsDBNull(line("WarehouseBinID")), "", line("WarehouseBinID")), CDbl(line("ReceivedQty")))
+            Next
+            ctx.Execute("UPDATE PurchaseHeader SET Received = 1, ReceivedDate = @p4" & KeyWhere & " AND PurchaseNumber = @p3", Key(ctx, "PurchaseNumber", DateTime.Today))
+            ctx.Output("Success") = 0
+        End Sub
+
+        <StoredProcedure("enterprise.Purchase_UnPost")>
+        Public Shared Sub UnPostPurchase(ByVal ctx As ProcedureContext)
+            UnPost(ctx, "PurchaseHeader")
+        End Sub
+
+        <StoredProcedure("enterprise.DebitMemo_UnPost")>
+        Public Shared Sub UnPostDebitMemo(ByVal ctx As ProcedureContext)
+            UnPost(ctx, "DebitMemoHeader")
+        End Sub
+
+        ''' <summary>Clears Posted of a document that is not received.</summary>
+        Private Shared Sub UnPost(ByVal ctx As ProcedureContext, ByVal table As String)
+            Dim k As Object() = Key(ctx, "PurchaseNumber")
+            Dim header As DataTable = ctx.Query("SELECT Received FROM [" & table & "]" & KeyWhere & " AND PurchaseNumber = @p3", k)
+            If header.Rows.Count > 0 AndAlso IsTrue(header.Rows(0)("Received")) Then
+                ctx.Message = "A received document cannot be unposted."
+            Else
+                ctx.Execute("UPDATE [" & table & "] SET Posted = 0" & KeyWhere & " AND PurchaseNumber = @p3", k)
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Builds QtyRequired of the assembly in WarehouseID/WarehouseBinID from the components there.
+        ''' Result: 1 built, 0 too few components (nothing changes), 2 quantity not above 0, 3 no components.
+        ''' </summary>
+        <StoredProcedure("enterprise.Inventory_CreateAssembly")>
+        Public Shared Sub CreateAssembly(ByVal ctx As ProcedureContext)
+            Dim qty As Double = DataHelper.ToDouble(ctx.Output("QtyRequired"))
+            Dim wh As Object = ctx.Input("WarehouseID"), bin As Object = ctx.Input("WarehouseBinID")
+            Dim k As Object() = Key(ctx, "AssemblyID")
+            Dim parts As DataTable = ctx.Query("SELECT ItemID, NumberOfItemsInAssembly FROM InventoryAssembliesDetail" & KeyWhere & " AND AssemblyID = @p3", k)
+            If qty <= 0 Then
+                ctx.Output("Result") = 2
+            ElseIf parts.Rows.Count = 0 Then
+                ctx.Output("Result") = 3
+            ElseIf parts.Rows.Cast(Of DataRow)().Any(Function(p) Stock(ctx, p("ItemID"), wh, bin) < CDbl(p("NumberOfItemsInAssembly")) * qty) Then
+                ctx.Output("Result") = 0
+            Else
+                For Each p As DataRow In parts.Rows
+                    AddStock(ctx, p("ItemID"), wh, bin, -CDbl(p("NumberOfItemsInAssembly")) * qty)
+                Next
+                Dim item As Object = ctx.Query("SELECT COALESCE(ItemID, AssemblyID) FROM InventoryAssemblies" & KeyWhere & " AND AssemblyID = @p3", k).Rows(0)(0)
+                AddStock(ctx, item, wh, bin, qty)
+                ctx.Output("Result") = 1
+            End If
+        End Sub
+
+        ''' <summary>Moves TransferQty of the item from the key's warehouse and bin to the transfer ones, and
+        ''' clears TransferQty of the transfer form.</summary>
+        <StoredProcedure("enterprise.Inventory_Transfer")>
+        Public Shared Sub TransferInventory(ByVal ctx As ProcedureContext)
+            Dim item As Object = ctx.Input("ItemID"), wh As Object = ctx.Input("WarehouseID"), bin As Object = ctx.Input("WarehouseBinID")
+            Dim toWh As Object = ctx.Input("TransferWarehouseID"), toBin As Object = ctx.Input("TransferWarehouseBinID")
+            Dim qty As Double = DataHelper.ToDouble(ctx.Input("TransferQty"))
+            If qty <= 0 Then
+                ctx.Message = "The transfer quantity should be more than 0."
+            ElseIf IsDBNull(toWh) OrElse IsDBNull(toBin) OrElse (Object.Equals(toWh, wh) AndAlso Object.Equals(toBin, bin)) Then
+                ctx.Message = "Choose another warehouse or bin to transfer to."
+            ElseIf Stock(ctx, item, wh, bin) < qty Then
+                ctx.Message = "There are not enough items in the warehouse bin to transfer."
+            Else
+                AddStock(ctx, item, wh, bin, -qty)
+                AddStock(ctx, item, toWh, toBin, qty)
+                ctx.Execute("UPDATE InventoryTransfer SET TransferQty = 0" & KeyWhere & " AND ItemID = @p3 AND WarehouseID = @p4 AND WarehouseBinID = @p5",
+                            Key(ctx, "ItemID", wh, bin))
+            End If
+        End Sub
+
+        Private Const KeyWhere As String = " WHERE CompanyID = @p0 AND DivisionID = @p1 AND DepartmentID = @p2"
+
+        ''' <summary>@p0..@p2 = the company, division and department of the call, @p3 = the input column, then more.</summary>
+        Private Shared Function Key(ByVal ctx As ProcedureContext, ByVal column As String, ByVal ParamArray more() As Object) As Object()
+            Return New Object() {ctx.Input("CompanyID"), ctx.Input("DivisionID"), ctx.Input("DepartmentID"), ctx.Input(column)}.Concat(more).ToArray()
+        End Function
+
+        Private Shared Function IsTrue(ByVal value As Object) As Boolean
+            Return Not IsDBNull(value) AndAlso Convert.ToBoolean(value)
+        End Function
+
+        Private Shared Function Stock(ByVal ctx As ProcedureContext, ByVal item As Object, ByVal wh As Object, ByVal bin As Object) As Double
+            Dim t As DataTable = ctx.Query("SELECT QtyOnHand FROM InventoryByWarehouse" & KeyWhere & " AND ItemID = @p3 AND WarehouseID = @p4 AND WarehouseBinID = @p5",
+                                           ctx.Input("CompanyID"), ctx.Input("DivisionID"), ctx.Input("DepartmentID"), item, wh, bin)
+            If t.Rows.Count = 0 OrElse IsDBNull(t.Rows(0)(0)) Then Return 0
+            Return CDbl(t.Rows(0)(0))
+        End Function
+
+        Private Shared Sub AddStock(ByVal ctx As ProcedureContext, ByVal item As Object, ByVal wh As Object, ByVal bin As Object, ByVal qty As Double)
+            Dim args As Object() = {ctx.Input("CompanyID"), ctx.Input("DivisionID"), ctx.Input("DepartmentID"), item, wh, bin, qty}
+            If ctx.Execute("UPDATE InventoryByWarehouse SET QtyOnHand = COALESCE(QtyOnHand, 0) + @p6" & KeyWhere &
+                           " AND ItemID = @p3 AND WarehouseID = @p4 AND WarehouseBinID = @p5", args) = 0 Then
+                ctx.Execute("INSERT INTO InventoryByWarehouse (CompanyID, DivisionID, DepartmentID, ItemID, WarehouseID, WarehouseBinID, QtyOnHand)" &
+                            " VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6)", args)
+            End If
+        End Sub
+    End Class
+End Namespace

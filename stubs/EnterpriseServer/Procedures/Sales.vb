@@ -1,0 +1,256 @@
+' Stand-in for the product's server: the stored procedures of the sales documents - a customer's defaults for a
+' document header, an item's defaults for a document line, posting, unposting, releasing an order on hold, and
+' receiving an RMA into stock.
+Imports EnterpriseCommon.Core
+Imports EnterpriseServer.Core
+
+Namespace Procedures
+    Public Class SalesProcedures
+
+        ''' <summary>
+        ''' One row: the customer's currency, warehouse, tax group, ship method, terms (NetDays from Terms),
+        ''' default ship-to and ship-for, salesman, tax number and discount, and the shipping address - of the
+        ''' default ship-to location when the customer has one, else the customer's own.
+        ''' </summary>
+        <StoredProcedure("enterprise.Customer_PopulateCustomerInfo")>
+        Public Shared Sub PopulateCustomerInfo(ByVal ctx As ProcedureContext)
+            Dim info As DataTable = ctx.Query(
+                "SELECT c.CurrencyID, c.WarehouseID, c.TaxGroupID, c.ShipMethodID, c.TermsID, COALESCE(t.NetDays, 0) AS NetDays," &
+                " COALESCE(c.CustomerShipToID, 'Same') AS CustomerShipToID, c.CustomerShipForID, c.EmployeeID, c.TaxIDNo," &
+                " c.AllowanceDiscountPerc," & ShipAddress("Name") & "," & ShipAddress("Address1") & "," & ShipAddress("Address2") & "," &
+                ShipAddress("Address3") & "," & ShipAddress("City") & "," & ShipAddress("State") & "," & ShipAddress("Zip") & "," &
+                ShipAddress("Country") &
+                " FROM CustomerInformation c" &
+                " LEFT JOIN Terms t ON t.CompanyID = c.CompanyID AND t.DivisionID = c.DivisionID AND t.DepartmentID = c.DepartmentID AND t.TermsID = c.TermsID" &
+                " LEFT JOIN CustomerShipToLocations s ON s.CompanyID = c.CompanyID AND s.DivisionID = c.DivisionID AND s.DepartmentID = c.DepartmentID" &
+                " AND s.CustomerID = c.CustomerID AND s.ShipToID = c.CustomerShipToID" &
+                " WHERE c.CompanyID = @p0 AND c.DivisionID = @p1 AND c.DepartmentID = @p2 AND c.CustomerID = @p3",
+                ctx.Input("CompanyID"), ctx.Input("DivisionID"), ctx.Input("DepartmentID"), ctx.Input("CustomerID"))
+            ctx.Result = New DataSet()
+            ctx.Result.Tables.Add(info)
+        End Sub
+
+        Private Shared Function ShipAddress(ByVal part As String) As String
+            Return " CASE WHEN s.ShipToID IS NULL THEN c.Customer" & part & " ELSE s.ShipTo" & part & " END AS Shipping" & part
+        End Function
+
+        ' The number column of each ParentTable the client sends.
+        Private Shared ReadOnly s_NumberColumns As New Dictionary(Of String, String) From {
+            {"OrderHeader", "OrderNumber"}, {"ContractsHeader", "OrderNumber"}, {"InvoiceHeader", "InvoiceNumber"}, {"PurchaseHeader", "PurchaseNumber"}}
+
+        ''' <summary>
+        ''' The "PopulateItem" action: an item's values for a document line (Result 1), or Result 0 for an unknown
+        ''' item. The warehouse is the one seeded (SerialNumberCheck sends the line's), else the document's, else
+        ''' the one holding most of the item; the bin likewise the seeded one, else the fullest bin there. The serial
+        ''' number is the first one in stock in that warehouse and bin. No line discounts are kept, so the seeded
+        ''' DiscountPercent goes back unchanged.
+        ''' </summary>
+        <StoredProcedure("enterprise.Inventory_PopulateItemInfo")>
+        Public Shared Sub PopulateItemInfo(ByVal ctx As ProcedureContext)
+            Dim co As Object = ctx.Input("CompanyID"), div As Object = ctx.Input("DivisionID"), dep As Object = ctx.Input("DepartmentID")
+            Dim items As DataTable = ctx.Query("SELECT * FROM InventoryItems WHERE CompanyID = @p0 AND DivisionID = @p1 AND DepartmentID = @p2 AND ItemID = @p3",
+                co, div, dep, ctx.Input("ItemID"))
+            If items.Rows.Count = 0 Then Return
+            Dim item As DataRow = items.Rows(0)
+
+            Dim warehouse As Object = Seeded(ctx, "WarehouseID"), bin As Object = Seeded(ctx, "WarehouseBinID")
+            Dim parent As Object = Nothing, numberColumn As String = Nothing
+            ctx.Input.TryGetValue("ParentTable", parent)
+            If warehouse Is Nothing AndAlso parent IsNot Nothing AndAlso s_NumberColumns.TryGetValue(CStr(parent), numberColumn) Then
+                Dim header As DataTable = ctx.Query("SELECT WarehouseID FROM [" & CStr(parent) & "] WHERE CompanyID = @p0 AND DivisionID = @p1 AND DepartmentID = @p2 AND [" &
+                    numberColumn & "] = @p3", co, div, dep, ctx.Input("TransactionNumber"))
+                If header.Rows.Count > 0 AndAlso Not IsDBNull(header.Rows(0)(0)) Then warehouse = header.Rows(0)(0)
+            End If
+            Dim stock As DataTable = ctx.Query("SELECT WarehouseID, WarehouseBinID FROM InventoryByWarehouse WHERE CompanyID = @p0 AND DivisionID = @p1" &
+                " AND DepartmentID = @p2 AND ItemID = @p3 AND (@p4 IS NULL OR WarehouseID = @p4) ORDER BY QtyOnHand DESC LIMIT 1", co, div, dep, item("ItemID"), warehouse)
+            If stock.Rows.Count > 0 Then
+                If warehouse Is Nothing Then warehouse = stock.Rows(0)("WarehouseID")
+                If bin Is Nothing Then bin = stock.Rows(0)("WarehouseBinID")
+            End If
+            Dim serials As DataTable = ctx.Query("SELECT SerialNumber, WarehouseID, COALESCE(WarehouseBinID, '') AS Bin FROM InventorySerialNumbers" &
+                " WHERE CompanyID = @p0 AND DivisionID = @p1 AND DepartmentID = @p2 AND ItemID = @p3 ORDER BY SerialNumber", co, div, dep, item("ItemID"))
+            Dim serial As DataRow = serials.Select().FirstOrDefault(Function(s) Object.Equals(s("WarehouseID"), warehouse) AndAlso CStr(s("Bin")) = CStr(If(bin, "")))
+
+            ctx.Output("Result") = 1
+            ctx.Output("Description") = item("ItemDescription")
+            ctx.Output("ItemUOM") = item("ItemUOM")
+            ctx.Output("ItemWeight") = item("ItemWeight")
+            ctx.Output("WarehouseID") = If(warehouse, DBNull.Value)
+            ctx.Output("WarehouseBinID") = If(bin Is Nothing OrElse "".Equals(bin), DBNull.Value, bin)
+            ctx.Output("GLAccount") = item("GLItemSalesAccount")
+            ctx.Output("ItemCost") = item("ItemCost")
+            ctx.Output("ItemPrice") = item("Price")
+            ctx.Output("Serialized") = serials.Rows.Count > 0
+            ctx.Output("SerialNumber") = If(serial Is Nothing, DBNull.Value, serial("SerialNumber"))
+            ctx.Output("Taxable") = item("Taxable")
+            ctx.Output("TaxGroupID") = item("TaxGroupID")
+        End Sub
+
+        ''' <summary>A seeded output value, or Nothing when it is missing, null or "".</summary>
+        Private Shared Function Seeded(ByVal ctx As ProcedureContext, ByVal name As String) As Object
+            Dim value As Object = Nothing
+            If Not ctx.Output.TryGetValue(name, value) OrElse IsDBNull(value) OrElse "".Equals(value) Then Return Nothing
+            Return value
+        End Function
+
+#Region "Posting"
+
+        <StoredProcedure("enterprise.Order_Post")>
+        Public Shared Sub OrderPost(ByVal ctx As ProcedureContext)
+            SetFlag(ctx, "OrderHeader", "Posted", True, "is already posted")
+        End Sub
+
+        <StoredProcedure("enterprise.Order_UnPost")>
+        Public Shared Sub OrderUnPost(ByVal ctx As ProcedureContext)
+            SetFlag(ctx, "OrderHeader", "Posted", False, "is not posted", "Picked", "Shipped", "Invoiced")
+        End Sub
+
+        <StoredProcedure("enterprise.Order_ReleaseOnHold")>
+        Public Shared Sub OrderReleaseOnHold(ByVal ctx As ProcedureContext)
+            SetFlag(ctx, "OrderHeader", "OnHold", False, "is not on hold")
+        End Sub
+
+        <StoredProcedure("enterprise.Invoice_Post")>
+        Public Shared Sub InvoicePost(ByVal ctx As ProcedureContext)
+            SetFlag(ctx, "InvoiceHeader", "Posted", True, "is already posted")
+        End Sub
+
+        <StoredProcedure("enterprise.Invoice_UnPost")>
+        Public Shared Sub InvoiceUnPost(ByVal ctx As ProcedureContext)
+            SetFlag(ctx, "InvoiceHeader", "Posted", False, "is not posted")
+        End Sub
+
+        <StoredProcedure("enterprise.ServiceOrder_Post")>
+        Public Shared Sub ServiceOrderPost(ByVal ctx As ProcedureContext)
+            SetFlag(ctx, "ServiceOrderHeader", "Posted", True, "is already posted")
+        End Sub
+
+        <StoredProcedure("enterprise.ServiceOrder_UnPost")>
+        Public Shared Sub ServiceOrderUnPost(ByVal ctx As ProcedureContext)
+            SetFlag(ctx, "ServiceOrderHeader", "Posted", False, "is not posted", "Picked", "Shipped", "Invoiced")
+        End Sub
+
+        <StoredProcedure("enterprise.Return_Post")>
+        Public Shared Sub ReturnPost(ByVal ctx As ProcedureContext)
+            SetFlag(ctx, "ReturnHeader", "Posted", True, "is already posted")
+        End Sub
+
+        <StoredProcedure("enterprise.Return_UnPost")>
+        Public Shared Sub ReturnUnPost(ByVal ctx As ProcedureContext)
+            SetFlag(ctx, "ReturnHeader", "Posted", False, "is not posted", "Picked", "Shipped", "Invoiced")
+        End Sub
+
+        <StoredProcedure("enterprise.RMA_Post")>
+        Public Shared Sub RMAPost(ByVal ctx As ProcedureContext)
+            SetFlag(ctx, "RMAHeader", "Posted", True, "is already posted")
+        End Sub
+
+        <StoredProcedure("enterprise.RMA_UnPost")>
+        Public Shared Sub RMAUnPost(ByVal ctx As ProcedureContext)
+            SetFlag(ctx, "RMAHeader", "Posted", False, "is not posted", "Received")
+        End Sub
+
+        ''' <summary>
+        ''' Sets a flag of the document the key names, refusing (message "&lt;Doc&gt; &lt;number&gt; &lt;refusal&gt;.")
+        ''' when it already has that value, or when one of the blocking flags is set.
+        ''' </summary>
+        Private Shared Sub SetFlag(ByVal ctx As ProcedureContext, ByVal table As String, ByVal column As String, ByVal value As Boolean,
+                                   ByVal refusal As String, ByVal ParamArray blockers() As String)
+            Dim doc As Document = Document.Find(ctx, table)
+            If doc Is Nothing Then Return
+            If Flag(doc.Row, column) = value Then
+                ctx.Message = doc.Label & " " & refusal & "."
+                Return
+            End If
+            For Each blocker As String In blockers
+                If Flag(doc.Row, blocker) Then
+                    ctx.Message = doc.Label & " is " & blocker.ToLowerInvariant() & " and cannot be unposted."
+                    Return
+                End If
+            Next
+            doc.Execute(ctx, "UPDATE [" & table & "] SET [" & column & "] = @p0", "", value)
+        End Sub
+
+        Private Shared Function Flag(ByVal row As DataRow, ByVal column As String) As Boolean
+            Return Not IsDBNull(row(column)) AndAlso Convert.ToBoolean(row(column))
+        End Function
+
+#End Region
+
+#Region "RMA receiving"
+
+        ''' <summary>ReceiveRMA's own step: a posted, unreceived RMA receives the full quantity of lines without a received quantity.</summary>
+        <StoredProcedure("enterprise.RMA_Receive")>
+        Public Shared Sub RMAReceive(ByVal ctx As ProcedureContext)
+            Dim doc As Document = Document.Find(ctx, "RMAHeader")
+            If doc Is Nothing Then Return
+            If Not Flag(doc.Row, "Posted") Then
+                ctx.Message = doc.Label & " must be posted before it is received."
+            ElseIf Flag(doc.Row, "Received") Then
+                ctx.Message = doc.Label & " is already received."
+            Else
+                doc.Execute(ctx, "UPDATE [RMADetail] SET ReceivedQty = OrderQty", " AND COALESCE(ReceivedQty, 0) = 0")
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Adds each line's received quantity to the stock of its warehouse (or the RMA's) and bin, and marks the
+        ''' RMA received. Success stays as seeded (0): the client reads a non-zero result as a failure.
+        ''' </summary>
+        <StoredProcedure("enterprise.RMAReceiving_Post")>
+        Public Shared Sub RMAReceivingPost(ByVal ctx As ProcedureContext)
+            Dim doc As Document = Document.Find(ctx, "RMAHeader")
+            If doc Is Nothing Then Return
+            If Flag(doc.Row, "Received") Then
+                ctx.Message = doc.Label & " is already received."
+                Return
+            End If
+            Dim args As New List(Of Object)
+            For Each line As DataRow In ctx.Query("SELECT * FROM [RMADetail]" & doc.Where(args) & " AND ReceivedQty > 0", args.ToArray()).Rows
+                Dim key As Object() = {line("CompanyID"), line("DivisionID"), line("DepartmentID"), line("ItemID"),
+                    If(IsDBNull(line("WarehouseID")), doc.Row("WarehouseID"), line("WarehouseID")), If(IsDBNull(line("WarehouseBinID")), "", line("WarehouseBinID")), line("ReceivedQty")}
+                ctx.Execute("INSERT OR IGNORE INTO InventoryByWarehouse (CompanyID, DivisionID, DepartmentID, ItemID, WarehouseID, WarehouseBinID) VALUES (@p0, @p1, @p2, @p3, @p4, @p5)", key)
+                ctx.Execute("UPDATE InventoryByWarehouse SET QtyOnHand = QtyOnHand + @p6 WHERE CompanyID = @p0 AND DivisionID = @p1 AND DepartmentID = @p2" &
+                    " AND ItemID = @p3 AND WarehouseID = @p4 AND WarehouseBinID = @p5", key)
+            Next
+            doc.Execute(ctx, "UPDATE [RMAHeader] SET Received = 1, ReceivedDate = @p0", "", DateTime.Today)
+        End Sub
+
+#End Region
+
+        ''' <summary>A document header found by the key columns of its table among the procedure's inputs.</summary>
+        Private Class Document
+            Public Keys As List(Of String)
+            Public Input As FilterSet
+            Public Row As DataRow
+            Public Label As String
+
+            ''' <summary>The document, or Nothing with ctx.Message set when there is none.</summary>
+            Public Shared Function Find(ByVal ctx As ProcedureContext, ByVal table As String) As Document
+                Dim doc As New Document With {.Input = ctx.Input}
+                doc.Keys = ctx.Query("PRAGMA table_info([" & table & "])").Select("pk > 0", "pk").Select(Function(r) CStr(r("name"))).ToList()
+                If Not doc.Keys.All(Function(k) ctx.Input.ContainsKey(k)) Then Throw New StoredProcedureException("incomplete key of " & table)
+                doc.Label = table.Replace("Header", "") & " " & CStr(ctx.Input(doc.Keys.Last()))
+                Dim args As New List(Of Object)
+                Dim rows As DataTable = ctx.Query("SELECT * FROM [" & table & "]" & doc.Where(args), args.ToArray())
+                If rows.Rows.Count = 0 Then
+                    ctx.Message = doc.Label & " does not exist."
+                    Return Nothing
+                End If
+                doc.Row = rows.Rows(0)
+                Return doc
+            End Function
+
+            ''' <summary>" WHERE key = ..." (the key's values added to args), for the header or its lines.</summary>
+            Public Function Where(ByVal args As List(Of Object)) As String
+                Return Database.Where(Keys, args, Input)
+            End Function
+
+            ''' <summary>Runs sql &amp; Where &amp; tail; the values (@p0 ...) come before the key's.</summary>
+            Public Sub Execute(ByVal ctx As ProcedureContext, ByVal sql As String, ByVal tail As String, ByVal ParamArray values() As Object)
+                Dim args As New List(Of Object)(values)
+                ctx.Execute(sql & Where(args) & tail, args.ToArray())
+            End Sub
+        End Class
+    End Class
+End Namespace

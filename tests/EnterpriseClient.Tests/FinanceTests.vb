@@ -1,0 +1,271 @@
+' Tests of the finance, payroll, tax, company and general plug-ins on the server stand-in, through the
+' program's own joins: edit states (EditFacade), views (ViewFacade) and DB.GetBusinessObject.
+Imports EnterpriseClient.Core
+Imports EnterpriseClient.Edit
+Imports EnterpriseClient.Views
+Imports EnterpriseCommon.Core
+Imports EnterpriseCommon.Discovery
+
+<TestFixture>
+Public Class FinanceTests
+
+    <SetUp>
+    Public Sub SetUp()
+        ResetDatabase()
+        Assert.IsTrue(LogIn())
+    End Sub
+
+    Private Shared Function AddLine(ByVal state As IDataEditState, ByVal table As String, ByVal ParamArray values() As Object) As DataRowView
+        Dim h As New Hashtable
+        For i As Integer = 0 To values.Length - 1 Step 2
+            h(values(i)) = values(i + 1)
+        Next
+        Return CType(ViewFacade.CreateView(state, table).AddNew(h), DataRowView)
+    End Function
+
+    Private Shared Function Amounts(ByVal row As DataRow, ByVal ParamArray columns() As String) As Decimal()
+        Return columns.Select(Function(c) Convert.ToDecimal(row(c))).ToArray()
+    End Function
+
+    Private Shared Function Row(ByVal table As DataTable, ByVal column As String, ByVal value As Object) As DataRow
+        Return table.Rows.Cast(Of DataRow)().First(Function(r) Object.Equals(r(column), value))
+    End Function
+
+    Private Shared Function Load(ByVal objectName As String, ByVal key As FilterSet) As DataSet
+        Return DB.GetBusinessObject(objectName, key, DBTableType.EditView, DBTableMode.Existing).DataSet
+    End Function
+
+    <Test>
+    Public Sub BankReconciliationIsPreparedAndPosted()
+        Dim rec As IDataEditState = OpenRecord("BankReconciliation", "BankReconciliation", RecordKey("BankID", "CHECKING"))
+        Dim ds As DataSet = rec.BusinessObject.DataSet
+        ' Prepare: 5000 reconciled; deposits of 2000 and checks of 875 open; nothing cleared yet.
+        Assert.AreEqual({5000D, 2000D, 875D, 6125D, 5000D}, Amounts(ds.Tables(0).Rows(0), "StartingBalance", "PeriodCredit", "PeriodDebit", "AdjBookBalance", "BankBalance"))
+        Row(ds.Tables("BankReconciliationDetailCredits"), "TransactionNumber", "DEP-1001")("BankRecCleared") = True
+        Row(ds.Tables("BankReconciliationDetailDebits"), "TransactionNumber", "CHK-2001")("BankRecCleared") = True
+        Row(ds.Tables("BankReconciliationDetailDebits"), "TransactionNumber", "CHK-2002")("BankRecCleared") = True
+        rec.PerformAction("RecalcBankReconciliation")
+        rec.BusinessObject.Flush()
+        Assert.AreEqual({1200D, 800D, 750D, 125D, 5675D}, Amounts(rec.RowView.Row, "CreditsCleared", "CreditsOS", "DebitsCleared", "DebitsOS", "BankBalance"))
+        rec.RowView("BankRecServiceCharge") = 15D
+        rec.RowView("BankRecEndingBalance") = 5435D
+        rec.BusinessObject.Flush()
+        Assert.AreEqual({6110D, 5435D, 0D}, Amounts(rec.RowView.Row, "AdjBookBalance", "BankBalance", "Unreconciled"))
+
+        rec.PerformAction("PostBankReconciliation")
+        ' The cleared items and the charge are reconciled now; what stays open is the next period's.
+        Assert.AreEqual({5435D, 800D, 125D}, Amounts(ds.Tables(0).Rows(0), "StartingBalance", "PeriodCredit", "PeriodDebit"))
+        Assert.AreEqual(1, ds.Tables("BankReconciliationDetailDebits").Rows.Count)
+        Dim summary As DataRow = ds.Tables("BankReconciliationSummary").Select("SummaryType = 'Post'").Single()
+        Assert.AreEqual({5435D, 0D, 6110D}, Amounts(summary, "BankRecEndingBalance", "BankRecDifference", "BankRecEndingBookBalance"))
+    End Sub
+
+    <Test>
+    Public Sub BankReconciliationReloadsForNewDatesAndPrints()
+        Dim rec As IDataEditState = OpenRecord("BankReconciliation", "BankReconciliation", RecordKey("BankID", "CHECKING"))
+        rec.RowView("GLBankAccount") = "1010"
+        rec.RowView("BankRecEndDate") = #3/15/2024#
+        rec.BusinessObject.Flush()
+        Assert.AreEqual({1200D, 750D}, Amounts(rec.RowView.Row, "PeriodCredit", "PeriodDebit"))
+        Assert.AreEqual(#3/15/2024#, rec.RowView("BankRecEndDate"))
+
+        Dim print As IAction = rec.PerformAction("PrintBankReconciliation")
+        Dim id As String = print.NavigateKey.Split("&"c).Single(Function(p) p.StartsWith("BankRecID=")).Substring(10)
+        rec.BusinessObject.ReloadLookupTables()
+        Dim printed As DataRow = Row(rec.BusinessObject.DataSet.Tables("BankReconciliationSummary"), "BankRecID", id)
+        Assert.AreEqual("Print", printed("SummaryType"))
+        Assert.AreEqual({1200D, 750D}, Amounts(printed, "BankRecCreditOS", "BankRecDebitOS"))
+    End Sub
+
+    <Test>
+    Public Sub PaymentIsAppliedAcrossItsLines()
+        Dim pay As IDataEditState = OpenRecord("Payments", "PaymentsHeader")
+        pay.RowView("VendorID") = "STEELCO"
+        pay.BusinessObject.Flush()
+        AddLine(pay, "PaymentsDetail", "DocumentNumber", "INV-90", "AppliedAmount", 120D)
+        AddLine(pay, "PaymentsDetail", "DocumentNumber", "INV-91", "AppliedAmount", 80D)
+        pay.Flush()
+        Assert.AreEqual(200D, pay.BusinessObject.DataSet.Tables("PaymentsDetail").Columns("AppliedAmount").DefaultValue)
+        Dim saved As DataSet = Load("Payments", RecordKey("PaymentID", pay.Key.FilterSet("PaymentID")))
+        Assert.AreEqual(200D, saved.Tables(0).Rows(0)("Amount"))
+        Assert.AreEqual({"STEELCO/5000", "STEELCO/5000"}, saved.Tables("PaymentsDetail").Rows.Cast(Of DataRow)().Select(Function(r) r("PayedID") & "/" & r("GLExpenseAccount")).ToArray())
+
+        ' The server's recalc sums the stored lines of payment 500001 (40 + 60).
+        Dim other As IDataEditState = OpenRecord("Payments", "PaymentsHeader", RecordKey("PaymentID", "500001"))
+        other.PerformAction("RecalcPayment")
+        Assert.AreEqual(100D, other.RowView("Amount"))
+    End Sub
+
+    <Test>
+    Public Sub GLTransactionOutOfBalanceIsRefusedAndBalancedOneIsPosted()
+        Dim gl As IDataEditState = OpenRecord("GLTransaction", "LedgerTransactions")
+        gl.RowView("GLTransactionDescription") = "March rent"
+        AddLine(gl, "LedgerTransactionsDetail", "GLAccountNumber", "6400", "GLDebitAmount", 100D, "GLCreditAmount", 0D)
+        gl.BusinessObject.Flush()
+        Assert.AreEqual(100D, gl.RowView("GLTransactionAmount"))
+        Dim credit As DataRowView = AddLine(gl, "LedgerTransactionsDetail", "GLAccountNumber", "1000", "GLDebitAmount", 0D)
+        Assert.AreEqual(100D, credit("GLCreditAmount"))
+        credit("GLCreditAmount") = 90D
+
+        Dim result As FilterSet = Nothing
+        Dim ex As Exception = Assert.Throws(Of StoredProcedureException)(Sub() gl.PerformAction("PostGLTransaction", Nothing, Nothing, result))
+        Assert.AreEqual("The transaction is out of balance by 10.00.", ex.Message)
+        Assert.AreEqual({10.0, 0.0}, {result("DisbalanceAmount"), result("IsValid")})
+        Dim ds As DataSet = gl.BusinessObject.DataSet
+        Assert.IsFalse(ds.Tables(0).Rows(0)("GLTransactionPostedYN"))
+
+        Row(ds.Tables("LedgerTransactionsDetail"), "GLAccountNumber", "1000")("GLCreditAmount") = 100D
+        gl.PerformAction("PostGLTransaction", Nothing, Nothing, result)
+        Assert.AreEqual(1, result("IsValid"))
+        Assert.IsTrue(ds.Tables(0).Rows(0)("GLTransactionPostedYN"))
+        Dim accounts As DataTable = ds.Tables("LedgerChartOfAccounts")
+        Assert.AreEqual({4900D, 100D}, {Row(accounts, "GLAccountNumber", "1000")("GLAccountBalance"), Row(accounts, "GLAccountNumber", "6400")("GLAccountBalance")})
+    End Sub
+
+    <Test>
+    Public Sub PayrollIsComputed()
+        Dim emp As IDataEditState = OpenRecord("Payroll", "PayrollEmployeesDetail", RecordKey("EmployeeID", "CLERK"))
+        AddLine(emp, "PayrollItems", "PayrollItemID", "401K")
+        emp.RowView("LastHours") = 45.0
+        Dim result As FilterSet = Nothing
+        emp.PerformAction("CreatePayroll", Nothing, Nothing, result)
+
+        ' 40 h at 18 + 5 h at 27 = 855; health 25 and 401(k) 5% before tax, union 1% after; tax 10%, FICA, Medicare.
+        Assert.AreEqual({40.0, 5.0, 855.0, 67.75, 76.3, 78.73, 53.01, 12.4, 634.56},
+                        {"RegularHours", "OvertimeHours", "Gross", "PreTax", "Deductions", "FIT", "FICA", "FICAMed", "NetPay"}.Select(Function(k) result(k)).ToArray())
+        Dim ds As DataSet = emp.BusinessObject.DataSet
+        Assert.AreEqual(634.56D, Row(ds.Tables("PayrollChecks"), "EmployeeID", "CLERK")("NetPay"))
+        Assert.AreEqual(45.0, ds.Tables(0).Rows(0)("LastHours"))
+        ' The PayrollItem handler copied the master item into the employee's item.
+        Dim item As DataRow = Row(ds.Tables("PayrollItems"), "PayrollItemID", "401K")
+        Assert.AreEqual({"Retirement plan", "PreTax", "2100", "6500", "True"},
+                        {"PayrollItemDescription", "PayrollItemTypeID", "GLEmployeeCreditAccount", "GLEmployerDebitAccount", "W2Box12"}.Select(Function(c) item(c).ToString()).ToArray())
+    End Sub
+
+    <Test>
+    Public Sub TaxGroupTotalFollowsItsContent()
+        Dim group As IDataEditState = OpenRecord("TaxGroup", "TaxGroups", RecordKey("TaxGroupID", "STATE"))
+        Dim county As DataRowView = AddLine(group, "TaxGroupContent", "TaxGroupDetailID", "COUNTY")
+        group.BusinessObject.Flush()
+        Assert.AreEqual({0.75, 7.0}, {county("TotalPercent"), group.RowView("TotalPercent")})
+        Dim il As FilterSet = RecordKey("TaxGroupID", "STATE")
+        il("TaxGroupDetailID") = "IL"
+        ViewFacade.CreateView(group, "TaxGroupContent").ExecuteDelete(il)
+        Assert.AreEqual(0.75, group.RowView("TotalPercent"))
+        group.Accept()
+        Dim saved As DataSet = Load("TaxGroup", RecordKey("TaxGroupID", "STATE"))
+        Assert.AreEqual(0.75, saved.Tables(0).Rows(0)("TotalPercent"))
+        Assert.AreEqual("COUNTY", saved.Tables("TaxGroupContent").Rows.Cast(Of DataRow)().Single()("TaxGroupDetailID"))
+
+        Dim detail As IDataEditState = OpenRecord("TaxGroupDetail", "TaxGroupDetail", RecordKey("TaxGroupDetailID", "COUNTY"))
+        Dim tax As DataRowView = AddLine(detail, "TaxGroupDetailContent", "TaxID", "SPRINGFIELD")
+        detail.BusinessObject.Flush()
+        Assert.AreEqual({1.25, 2.0}, {tax("TaxPercent"), detail.RowView("TotalPercent")})
+        tax("TaxID") = DBNull.Value
+        detail.BusinessObject.Flush()
+        Assert.AreEqual({0.0, 0.75}, {tax("TaxPercent"), detail.RowView("TotalPercent")})
+    End Sub
+
+    <Test>
+    Public Sub MemorizeIsToggledAndStoredThroughSysExec()
+        Dim memorized As Func(Of Integer) = Function() DB.GetBusinessObject("MemorizedPayments", Nothing, DBTableType.List, DBTableMode.Existing).DataSet.Tables(0).Rows.Count
+        Assert.AreEqual(1, memorized())
+        Dim pay As IDataEditState = OpenRecord("Payments", "PaymentsHeader", RecordKey("PaymentID", "500001"))
+        Dim action As IAction = pay.PerformAction("MemorizeAction")
+        Assert.AreEqual("Unmemorize", action.Title)
+        Assert.IsTrue(pay.RowView("Memorize"))
+        Assert.AreEqual(2, memorized())
+        pay.PerformAction("MemorizeAction")
+        Assert.AreEqual("Memorize", action.Title)
+        Assert.AreEqual(1, memorized())
+    End Sub
+
+    <Test>
+    Public Sub NewCustomerGetsTheExtendersDefaults()
+        Dim cust As IDataEditState = OpenRecord("Customer", "CustomerInformation")
+        Assert.AreEqual({"USD", "NET30", "STATE"}, {cust.RowView("CurrencyID"), cust.RowView("TermsID"), cust.RowView("TaxGroupID")})
+        cust.RowView("CustomerID") = "WAYNE"
+        cust.RowView("CustomerName") = "Wayne Enterprises"
+        Dim financials As DataTable = cust.BusinessObject.DataSet.Tables("CustomerFinancials")
+        Assert.AreEqual("WAYNE", financials.Rows(0)("CustomerID"))
+        financials.Rows(0)("CreditLimit") = 2500D
+        cust.Accept()
+
+        Dim saved As DataSet = Load("Customer", RecordKey("CustomerID", "WAYNE"))
+        Assert.AreEqual("NET30", saved.Tables(0).Rows(0)("TermsID"))
+        Assert.AreEqual(2500D, saved.Tables("CustomerFinancials").Rows(0)("CreditLimit"))
+        Assert.AreEqual("Same", saved.Tables("CustomerShipToLocations").Rows(0)("ShipToID"))
+    End Sub
+
+    <Test>
+    Public Sub CompanyIsCreatedAndDuplicateIsRefused()
+        Dim co As IDataEditState = OpenRecord("Company", "Companies", RecordKey("CompanyID", "DEMO"))
+        co.RowView("CompanyID") = "NEWCO"
+        co.PerformAction("CreateObject")
+        Assert.AreEqual("DEMO", co.RowView("CompanyID"))
+        co.RowView("CompanyID") = "NEWCO"
+        Dim ex As Exception = Assert.Throws(Of StoredProcedureException)(Sub() co.PerformAction("CreateObject"))
+        Assert.AreEqual("The company already exists", ex.Message)
+        co.RowView("CompanyID") = " "
+        Assert.Throws(Of StoredProcedureException)(Sub() co.PerformAction("CreateObject"))
+        ' The creator may log in to the new company.
+        Assert.IsTrue(DB.DataAccessor.GetSecurityManager().LogIn("NEWCO", "DEFAULT", "DEFAULT", "ADMIN", "admin", "test", "localhost"))
+    End Sub
+
+    <Test>
+    Public Sub PeriodsCloseOneByOneAndSystemMessageIsStamped()
+        Dim co As IDataEditState = OpenRecord("Company", "Companies", RecordKey("CompanyID", "DEMO"))
+        Dim companies As DataTable = co.BusinessObject.DataSet.Tables(0)
+        Assert.AreEqual({True, False, True}, {companies.Columns("Period2Closed").ReadOnly, companies.Columns("Period3Closed").ReadOnly, companies.Columns("Period4Closed").ReadOnly})
+        co.PerformAction("ClosePeriod")
+        Assert.IsTrue(co.RowView("Period3Closed"))
+        Assert.AreEqual({True, False}, {companies.Columns("Period3Closed").ReadOnly, companies.Columns("Period4Closed").ReadOnly})
+
+        Dim msg As IDataEditState = OpenRecord("SystemWideMessage", "Companies", RecordKey("CompanyID", "DEMO"))
+        Assert.AreEqual({"ADMIN", DBNull.Value}, {msg.RowView("SystemMessageBy"), msg.RowView("SystemMessage")})
+        Assert.That(msg.RowView("SystemMessageAt"), Iz.EqualTo(DateTime.Now).Within(1).Minutes)
+        msg.RowView("SystemMessage") = "Closing at 5 pm"
+        msg.Accept()
+        Assert.AreEqual("Closing at 5 pm", Load("Company", RecordKey("CompanyID", "DEMO")).Tables(0).Rows(0)("SystemMessage"))
+    End Sub
+
+    <Test>
+    Public Sub RemainingPlugInsLoadAndRun()
+        ' DefaultCurrentDate dates a ledger transaction without a date, leaving it to be saved.
+        Dim gl As DataTable = Load("GLTransaction", RecordKey("GLTransactionNumber", "900002")).Tables(0)
+        Assert.That(gl.Rows(0)("GLTransactionDate"), Iz.EqualTo(DateTime.Now).Within(1).Minutes)
+        Assert.AreEqual(DataRowState.Modified, gl.Rows(0).RowState)
+
+        ' A customer without credit figures gets a new row; every customer ships to "Same".
+        Dim acme As DataSet = Load("Customer", RecordKey("CustomerID", "ACME"))
+        Assert.AreEqual(DataRowState.Added, acme.Tables("CustomerFinancials").Rows(0).RowState)
+        Assert.AreEqual({"Same", "DEPOT"}, acme.Tables("CustomerShipToLocations").Rows.Cast(Of DataRow)().Select(Function(r) r("ShipToID")).ToArray())
+
+        ' A joint payment's vendor, found in the vendor's own company, gives the defaults of new lines.
+        Dim joint As IDataEditState = OpenRecord("JointPayments", "JointPaymentsHeader")
+        For Each k As String In {"CompanyID", "DivisionID", "DepartmentID"}
+            joint.RowView("_" & k) = SessionData.ActiveInstance.SessionFilters(k)
+        Next
+        joint.RowView("VendorID") = "PARTSINC"
+        joint.BusinessObject.Flush()
+        Dim line As DataRowView = AddLine(joint, "JointPaymentsDetail", "AppliedAmount", 10D)
+        Assert.AreEqual({"PARTSINC", "5000"}, {line("PayedID"), line("GLExpenseAccount")})
+
+        ' Actions that do nothing on this side: the payment is saved and read back (PrintAction) or left as it is.
+        Dim pay As IDataEditState = OpenRecord("Payments", "PaymentsHeader", RecordKey("PaymentID", "500002"))
+        For Each name As String In {"PrintCheck", "EmailRemittance", "Close"}
+            Assert.AreEqual(name, pay.PerformAction(name).Name)
+        Next
+        Assert.AreEqual({250D}, Amounts(pay.RowView.Row, "Amount"))
+
+        ' Handlers with no field are loaded with their objects; run, they change nothing.
+        For Each objectName As String In {"Company", "Customer", "Vendor", "BankReconciliation"}
+            Dim first As DataRow = DB.GetBusinessObject(objectName, Nothing, DBTableType.EditView, DBTableMode.Existing).DataSet.Tables(0).Rows(0)
+            Dim before As Object() = first.ItemArray
+            For Each handler As IFieldHandler In New ObjectLoader(Of IFieldHandler)("field-handler").LoadObjects(DB.DataAccessor.GetObjectInfo(objectName).FieldHandlers)
+                If handler.FieldNames.Length = 0 Then handler.Handle(first, Nothing)
+            Next
+            Assert.AreEqual(before, first.ItemArray, objectName)
+        Next
+    End Sub
+End Class
