@@ -69,11 +69,7 @@ Namespace Core
 
         ''' <summary>The primary key as stored-procedure parameters: plain names, without "@".</summary>
         Public Shared Function CreateFromPrimaryKeyForSP(ByVal row As DataRow) As FilterSet
-            Dim fs As New FilterSet
-            For Each col As DataColumn In row.Table.PrimaryKey
-                fs.Add(col.ColumnName, KeyValue(row, col))
-            Next
-            Return fs
+            Return CreateFromPrimaryKey(row)
         End Function
 
         ' A deleted row has no current version; its original values are its key.

@@ -452,8 +452,8 @@ Namespace Actions
 
 
     ''' <summary>
-    ''' Toggles the row's Memorize flag in the DataSet. The Title always names the next click's
-    ''' effect.
+    ''' Toggles the row's Memorize flag through the Memorize field handler. The Title always names
+    ''' the next click's effect.
     ''' </summary>
     <Action("MemorizeAction")> _
     Public Class MemorizeAction
@@ -490,8 +490,10 @@ Namespace Actions
 
             Dim key As FilterSet = FilterSet.CreateFromPrimaryKey(row)
             Dim memorized As Boolean = (Not IsDBNull(row("Memorize")) AndAlso CBool(row.Item("Memorize")))
-            ' A DBNull flag becomes True.
-            row("Memorize") = Not memorized
+            ' Slip mended: the flag was toggled here in memory only, and the reload after this OnDB
+            ' action discarded it. The Memorize handler toggles it (DBNull becomes True) and stores it.
+            businessObject.ForceChange(row, "Memorize")
+            businessObject.Flush()
             ' The label now offers the reverse of the new state.
             Title = IIf(memorized, "Memorize", "Unmemorize").ToString()
         End Sub

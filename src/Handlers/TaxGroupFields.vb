@@ -22,7 +22,8 @@ Namespace Handlers
 			Dim contentTable As DataTable = BusinessObject.DataSet.Tables("TaxGroupDetailContent")
 			Dim taxesTable As DataTable = BusinessObject.DataSet.Tables("Taxes")
 			If IsDBNull(row("TaxID")) Then
-				row("TotalPercent") = 0
+				' Slip mended: this wrote TotalPercent, a column the content rows do not have.
+				row("TaxPercent") = 0
 			Else
 				' select the TaxPercent to show from Taxes table
 				Dim args As New Dictionary(Of String, Object)

@@ -41,12 +41,12 @@ Public Class FinanceTests
         Dim ds As DataSet = rec.BusinessObject.DataSet
         ' Prepare: 5000 reconciled; deposits of 2000 and checks of 875 open; nothing cleared yet.
         Assert.AreEqual({5000D, 2000D, 875D, 6125D, 5000D}, Amounts(ds.Tables(0).Rows(0), "StartingBalance", "PeriodCredit", "PeriodDebit", "AdjBookBalance", "BankBalance"))
-        Row(ds.Tables("BankReconciliationDetailCredits"), "TransactionNumber", "DEP-1001")("BankRecCleared") = True
-        Row(ds.Tables("BankReconciliationDetailDebits"), "TransactionNumber", "CHK-2001")("BankRecCleared") = True
-        Row(ds.Tables("BankReconciliationDetailDebits"), "TransactionNumber", "CHK-2002")("BankRecCleared") = True
+        Row(ds.Tables("BankReconciliationDetailCredits"), "CreditNumber", "DEP-1001")("BankRecCleared") = True
+        Row(ds.Tables("BankReconciliationDetailDebits"), "DebitNumber", "CHK-2001")("BankRecCleared") = True
+        Row(ds.Tables("BankReconciliationDetailDebits"), "DebitNumber", "CHK-2002")("BankRecCleared") = True
         rec.PerformAction("RecalcBankReconciliation")
         rec.BusinessObject.Flush()
-        Assert.AreEqual({1200D, 800D, 750D, 125D, 5675D}, Amounts(rec.RowView.Row, "CreditsCleared", "CreditsOS", "DebitsCleared", "DebitsOS", "BankBalance"))
+        Assert.AreEqual({1200D, 800D, 750D, 125D, 5450D}, Amounts(rec.RowView.Row, "CreditsCleared", "CreditsOS", "DebitsCleared", "DebitsOS", "BankBalance"))
         rec.RowView("BankRecServiceCharge") = 15D
         rec.RowView("BankRecEndingBalance") = 5435D
         rec.BusinessObject.Flush()
@@ -65,6 +65,7 @@ Public Class FinanceTests
         Dim rec As IDataEditState = OpenRecord("BankReconciliation", "BankReconciliation", RecordKey("BankID", "CHECKING"))
         rec.RowView("GLBankAccount") = "1010"
         rec.RowView("BankRecEndDate") = #3/15/2024#
+        rec.Save()
         rec.BusinessObject.Flush()
         Assert.AreEqual({1200D, 750D}, Amounts(rec.RowView.Row, "PeriodCredit", "PeriodDebit"))
         Assert.AreEqual(#3/15/2024#, rec.RowView("BankRecEndDate"))
@@ -126,20 +127,22 @@ Public Class FinanceTests
     Public Sub PayrollIsComputed()
         Dim emp As IDataEditState = OpenRecord("Payroll", "PayrollEmployeesDetail", RecordKey("EmployeeID", "CLERK"))
         AddLine(emp, "PayrollItems", "PayrollItemID", "401K")
+        emp.Flush()
+        ' The PayrollItem handler copied the master item into the employee's item.
+        Dim ds As DataSet = emp.BusinessObject.DataSet
+        Dim item As DataRow = Row(ds.Tables("PayrollItems"), "PayrollItemID", "401K")
+        Assert.AreEqual({"Retirement plan", "PreTax", "5", "2100", "6500", "True"},
+                        {"PayrollItemDescription", "PayrollItemTypeID", "ItemPercent", "GLEmployeeCreditAccount", "GLEmployerDebitAccount", "W2Box12"}.Select(Function(c) item(c).ToString()).ToArray())
+
+        ' Not saved first: "SaveEmployeeDetails" stores the hours the payroll is computed from.
         emp.RowView("LastHours") = 45.0
         Dim result As FilterSet = Nothing
-        emp.PerformAction("CreatePayroll", Nothing, Nothing, result)
-
+        emp.PerformAction("CreatePayroll", Nothing, Nothing, result, False)
         ' 40 h at 18 + 5 h at 27 = 855; health 25 and 401(k) 5% before tax, union 1% after; tax 10%, FICA, Medicare.
         Assert.AreEqual({40.0, 5.0, 855.0, 67.75, 76.3, 78.73, 53.01, 12.4, 634.56},
                         {"RegularHours", "OvertimeHours", "Gross", "PreTax", "Deductions", "FIT", "FICA", "FICAMed", "NetPay"}.Select(Function(k) result(k)).ToArray())
-        Dim ds As DataSet = emp.BusinessObject.DataSet
-        Assert.AreEqual(634.56D, Row(ds.Tables("PayrollChecks"), "EmployeeID", "CLERK")("NetPay"))
         Assert.AreEqual(45.0, ds.Tables(0).Rows(0)("LastHours"))
-        ' The PayrollItem handler copied the master item into the employee's item.
-        Dim item As DataRow = Row(ds.Tables("PayrollItems"), "PayrollItemID", "401K")
-        Assert.AreEqual({"Retirement plan", "PreTax", "2100", "6500", "True"},
-                        {"PayrollItemDescription", "PayrollItemTypeID", "GLEmployeeCreditAccount", "GLEmployerDebitAccount", "W2Box12"}.Select(Function(c) item(c).ToString()).ToArray())
+        Assert.AreEqual(634.56D, Row(ds.Tables("PayrollChecks"), "EmployeeID", "CLERK")("NetPay"))
     End Sub
 
     <Test>
@@ -148,6 +151,7 @@ Public Class FinanceTests
         Dim county As DataRowView = AddLine(group, "TaxGroupContent", "TaxGroupDetailID", "COUNTY")
         group.BusinessObject.Flush()
         Assert.AreEqual({0.75, 7.0}, {county("TotalPercent"), group.RowView("TotalPercent")})
+        group.Save()
         Dim il As FilterSet = RecordKey("TaxGroupID", "STATE")
         il("TaxGroupDetailID") = "IL"
         ViewFacade.CreateView(group, "TaxGroupContent").ExecuteDelete(il)
@@ -158,12 +162,16 @@ Public Class FinanceTests
         Assert.AreEqual("COUNTY", saved.Tables("TaxGroupContent").Rows.Cast(Of DataRow)().Single()("TaxGroupDetailID"))
 
         Dim detail As IDataEditState = OpenRecord("TaxGroupDetail", "TaxGroupDetail", RecordKey("TaxGroupDetailID", "COUNTY"))
+        Dim sangamon As FilterSet = RecordKey("TaxGroupDetailID", "COUNTY")
+        sangamon("TaxID") = "SANGAMON"
+        ViewFacade.CreateView(detail, "TaxGroupDetailContent").ExecuteDelete(sangamon)
+        Assert.AreEqual(0.0, detail.RowView("TotalPercent"))
         Dim tax As DataRowView = AddLine(detail, "TaxGroupDetailContent", "TaxID", "SPRINGFIELD")
         detail.BusinessObject.Flush()
-        Assert.AreEqual({1.25, 2.0}, {tax("TaxPercent"), detail.RowView("TotalPercent")})
+        Assert.AreEqual({1.25, 1.25}, {tax("TaxPercent"), detail.RowView("TotalPercent")})
         tax("TaxID") = DBNull.Value
         detail.BusinessObject.Flush()
-        Assert.AreEqual({0.0, 0.75}, {tax("TaxPercent"), detail.RowView("TotalPercent")})
+        Assert.AreEqual({0.0, 0.0}, {tax("TaxPercent"), detail.RowView("TotalPercent")})
     End Sub
 
     <Test>
@@ -210,6 +218,7 @@ Public Class FinanceTests
         Assert.Throws(Of StoredProcedureException)(Sub() co.PerformAction("CreateObject"))
         ' The creator may log in to the new company.
         Assert.IsTrue(DB.DataAccessor.GetSecurityManager().LogIn("NEWCO", "DEFAULT", "DEFAULT", "ADMIN", "admin", "test", "localhost"))
+        LogIn()
     End Sub
 
     <Test>

@@ -101,13 +101,13 @@ Namespace Core
         Public Shared Sub LoadRows(ByVal cmd As SqliteCommand, ByVal table As DataTable)
             Using r As SqliteDataReader = cmd.ExecuteReader()
                 While r.Read()
-                    Dim row As DataRow = table.NewRow()
+                    ' LoadDataRow, like a data adapter's fill, raises no column-change events: loading queues no field handler.
+                    Dim values(table.Columns.Count - 1) As Object
                     For i As Integer = 0 To r.FieldCount - 1
                         Dim col As DataColumn = table.Columns(r.GetName(i))
-                        If col IsNot Nothing Then row(col) = r.GetValue(i)
+                        If col IsNot Nothing Then values(col.Ordinal) = r.GetValue(i)
                     Next
-                    table.Rows.Add(row)
-                    row.AcceptChanges()
+                    table.LoadDataRow(values, True)
                 End While
             End Using
         End Sub

@@ -23,10 +23,10 @@ Namespace Procedures
                     Dim work As String = "[BankReconciliationDetail" & side & "s]"
                     Dim open As String = " FROM BankTransactions" & where & " AND TransactionType = @p4 AND COALESCE(Reconciled, 0) = 0 AND TransactionDate <= @p5"
                     Dim args As Object() = Key(ctx, ctx.Input("BankID"), side, CDate(ctx.Input("BankRecEndDate")).Date.AddDays(1).AddSeconds(-1))
-                    ctx.Execute("DELETE FROM " & work & where & " AND TransactionNumber NOT IN (SELECT TransactionNumber" & open & ")", args)
-                    ctx.Execute("INSERT INTO " & work & " (CompanyID, DivisionID, DepartmentID, BankID, TransactionNumber, BankRecDate, Description, BankRecAmount, CurrencyExchangeRate, BankRecCleared)" &
+                    ctx.Execute("DELETE FROM " & work & where & " AND " & side & "Number NOT IN (SELECT TransactionNumber" & open & ")", args)
+                    ctx.Execute("INSERT INTO " & work & " (CompanyID, DivisionID, DepartmentID, BankID, " & side & "Number, BankRecDate, Description, BankRecAmount, CurrencyExchangeRate, BankRecCleared)" &
                                 " SELECT CompanyID, DivisionID, DepartmentID, BankID, TransactionNumber, TransactionDate, Description, Amount, CurrencyExchangeRate, 0" & open &
-                                " AND TransactionNumber NOT IN (SELECT TransactionNumber FROM " & work & where & ")", args)
+                                " AND TransactionNumber NOT IN (SELECT " & side & "Number FROM " & work & where & ")", args)
                 Next
             End If
             Dim starting As Decimal = Total(ctx, "SELECT SUM(CASE TransactionType WHEN 'Credit' THEN 1 ELSE -1 END * Amount * CurrencyExchangeRate) FROM BankTransactions" & where & " AND Reconciled = 1", bank)
@@ -70,7 +70,7 @@ Namespace Procedures
             For Each side As String In {"Credit", "Debit"}
                 Dim work As String = "[BankReconciliationDetail" & side & "s]"
                 ctx.Execute("UPDATE BankTransactions SET Reconciled = 1, ReconciledDate = @p4" & where &
-                            " AND TransactionNumber IN (SELECT TransactionNumber FROM " & work & where & " AND BankRecCleared = 1)", Key(ctx, ctx.Input("BankID"), cutoff))
+                            " AND TransactionNumber IN (SELECT " & side & "Number FROM " & work & where & " AND BankRecCleared = 1)", Key(ctx, ctx.Input("BankID"), cutoff))
                 ctx.Execute("DELETE FROM " & work & where & " AND BankRecCleared = 1", bank)
             Next
             For Each item As String() In {({"BankRecIntrest", "Credit", "Interest"}), ({"BankRecServiceCharge", "Debit", "Service charge"}),

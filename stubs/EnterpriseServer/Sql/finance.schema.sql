@@ -27,18 +27,19 @@ CREATE TABLE [BankReconciliation] (
     StatementBalance DECIMAL(19,4), Unreconciled DECIMAL(19,4), EndBookBalance DECIMAL(19,4),
     PRIMARY KEY (CompanyID, DivisionID, DepartmentID, BankID));
 
--- The bank's unreconciled items up to the end date, which BankReconciliation_Prepare copies here.
+-- The bank's unreconciled items up to the end date, which BankReconciliation_Prepare copies here. (Their number
+-- columns differ, so that neither table is taken for the other's header.)
 CREATE TABLE [BankReconciliationDetailDebits] (
     CompanyID VARCHAR(36) NOT NULL, DivisionID VARCHAR(36) NOT NULL, DepartmentID VARCHAR(36) NOT NULL,
-    BankID VARCHAR(36) NOT NULL, TransactionNumber VARCHAR(36) NOT NULL, BankRecDate DATETIME, Description VARCHAR(80),
+    BankID VARCHAR(36) NOT NULL, DebitNumber VARCHAR(36) NOT NULL, BankRecDate DATETIME, Description VARCHAR(80),
     BankRecAmount DECIMAL(19,4), CurrencyExchangeRate FLOAT, BankRecCleared BOOLEAN,
-    PRIMARY KEY (CompanyID, DivisionID, DepartmentID, BankID, TransactionNumber));
+    PRIMARY KEY (CompanyID, DivisionID, DepartmentID, BankID, DebitNumber));
 
 CREATE TABLE [BankReconciliationDetailCredits] (
     CompanyID VARCHAR(36) NOT NULL, DivisionID VARCHAR(36) NOT NULL, DepartmentID VARCHAR(36) NOT NULL,
-    BankID VARCHAR(36) NOT NULL, TransactionNumber VARCHAR(36) NOT NULL, BankRecDate DATETIME, Description VARCHAR(80),
+    BankID VARCHAR(36) NOT NULL, CreditNumber VARCHAR(36) NOT NULL, BankRecDate DATETIME, Description VARCHAR(80),
     BankRecAmount DECIMAL(19,4), CurrencyExchangeRate FLOAT, BankRecCleared BOOLEAN,
-    PRIMARY KEY (CompanyID, DivisionID, DepartmentID, BankID, TransactionNumber));
+    PRIMARY KEY (CompanyID, DivisionID, DepartmentID, BankID, CreditNumber));
 
 -- The figures of each posted (SummaryType 'Post') or printed ('Print') reconciliation.
 CREATE TABLE [BankReconciliationSummary] (

@@ -47,6 +47,9 @@ Module Program
                     Case Else : res.Headers.Add(h(0), h(1))
                 End Select
             Next
+            ' Each connection is closed after its response: one left open by a client's second AppDomain was seen to
+            ' bring the client process down at its end.
+            res.KeepAlive = False
             res.ContentLength64 = r.Body.Length
             res.OutputStream.Write(r.Body, 0, r.Body.Length)
             res.Close()
