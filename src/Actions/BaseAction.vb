@@ -490,8 +490,7 @@ Namespace Actions
 
             Dim key As FilterSet = FilterSet.CreateFromPrimaryKey(row)
             Dim memorized As Boolean = (Not IsDBNull(row("Memorize")) AndAlso CBool(row.Item("Memorize")))
-            ' Slip mended: the flag was toggled here in memory only, and the reload after this OnDB
-            ' action discarded it. The Memorize handler toggles it (DBNull becomes True) and stores it.
+            ' The Memorize handler toggles the flag (DBNull becomes True) and stores it.
             businessObject.ForceChange(row, "Memorize")
             businessObject.Flush()
             ' The label now offers the reverse of the new state.

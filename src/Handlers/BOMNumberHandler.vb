@@ -36,7 +36,6 @@ Namespace Handlers
                 ' This expects at least one table with one row; an empty result set throws here.
                 row("WorkOrderBOMDescription") = result.Tables(0).Rows(0)("ItemDescription")
                 row("WorkOrderBOMUnitCost") = result.Tables(0).Rows(0)("ItemCost")
-                ' Slip mended: labor and other cost were copied crosswise (UnitLabor <- OtherCost).
                 row("WorkOrderBOMUnitLabor") = result.Tables(0).Rows(0)("LaborCost")
                 row("WorkOrderBOMOtherCost") = result.Tables(0).Rows(0)("OtherCost")
 

@@ -22,7 +22,6 @@ Namespace Handlers
 			Dim contentTable As DataTable = BusinessObject.DataSet.Tables("TaxGroupDetailContent")
 			Dim taxesTable As DataTable = BusinessObject.DataSet.Tables("Taxes")
 			If IsDBNull(row("TaxID")) Then
-				' Slip mended: this wrote TotalPercent, a column the content rows do not have.
 				row("TaxPercent") = 0
 			Else
 				' select the TaxPercent to show from Taxes table
