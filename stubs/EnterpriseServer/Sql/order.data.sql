@@ -14,10 +14,10 @@ INSERT INTO [TaxGroups] (CompanyID, DivisionID, DepartmentID, TaxGroupID, TaxGro
 INSERT INTO [Warehouses] (CompanyID, DivisionID, DepartmentID, WarehouseID, WarehouseName, WarehouseAddress1, WarehouseCity, WarehouseState, WarehouseZip, WarehouseCountry) VALUES
     ('DEMO', 'DEFAULT', 'DEFAULT', 'MAIN', 'Main warehouse', '5 Dock Street', 'Springfield', 'IL', '62702', 'US'),
     ('DEMO', 'DEFAULT', 'DEFAULT', 'EAST', 'East warehouse', '77 Harbor Way', 'Newark', 'NJ', '07101', 'US');
-INSERT INTO [CustomerInformation] (CompanyID, DivisionID, DepartmentID, CustomerID, CustomerName, CustomerAddress1, CustomerCity, CustomerState, CustomerZip, CustomerCountry, CurrencyID, WarehouseID, TaxGroupID, ShipMethodID, TermsID, AllowanceDiscountPerc) VALUES
-    ('DEMO', 'DEFAULT', 'DEFAULT', 'ACME', 'Acme Corporation', '12 Rocket Road', 'Phoenix', 'AZ', '85001', 'US', 'USD', 'MAIN', 'STATE', 'GROUND', 'NET30', 0),
-    ('DEMO', 'DEFAULT', 'DEFAULT', 'GLOBEX', 'Globex Inc.', '400 Cypress Creek', 'Dallas', 'TX', '75201', 'US', 'USD', 'MAIN', 'STATE', 'GROUND', 'NET30', 0),
-    ('DEMO', 'DEFAULT', 'DEFAULT', 'INITECH', 'Initech', '9 Office Park', 'Austin', 'TX', '73301', 'US', 'USD', 'MAIN', 'STATE', 'GROUND', 'NET30', 0);
+INSERT INTO [CustomerInformation] (CompanyID, DivisionID, DepartmentID, CustomerID, CustomerName, CustomerAddress1, CustomerCity, CustomerState, CustomerZip, CustomerCountry, CurrencyID, WarehouseID, TaxGroupID, ShipMethodID, TermsID, AllowanceDiscountPerc, CustomerShipToID) VALUES
+    ('DEMO', 'DEFAULT', 'DEFAULT', 'ACME', 'Acme Corporation', '12 Rocket Road', 'Phoenix', 'AZ', '85001', 'US', 'USD', 'MAIN', 'STATE', 'GROUND', 'NET30', 0, NULL),
+    ('DEMO', 'DEFAULT', 'DEFAULT', 'GLOBEX', 'Globex Inc.', '400 Cypress Creek', 'Dallas', 'TX', '75201', 'US', 'USD', 'MAIN', 'STATE', 'GROUND', 'NET30', 0, 'HQ'),
+    ('DEMO', 'DEFAULT', 'DEFAULT', 'INITECH', 'Initech', '9 Office Park', 'Austin', 'TX', '73301', 'US', 'USD', 'MAIN', 'STATE', 'GROUND', 'NET30', 0, NULL);
 INSERT INTO [CustomerShipToLocations] (CompanyID, DivisionID, DepartmentID, CustomerID, ShipToID, ShipToName, ShipToAddress1, ShipToCity, ShipToState, ShipToZip, ShipToCountry) VALUES
     ('DEMO', 'DEFAULT', 'DEFAULT', 'ACME', 'DEPOT', 'Acme depot', '88 Canyon Drive', 'Tucson', 'AZ', '85701', 'US'),
     ('DEMO', 'DEFAULT', 'DEFAULT', 'GLOBEX', 'HQ', 'Globex headquarters', '1 Globex Plaza', 'Dallas', 'TX', '75202', 'US');
@@ -34,6 +34,7 @@ INSERT INTO [OrderHeader] (CompanyID, DivisionID, DepartmentID, OrderNumber, Ord
     ('DEMO', 'DEFAULT', 'DEFAULT', '100005', '2024-03-05', '2024-03-05', 'GLOBEX', 'ADMIN', 'NET30', 'GROUND', 'MAIN', 'STATE', 'USD', 1.0, 'Globex Inc.', '400 Cypress Creek', 'Dallas', 'TX', '75201', 'US', 410.00, 0, 0, 250.00, 15.62, 0, 0, 425.62, 0.00, 425.62, 40.0, 0, 0, 0, 0, 0),
     ('DEMO', 'DEFAULT', 'DEFAULT', '100006', '2024-03-18', '2024-03-18', 'INITECH', 'ADMIN', 'NET30', 'GROUND', 'MAIN', 'STATE', 'USD', 1.0, 'Initech', '9 Office Park', 'Austin', 'TX', '73301', 'US', 90.00, 0, 0, 90.00, 5.62, 0, 0, 95.62, 0.00, 95.62, 8.0, 0, 0, 0, 0, 0),
     ('DEMO', 'DEFAULT', 'DEFAULT', '100007', '2024-04-01', '2024-04-01', 'ACME', 'ADMIN', 'NET30', 'GROUND', 'MAIN', 'STATE', 'USD', 1.0, 'Acme Corporation', '12 Rocket Road', 'Phoenix', 'AZ', '85001', 'US', 12.50, 0, 0, 12.50, 0.78, 0, 0, 13.28, 0.00, 13.28, 1.5, 0, 0, 0, 0, 0);
+UPDATE [OrderHeader] SET OnHold = 1 WHERE CompanyID = 'DEMO' AND OrderNumber = '100006';
 INSERT INTO [OrderDetail] (CompanyID, DivisionID, DepartmentID, OrderNumber, OrderLineNumber, ItemID, WarehouseID, Description, OrderQty, ItemUOM, ItemWeight, TotalWeight, ItemUnitPrice, ItemCost, DiscountPerc, Taxable, TaxGroupID, TaxPercent, Total, TaxAmount, GLSalesAccount) VALUES
     ('DEMO', 'DEFAULT', 'DEFAULT', '100001', 1, 'WIDGET', 'MAIN', 'Blue widget', 10, 'EA', 1.5, 15.0, 12.50, 7.00, 0, 1, 'STATE', 6.25, 125.00, 7.81, '4000'),
     ('DEMO', 'DEFAULT', 'DEFAULT', '100001', 2, 'MANUAL', 'MAIN', 'Printed manual', 2, 'EA', 0.5, 1.0, 8.00, 3.00, 0, 0, NULL, 0, 16.00, 0.00, '4000'),

@@ -30,6 +30,7 @@ CREATE TABLE [CustomerInformation] (
     CustomerState VARCHAR(50), CustomerZip VARCHAR(10), CustomerCountry VARCHAR(50),
     CurrencyID VARCHAR(3), WarehouseID VARCHAR(36), TaxGroupID VARCHAR(36), ShipMethodID VARCHAR(36),
     TermsID VARCHAR(36), EmployeeID VARCHAR(36), TaxIDNo VARCHAR(36), AllowanceDiscountPerc FLOAT,
+    CustomerShipToID VARCHAR(36), CustomerShipForID VARCHAR(36),
     PRIMARY KEY (CompanyID, DivisionID, DepartmentID, CustomerID));
 
 CREATE TABLE [CustomerShipToLocations] (
@@ -59,7 +60,7 @@ CREATE TABLE [OrderHeader] (
     SubTotal DECIMAL(19,4), AllowanceDiscountPerc FLOAT, DiscountAmount DECIMAL(19,4), TaxableSubTotal DECIMAL(19,4),
     TaxAmount DECIMAL(19,4), Freight DECIMAL(19,4), Handling DECIMAL(19,4), Total DECIMAL(19,4),
     AmountPaid DECIMAL(19,4), BalanceDue DECIMAL(19,4), TotalWeight FLOAT,
-    Posted BOOLEAN, Picked BOOLEAN, Shipped BOOLEAN, Invoiced BOOLEAN, Memorize BOOLEAN,
+    Posted BOOLEAN, Picked BOOLEAN, Shipped BOOLEAN, Invoiced BOOLEAN, Memorize BOOLEAN, OnHold BOOLEAN DEFAULT 0,
     LockedBy VARCHAR(36), Notes VARCHAR(250),
     PRIMARY KEY (CompanyID, DivisionID, DepartmentID, OrderNumber));
 
