@@ -97,6 +97,8 @@ Namespace Actions
             ' "Order" to the same class.
             Dim srTransDefAttr As New Shipping.TransactionShippingRate("Invoice")
             srTransDefAttr.Calculate(businessObject.DataSet)
+            ' Saved here, because the edit state reloads the document after this database action.
+            businessObject.Update()
 
         End Sub
 

@@ -95,6 +95,8 @@ Namespace Actions
             ' "Invoice".
             Dim srTransDefAttr As New Shipping.TransactionShippingRate("Order")
             srTransDefAttr.Calculate(businessObject.DataSet)
+            ' Saved here, because the edit state reloads the document after this database action.
+            businessObject.Update()
         End Sub
 
 	End Class

@@ -53,14 +53,14 @@ Public Class ShippingTests
 
     ' Order 100003: UPS Ground, 10 lb, 62701 -> 73301 gives 6 + 5 + 1.25; the company's flat handling 5 is added.
     ' Run as the edit state runs it, without its Fill(Nothing) reload, which would drop the client-side result.
-    <Test>
-    Public Sub RecalcOrderShippingSetsFreightAndHandling()
+    <TestCase("Order", "OrderHeader", "OrderNumber", "100003", 17.25), TestCase("Invoice", "InvoiceHeader", "InvoiceNumber", "200001", 17)>
+    Public Sub ShippingRecalcStoresFreightAndHandling(ByVal objectName As String, ByVal table As String, ByVal numberColumn As String, ByVal number As String, ByVal freight As Decimal)
         ResetDatabase()
         Assert.IsTrue(LogIn())
-        Dim bo As IBusinessObject = DB.GetBusinessObject("Order", RecordKey("OrderNumber", "100003"), DBTableType.EditView, DBTableMode.Existing)
-        Dim header As DataRow = bo.DataSet.Tables("OrderHeader").Rows(0)
-        bo.PerformAction("RecalcOrderShipping", header)
-        Assert.AreEqual(17.25D, CDec(header("Freight")))
+        Dim document As EnterpriseClient.Edit.IDataEditState = OpenRecord(objectName, table, RecordKey(numberColumn, number))
+        document.PerformAction("Recalc" & objectName & "Shipping")
+        Dim header As DataRow = DB.GetBusinessObject(objectName, RecordKey(numberColumn, number), DBTableType.EditView, DBTableMode.Existing).DataSet.Tables(table).Rows(0)
+        Assert.AreEqual(freight, CDec(header("Freight")))
         Assert.AreEqual(5D, CDec(header("Handling")))
     End Sub
 End Class
