@@ -112,15 +112,14 @@ Public Class WebServiceTests
     End Sub
 
     <Test>
-    Public Sub StoredProcedureRunsOnTheServer()
+    Public Sub PostingActionsRunTheirProceduresOnTheServer()
         m_Client.Run(Sub()
-                         Dim bo As IBusinessObject = DB.GetBusinessObject("Order", RecordKey("OrderNumber", "100003"), DBTableType.EditView, DBTableMode.Existing)
-                         Dim args As FilterSet = RecordKey("OrderNumber", "100003")
-                         args("CommandText") = "UPDATE [OrderHeader] SET Memorize=1 WHERE " & FilterSet.CreateFromPrimaryKey(bo.DataSet.Tables(0).Rows(0)).ToSqlFilter()
-                         bo.DataPump.ExecuteStoredProc("enterprise.SysExec", Nothing, Nothing, args, Nothing, Nothing, True, 0)
-                         bo.Fill(Nothing)
-                         Assert.IsTrue(bo.DataSet.Tables(0).Rows(0)("Memorize"))
-                         Assert.Throws(Of StoredProcedureException)(Sub() bo.DataPump.ExecuteStoredProc("enterprise.NoSuchProcedure", Nothing, Nothing, args, Nothing, Nothing, True, 0))
+                         Dim order As IDataEditState = OpenOrder("100003")
+                         order.PerformAction("PostAction")
+                         Assert.IsTrue(order.RowView("Posted"))
+                         StringAssert.EndsWith("100003 is already posted.", Assert.Throws(Of StoredProcedureException)(Sub() order.PerformAction("PostAction")).Message)
+                         order.PerformAction("UnPostOrder")
+                         Assert.IsFalse(order.RowView("Posted"))
                      End Sub)
     End Sub
 
