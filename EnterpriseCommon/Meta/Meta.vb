@@ -72,7 +72,7 @@ Namespace Meta
     <Serializable()> _
     Public Class ViewFilterInfo
         <XmlAttribute()> Public Property Name As String
-        <XmlArrayItem("Field")> Public Property Fields As ViewFilterFieldInfo()
+        <XmlElement("Field")> Public Property Fields As ViewFilterFieldInfo()
     End Class
 
     <Serializable()> _
@@ -88,7 +88,7 @@ Namespace Meta
     Public Class LookupRelationInfo
         <XmlAttribute()> Public Property Name As String
         <XmlAttribute()> Public Property TargetTable As String
-        <XmlArrayItem("Column")> Public Property Fields As LookupRelationColumnInfo()
+        <XmlElement("Column")> Public Property Fields As LookupRelationColumnInfo()
     End Class
 
     <Serializable()> _

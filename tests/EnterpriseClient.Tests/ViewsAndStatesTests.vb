@@ -1,0 +1,218 @@
+' The views (ViewFacade) and edit states (EditFacade) as pages use them, beside the paths of ServerTests: single-row,
+' lookup and one-to-one views, grid updates, detail-detail and list states, child states returning results to their
+' parents, Reject/PartialAccept, validation and state keys.
+Imports EnterpriseClient.Core
+Imports EnterpriseClient.Edit
+Imports EnterpriseClient.Views
+Imports EnterpriseCommon.Core
+Imports EnterpriseCommon.Validation
+
+<TestFixture>
+Public Class ViewsAndStatesTests
+
+    <SetUp>
+    Public Sub SetUp()
+        ResetDatabase()
+        Assert.IsTrue(LogIn())
+    End Sub
+
+    Private Shared Function Rows(ByVal view As IView, ByVal column As String, Optional ByVal sort As String = Nothing) As Object()
+        Dim approx As Integer
+        Return view.ExecuteSelect(sort, 0, 0, approx).Cast(Of DataRowView)().Select(Function(r) r(column)).ToArray()
+    End Function
+
+    Private Shared Function Values(ByVal ParamArray kv() As Object) As Hashtable
+        Dim h As New Hashtable
+        For i As Integer = 0 To kv.Length - 1 Step 2
+            h(kv(i)) = kv(i + 1)
+        Next
+        Return h
+    End Function
+
+    Private Shared Function No(ByVal number As String) As FilterSet
+        Return RecordKey("OrderNumber", number)
+    End Function
+
+    Private Shared Function Stored(ByVal objectName As String, ByVal key As FilterSet, Optional ByVal table As Integer = 0) As DataTable
+        Return DB.GetBusinessObject(objectName, key, DBTableType.EditView, DBTableMode.Existing).DataSet.Tables(table)
+    End Function
+
+    ''' <summary>An edit key; ExternalLookup keys name the relation "CustomerID".</summary>
+    Private Shared Function Key(ByVal objectName As String, ByVal table As String, ByVal mode As EditMode, Optional ByVal filter As FilterSet = Nothing) As DBDataKey
+        Dim k As New DBDataKey(objectName, table, DBTableType.EditView, False, mode) With {.FilterSet = If(filter, New FilterSet)}
+        If mode = EditMode.ExternalLookup Then k.LookupRelationName = "CustomerID"
+        Return k
+    End Function
+
+    ' Session columns and document numbers stay disabled, keys only once stored; text takes the column's type.
+    <Test>
+    Public Sub DetailModeViewEditsTheHeaderRow()
+        Dim order = OpenOrder("100003")
+        Dim view = ViewFacade.CreateView(order, "OrderHeader")
+        Assert.AreEqual({"100003"}, Rows(view, "OrderNumber"))
+        Assert.AreEqual({False, True}, {view.ShouldEnableField("CompanyID"), view.ShouldEnableField("CustomerID")})
+        Assert.IsFalse(ViewFacade.CreateView(OpenOrder(), "OrderHeader").ShouldEnableField("OrderNumber"))
+        Assert.IsTrue(ViewFacade.CreateView(OpenRecord("Customer", "CustomerInformation"), "CustomerInformation").ShouldEnableField("CustomerID"))
+        Assert.AreEqual(0, view.ExecuteUpdate(No("100004"), Values("Freight", "5")))
+        Assert.AreEqual(1, view.ExecuteUpdate(No("100003"), Values("Freight", "12.5", "ShippingName", Nothing)))
+        Assert.AreEqual({12.5D, DBNull.Value}, {order.RowView("Freight"), order.RowView("ShippingName")})
+        Assert.Throws(Of ValidationException)(Sub() view.ExecuteUpdate(No("100003"), Values("Freight", "lots")))
+    End Sub
+
+    ' "OrderHeader.CustomerID": every customer under an empty choice; "OrderHeader.ShipToID": the ship-tos of the
+    ' order's customer (header view filter). A value missing from the lookup table gets a row of its own.
+    <Test>
+    Public Sub LookupModeViewListsTheRowsOfTheRelation()
+        Dim order = OpenOrder("100002")
+        Dim customers = ViewFacade.CreateView(order, "OrderHeader.CustomerID")
+        Assert.AreEqual({DBNull.Value, "ACME", "GLOBEX", "INITECH"}, Rows(customers, "CustomerID", "CustomerID"))
+        Assert.AreEqual({DBNull.Value, "HQ"}, Rows(ViewFacade.CreateView(order, "OrderHeader.ShipToID"), "ShipToID"))
+        order.RowView("CustomerID") = "NEWCO"
+        Assert.AreEqual({DBNull.Value, "NEWCO", "ACME", "GLOBEX", "INITECH"}, Rows(customers, "CustomerID", "CustomerID"))
+    End Sub
+
+    ' A lookup table named alone (header view filter "*CustomerInformation") or a "*TABLE" spec: the main row's one row.
+    <Test>
+    Public Sub EditableLookupModeViewEditsTheRowOfTheMainRow()
+        Dim order = OpenOrder("100002")
+        Dim customer = ViewFacade.CreateView(order, "CustomerInformation")
+        Assert.AreEqual({"GLOBEX"}, Rows(customer, "CustomerID"))
+        Assert.AreEqual({False, True}, {customer.ShouldEnableField("CustomerID"), customer.ShouldEnableField("CustomerName")})
+        Assert.AreEqual(1, customer.ExecuteUpdate(RecordKey("CustomerID", "GLOBEX"), Values("CustomerName", "Globex Corp.")))
+        order.Accept()
+        Assert.AreEqual("Globex Corp.", Stored("Customer", RecordKey("CustomerID", "GLOBEX")).Rows(0)("CustomerName"))
+        Dim financials = ViewFacade.CreateView(OpenRecord("Customer", "CustomerInformation", RecordKey("CustomerID", "GLOBEX")), "*CustomerFinancials")
+        Assert.AreEqual({5000D}, Rows(financials, "CreditLimit"))
+    End Sub
+
+    ' A list page's row is stored at once; a line of an order's (sorted) grid with the order.
+    <Test>
+    Public Sub GridRowsAreUpdatedInPlace()
+        Dim list = ViewFacade.CreateView(OpenList("Order", "OrderHeader"), "OrderHeader")
+        Rows(list, "OrderNumber")
+        Assert.AreEqual(1, list.ExecuteUpdate(No("100002"), Values("Notes", "rush")))
+        Assert.AreEqual("rush", Stored("Order", No("100002")).Rows(0)("Notes"))
+        Dim order = OpenOrder("100003")
+        Dim lines = ViewFacade.CreateView(order, "OrderDetail")
+        Assert.AreEqual({"WIDGET", "SERVICE", "GADGET"}, Rows(lines, "ItemID", "ItemID DESC"))
+        Dim line = No("100003")
+        line("OrderLineNumber") = 3
+        Assert.AreEqual(1, lines.ExecuteUpdate(line, Values("OrderQty", 5.0, "Description", Nothing)))
+        order.Accept()
+        Dim saved = Stored("Order", No("100003"), 1).Select("", "OrderLineNumber")
+        Assert.AreEqual({3, 5.0, DBNull.Value}, {saved.Length, saved(2)("OrderQty"), saved(2)("Description")})
+    End Sub
+
+    ' A line opened from its order (detail-detail) shares the order's data and is saved with it, as is a new line.
+    <Test>
+    Public Sub LineOpenedFromItsOrderIsSavedWithIt()
+        Dim order = OpenOrder("100003")
+        Dim gadget = FilterSet.CreateFromPrimaryKey(order.BusinessObject.DataSet.Tables("OrderDetail").Rows(1))
+        Dim line = order.GetChildState(Key("Order", "OrderDetail", EditMode.Plain, gadget))
+        Dim view = ViewFacade.CreateView(line, "OrderDetail")
+        Assert.AreEqual({"GADGET"}, Rows(view, "ItemID"))
+        Assert.AreEqual({False, True}, {view.ShouldEnableField("OrderNumber"), view.ShouldEnableField("OrderQty")})
+        view.ExecuteUpdate(New Hashtable, Values("OrderQty", "3"))
+        Assert.Throws(Of InternalErrorException)(Sub() line.Flush())
+        line.Accept()
+        Dim added = order.GetChildState(Key("Order", "OrderDetail", EditMode.Plain))
+        added.RowView("ItemID") = "MANUAL"
+        added.Accept()
+        order.Accept()
+        Dim saved = Stored("Order", No("100003"), 1).Select("", "OrderLineNumber")
+        Assert.AreEqual({"WIDGET", "GADGET", "SERVICE", "MANUAL"}, saved.Select(Function(r) r("ItemID")).ToArray())
+        Assert.AreEqual(3.0, saved(1)("OrderQty"))
+    End Sub
+
+    ' A pick in a lookup list comes back as ReceiveResult; a customer created or opened for the relation "CustomerID"
+    ' (ExternalLookup) as a ReturnedRow that sets the order's CustomerID, forced when unchanged.
+    <Test>
+    Public Sub PickedCustomerComesBackToTheOrder()
+        Dim order = OpenOrder("100003")
+        Dim results As New List(Of Object)
+        AddHandler order.ReceiveResult, Sub(s, v) results.Add(v)
+        Dim list = order.GetChildState(New DBDataKey("Customer", "CustomerInformation", DBTableType.List))
+        AddHandler list.Accepted, Sub(s) results.Add(s)
+        list.Parent.ChildResult("GLOBEX")
+        list.Accept()
+        Assert.AreEqual({"GLOBEX", list}, results)
+        Assert.IsEmpty(order.Children)
+        Dim created = order.GetChildState(Key("Customer", "CustomerInformation", EditMode.ExternalLookup))
+        created.RowView("CustomerID") = "WAYNE"
+        created.RowView("CustomerName") = "Wayne Enterprises"
+        created.Accept()
+        Assert.AreEqual({"WAYNE", "Wayne Enterprises"}, {order.RowView("CustomerID"), order.RowView("ShippingName")})
+        order.RowView("ShippingName") = "Somebody"
+        order.GetChildState(Key("Customer", "CustomerInformation", EditMode.ExternalLookup, RecordKey("CustomerID", "WAYNE"))).Accept()
+        Assert.AreEqual("Wayne Enterprises", order.RowView("ShippingName"))
+    End Sub
+
+    ' A ship-to added from its customer (ExternalChild) takes the customer's key, locked, and joins the customer's table.
+    <Test>
+    Public Sub NewShipToJoinsItsCustomer()
+        Dim cust = OpenRecord("Customer", "CustomerInformation", RecordKey("CustomerID", "ACME"))
+        Dim shipTo = cust.GetChildState(Key("CustomerShipTo", "CustomerShipToLocations", EditMode.ExternalChild))
+        Dim view = ViewFacade.CreateView(shipTo, "CustomerShipToLocations")
+        Assert.AreEqual({"ACME", False, True}, {shipTo.RowView("CustomerID"), view.ShouldEnableField("CustomerID"), view.ShouldEnableField("ShipToID")})
+        shipTo.RowView("ShipToID") = "DOCK"
+        shipTo.RowView("ShipToName") = "Acme dock"
+        shipTo.Accept()
+        Dim row = cust.BusinessObject.DataSet.Tables("CustomerShipToLocations").Select("ShipToID = 'DOCK'").Single()
+        Assert.AreEqual({"Acme dock", DataRowState.Unchanged}, {row("ShipToName"), row.RowState})
+        Assert.AreEqual(1, Stored("Customer", RecordKey("CustomerID", "ACME"), 1).Select("ShipToID = 'DOCK'").Length)
+    End Sub
+
+    ' A list runs an action on the loaded rows it names (others are skipped), reloads, and flushes its open records.
+    <Test>
+    Public Sub ListRunsActionsOnItsRowsAndFlushesItsRecords()
+        Dim list = OpenList("Order", "OrderHeader")
+        Dim approx As Integer
+        ViewFacade.CreateView(list, "OrderHeader").ExecuteSelect("OrderNumber DESC", 0, 3, approx)
+        list.PerformAction("PostAction", {No("100005"), No("100007"), No("100003")})
+        Assert.AreEqual({True, False, True}, list.DataView.Cast(Of DataRowView)().Select(Function(r) r("Posted")).ToArray())
+        Assert.IsFalse(Stored("Order", No("100003")).Rows(0)("Posted"))
+        Dim order = list.GetChildState(New DBDataKey("Order", "OrderHeader", DBTableType.Extension) With {.FilterSet = No("100006")})
+        order.RowView("Notes") = "from the list"
+        list.Flush()
+        Assert.AreEqual("from the list", Stored("Order", No("100006")).Rows(0)("Notes"))
+    End Sub
+
+    ' Reject drops the state and its edits; PartialAccept saves the order and its open line and keeps both states; an
+    ' Accept that misses a required column fails with the state, which stays open.
+    <Test>
+    Public Sub RejectPartialAcceptAndFailedAccept()
+        Dim order = OpenOrder("100003")
+        order.RowView("Notes") = "dropped"
+        order.Reject()
+        Assert.AreEqual({0, DBNull.Value}, {EditFacade.Root.Children.Length, order.RowView("Notes")})
+        order = OpenOrder("100003")
+        order.RowView("Notes") = "kept"
+        Dim line = order.GetChildState(Key("Order", "OrderDetail", EditMode.Plain, FilterSet.CreateFromPrimaryKey(order.BusinessObject.DataSet.Tables(1).Rows(0))))
+        line.RowView("OrderQty") = 7.0
+        order.PartialAccept()
+        Assert.AreEqual({"kept", 7.0}, {Stored("Order", No("100003")).Rows(0)("Notes"), Stored("Order", No("100003"), 1).Rows(0)("OrderQty")})
+        Assert.AreSame(order, OpenOrder("100003"))
+        Assert.AreEqual({line}, order.Children)
+        Dim cust = OpenRecord("Customer", "CustomerInformation")
+        cust.RowView("CustomerName") = "Nameless"
+        Dim ex = Assert.Throws(Of StateValidationException)(Sub() cust.Accept())
+        Assert.AreEqual({"CustomerInformation", "CustomerID"}, {ex.TableName, ex.FieldNames.Single()})
+        Assert.AreSame(cust, ex.TargetState)
+        Assert.AreEqual({order, cust}, EditFacade.Root.Children)
+    End Sub
+
+    ' Keys built apart for one record find the same state, after a save too, which the root finds by index;
+    ' opening a lasting state drops the transient ones.
+    <Test>
+    Public Sub EqualKeysFindTheSameState()
+        Dim order = OpenOrder("100003")
+        order.Flush()
+        Assert.AreSame(order, OpenOrder("100003"))
+        Assert.AreSame(order, EditFacade.GetStateByIndex(order.Index))
+        Dim peek = EditFacade.Root.GetChildState(New DBDataKey("Order", "OrderHeader", DBTableType.EditView, True) With {.FilterSet = No("100004")})
+        Assert.AreEqual(2, EditFacade.Root.Children.Length)
+        OpenOrder("100005")
+        Assert.IsNull(EditFacade.GetStateByIndex(peek.Index))
+        Assert.AreEqual(2, EditFacade.Root.Children.Length)
+    End Sub
+End Class
