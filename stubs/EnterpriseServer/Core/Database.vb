@@ -13,6 +13,7 @@ Namespace Core
 
         Private Shared ReadOnly s_Lock As New Object
         Private Shared ReadOnly s_Columns As New Dictionary(Of String, List(Of String))(StringComparer.OrdinalIgnoreCase)
+        Private Shared ReadOnly s_KeyColumns As New Dictionary(Of String, List(Of String))(StringComparer.OrdinalIgnoreCase)
 
         ''' <summary>The folder of EnterpriseServer.dll, which holds Sql/ and Meta/.</summary>
         Public Shared ReadOnly Property HomeDirectory As String
@@ -85,14 +86,21 @@ Namespace Core
 
         ''' <summary>The column names of a database table, in table order (empty if there is no such table).</summary>
         Public Shared Function Columns(ByVal cn As SqliteConnection, ByVal table As String) As List(Of String)
-            SyncLock s_Columns
+            Return TableColumns(s_Columns, cn, table, "", "cid")
+        End Function
+
+        ''' <summary>The primary key columns of a database table, in key order.</summary>
+        Public Shared Function KeyColumns(ByVal cn As SqliteConnection, ByVal table As String) As List(Of String)
+            Return TableColumns(s_KeyColumns, cn, table, "pk > 0", "pk")
+        End Function
+
+        ''' <summary>The names in the table's PRAGMA table_info rows that pass filter, in sort order; cached when not empty.</summary>
+        Private Shared Function TableColumns(ByVal cache As Dictionary(Of String, List(Of String)), ByVal cn As SqliteConnection, ByVal table As String, ByVal filter As String, ByVal sort As String) As List(Of String)
+            SyncLock cache
                 Dim cols As List(Of String) = Nothing
-                If s_Columns.TryGetValue(table, cols) Then Return cols
-                cols = New List(Of String)
-                For Each r As DataRow In Query(cn, Nothing, "PRAGMA table_info([" & table & "])").Rows
-                    cols.Add(CStr(r("name")))
-                Next
-                If cols.Count > 0 Then s_Columns(table) = cols
+                If cache.TryGetValue(table, cols) Then Return cols
+                cols = Query(cn, Nothing, "PRAGMA table_info([" & table & "])").Select(filter, sort).Select(Function(r) CStr(r("name"))).ToList()
+                If cols.Count > 0 Then cache(table) = cols
                 Return cols
             End SyncLock
         End Function

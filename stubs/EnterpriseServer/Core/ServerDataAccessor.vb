@@ -2,10 +2,11 @@
 ' that src/Core/DB.vb creates by reflection and wraps in Security.RestrictedDataAccessor.
 Imports EnterpriseCommon.Core
 Imports EnterpriseCommon.Meta
+Imports EnterpriseCommon.Util
 
 Namespace Core
     ''' <summary>
-    ''' Metadata from Meta/&lt;Object&gt;.xml (XmlSerializer form of ObjectInfo), schemas built from the
+    ''' Metadata from Meta/&lt;Object&gt;.xml (ObjectInfo in SimpleXmlSerializer's form), schemas built from the
     ''' database tables the metadata names, and the pumps, lockers, translator and security manager.
     ''' </summary>
     Public Class ServerDataAccessor
@@ -30,9 +31,9 @@ Namespace Core
                 If Not s_Infos.TryGetValue(objectName, info) Then
                     Dim file As String = Path.Combine(MetaDirectory, objectName & ".xml")
                     If Not IO.File.Exists(file) Then Throw New ArgumentException("unknown business object: " & objectName)
-                    Using s As Stream = IO.File.OpenRead(file)
-                        info = CType(New XmlSerializer(GetType(ObjectInfo)).Deserialize(s), ObjectInfo)
-                    End Using
+                    Dim doc As New Xml.XmlDocument
+                    doc.Load(file)
+                    info = SimpleXmlSerializer.Deserialize(Of ObjectInfo)(doc.DocumentElement)
                     s_Infos(objectName) = info
                 End If
                 Return info
@@ -69,8 +70,7 @@ Namespace Core
                             dt.Columns.Add(r.GetName(i), r.GetFieldType(i))
                         Next
                     End Using
-                    dt.PrimaryKey = Database.Query(cn, Nothing, "PRAGMA table_info([" & sqlName & "])").Select("pk > 0", "pk") _
-                        .Select(Function(r) dt.Columns(CStr(r("name")))).ToArray()
+                    dt.PrimaryKey = Database.KeyColumns(cn, sqlName).Select(Function(c) dt.Columns(c)).ToArray()
                     For Each r As DataRow In docNumbers.Select()
                         If String.Equals(CStr(r("TableName")), sqlName, StringComparison.OrdinalIgnoreCase) AndAlso dt.Columns.Contains(CStr(r("ColumnName"))) Then
                             dt.Columns(CStr(r("ColumnName"))).ExtendedProperties(DocNumberInfo.PropertyName) = True

@@ -96,7 +96,7 @@ Namespace Core
             Dim pi As PositionInfo = GetPositionInfo(dt.TableName)
             Dim view As New DataView(all)
             If SearchExpr IsNot Nothing Then view.RowFilter = SearchExpr.ToString()
-            view.Sort = CheckedOrderBy(pi.OrderBy, dt)
+            SetSort(view, pi.OrderBy)
             pi.ApproxRecords = view.Count
             Dim first As Integer = 0, count As Integer = view.Count
             If pi.StartRecord >= 0 AndAlso pi.MaxRecords > 0 Then
@@ -108,21 +108,16 @@ Namespace Core
             Next
         End Sub
 
-        ''' <summary>"Col [ASC|DESC], ..." with every Col a column of the table, or an error.</summary>
-        Private Shared Function CheckedOrderBy(ByVal orderBy As String, ByVal dt As DataTable) As String
-            If String.IsNullOrWhiteSpace(orderBy) Then Return ""
-            Dim parts As New List(Of String)
-            For Each part As String In orderBy.Split(","c)
-                Dim words As String() = part.Trim().Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
-                Dim name As String = If(words.Length > 0, words(0).Trim("["c, "]"c), "")
-                If words.Length = 0 OrElse words.Length > 2 OrElse Not dt.Columns.Contains(name) _
-                        OrElse (words.Length = 2 AndAlso Not {"ASC", "DESC"}.Contains(words(1).ToUpperInvariant())) Then
-                    Throw New ArgumentException("invalid sort order: " & orderBy)
-                End If
-                parts.Add("[" & dt.Columns(name).ColumnName & "]" & If(words.Length = 2, " " & words(1).ToUpperInvariant(), ""))
-            Next
-            Return String.Join(", ", parts)
-        End Function
+        ''' <summary>view.Sort = orderBy ("Col [ASC|DESC], ..." with every Col a column of the table), or an ArgumentException.</summary>
+        Private Shared Sub SetSort(ByVal view As DataView, ByVal orderBy As String)
+            If String.IsNullOrWhiteSpace(orderBy) Then Return
+            Try
+                view.Sort = orderBy
+            Catch ex As IndexOutOfRangeException
+                ' Mono's DataView names an unknown column, a wrong direction, extra words or an empty part this way.
+                Throw New ArgumentException("invalid sort order: " & orderBy, ex)
+            End Try
+        End Sub
 
 #End Region
 
@@ -210,12 +205,7 @@ Namespace Core
                     For Each row As DataRow In dt.Rows
                         SetNumbers(row, numbers)
                         Dim args As New List(Of Object)
-                        Dim saved As New DataTable
-                        Using cmd As SqliteCommand = Database.NewCommand(cn, tx, sqlSelect & KeyWhere(row, DataRowVersion.Current, args), args.ToArray())
-                            Using r As SqliteDataReader = cmd.ExecuteReader()
-                                saved.Load(r)
-                            End Using
-                        End Using
+                        Dim saved As DataTable = Database.Query(cn, tx, sqlSelect & KeyWhere(row, DataRowVersion.Current, args), args.ToArray())
                         If saved.Rows.Count = 0 Then Continue For
                         For Each c As DataColumn In saved.Columns
                             If dt.Columns.Contains(c.ColumnName) AndAlso Not Object.Equals(row(c.ColumnName), saved.Rows(0)(c)) Then
@@ -261,19 +251,21 @@ Namespace Core
 
         Private Sub Delete(ByVal cn As SqliteConnection, ByVal tx As SqliteTransaction, ByVal row As DataRow)
             Dim table As String = row.Table.TableName
-            Dim key As Dictionary(Of String, Object) = row.Table.PrimaryKey.ToDictionary(Function(c) c.ColumnName, Function(c) row(c, DataRowVersion.Original))
+            Dim key As FilterSet = FilterSet.CreateFromPrimaryKey(row)
+            If key.Count = 0 Then Throw New InvalidOperationException("table without primary key: " & table)
             ' The object's detail tables after this one that hold its whole key lose the rows under it.
             For Each ti As TableInfo In Enumerable.Reverse(m_Info.Tables)
                 If String.Equals(ti.Name, table, StringComparison.OrdinalIgnoreCase) Then Exit For
                 If ti.IsLookup Then Continue For
-                Dim cols As List(Of String) = Database.Columns(cn, If(ti.GetSqlName(), ti.Name))
+                Dim detail As String = SqlName(ti.Name)
+                Dim cols As List(Of String) = Database.Columns(cn, detail)
                 If key.Keys.All(Function(k) cols.Contains(k, StringComparer.OrdinalIgnoreCase)) Then
                     Dim a As New List(Of Object)
-                    Database.Execute(cn, tx, "DELETE FROM [" & If(ti.GetSqlName(), ti.Name) & "]" & Database.Where(cols, a, key), a.ToArray())
+                    Database.Execute(cn, tx, "DELETE FROM [" & detail & "]" & Database.Where(cols, a, key), a.ToArray())
                 End If
             Next
             Dim args As New List(Of Object)
-            Database.Execute(cn, tx, "DELETE FROM [" & SqlName(table) & "]" & KeyWhere(row, DataRowVersion.Original, args), args.ToArray())
+            Database.Execute(cn, tx, "DELETE FROM [" & SqlName(table) & "]" & Database.Where(key.Keys, args, key), args.ToArray())
         End Sub
 
         Private Sub Write(ByVal cn As SqliteConnection, ByVal tx As SqliteTransaction, ByVal row As DataRow, ByVal columns As List(Of String))

@@ -8,9 +8,11 @@ Namespace Core
 
         Public Property Language As SupportedLanguage = SupportedLanguage.EN Implements ITranslator.Language
 
+        Private Const SelectTexts As String = "SELECT * FROM Translation WHERE LanguageID = @p0"
+
         Private Function Load() As DataTable
             Using cn As SqliteConnection = Database.Open()
-                Dim dt As DataTable = Database.Query(cn, Nothing, "SELECT * FROM Translation WHERE LanguageID = @p0", Language.ToString())
+                Dim dt As DataTable = Database.Query(cn, Nothing, SelectTexts, Language.ToString())
                 dt.TableName = "Translation"
                 Return dt
             End Using
@@ -18,21 +20,15 @@ Namespace Core
 
         ''' <summary>Replaces the rows of the DataSet's Translation table (adding the table if it has none).</summary>
         Public Sub Translate(ByVal ds As DataSet) Implements ITranslator.Translate
-            Dim loaded As DataTable = Load()
             If Not ds.Tables.Contains("Translation") Then
-                ds.Tables.Add(loaded)
+                ds.Tables.Add(Load())
                 Return
             End If
             Dim dt As DataTable = ds.Tables("Translation")
             dt.Clear()
-            For Each r As DataRow In loaded.Rows
-                Dim row As DataRow = dt.NewRow()
-                For Each c As DataColumn In loaded.Columns
-                    If dt.Columns.Contains(c.ColumnName) Then row(c.ColumnName) = r(c)
-                Next
-                dt.Rows.Add(row)
-            Next
-            dt.AcceptChanges()
+            Using cn As SqliteConnection = Database.Open(), cmd As SqliteCommand = Database.NewCommand(cn, Nothing, SelectTexts, Language.ToString())
+                Database.LoadRows(cmd, dt)
+            End Using
         End Sub
 
         ''' <summary>The text, or the ID itself when there is none.</summary>

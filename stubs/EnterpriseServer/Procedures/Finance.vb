@@ -1,11 +1,10 @@
 ' Stand-in for the product's server: the stored procedures of bank reconciliation, vendor payments, the
 ' general ledger, payroll and companies (see StoredProcedures.vb for how procedures are found).
+Imports EnterpriseCommon.Util
 Imports EnterpriseServer.Core
 
 Namespace Procedures
     Public Class FinanceProcedures
-        Private Const KeyWhere As String = " WHERE CompanyID = @p0 AND DivisionID = @p1 AND DepartmentID = @p2"
-
 #Region "Bank reconciliation"
 
         ''' <summary>
@@ -176,10 +175,10 @@ Namespace Procedures
             Dim e As DataRow = found.Rows(0)
             Dim regular, overtime As Double, gross, commission, additions, deductions, preTax As Decimal
             If Convert.ToString(e("PayType")) = "Hourly" Then
-                Dim hours As Double = Dbl(e("LastHours"))
+                Dim hours As Double = DataHelper.ToDouble(e("LastHours"))
                 regular = Math.Min(hours, 40)
                 overtime = Math.Max(hours - 40, 0)
-                gross = Money(Dec(e("HourlyRate")) * CDec(regular + overtime * Dbl(e("OvertimeRate"))))
+                gross = Money(Dec(e("HourlyRate")) * CDec(regular + overtime * DataHelper.ToDouble(e("OvertimeRate"))))
             Else
                 Dim periods As Integer = 12
                 Select Case Convert.ToString(e("PayFrequency"))
@@ -192,11 +191,11 @@ Namespace Procedures
             If IsTrue(e("CommissionCalc")) Then
                 Dim sales As Decimal = Total(ctx, "SELECT SUM(SubTotal) FROM OrderHeader" & where & " AND OrderDate >= @p4 AND OrderDate <= @p5",
                                             Key(ctx, ctx.Input("EmployeeID"), ctx.Input("StartDate"), ctx.Input("EndDate")))
-                commission = Money(sales * CDec(Dbl(e("ComissionPerc"))) / 100)
+                commission = Money(sales * Dec(e("ComissionPerc")) / 100)
                 gross += commission
             End If
             For Each item As DataRow In ctx.Query("SELECT PayrollItemTypeID, ItemAmount, ItemPercent FROM PayrollItems" & where & " AND ApplyItem = 1 AND COALESCE(Employer, 0) = 0", Key(ctx, ctx.Input("EmployeeID"))).Rows
-                Dim amount As Decimal = Money(Dec(item("ItemAmount")) + gross * CDec(Dbl(item("ItemPercent"))) / 100)
+                Dim amount As Decimal = Money(Dec(item("ItemAmount")) + gross * Dec(item("ItemPercent")) / 100)
                 Select Case Convert.ToString(item("PayrollItemTypeID"))
                     Case "Addition" : additions += amount
                     Case "PreTax" : preTax += amount : deductions += amount
@@ -217,8 +216,8 @@ Namespace Procedures
             ctx.Output("AGI") = CDbl(wages - preTax)
             ctx.Output("FICAER") = CDbl(fica)
             ctx.Output("YTDGross") = CDbl(earlier + gross)
-            ctx.Output("HourlyRate") = Dbl(e("HourlyRate"))
-            ctx.Output("OvertimeRate") = Dbl(e("OvertimeRate"))
+            ctx.Output("HourlyRate") = DataHelper.ToDouble(e("HourlyRate"))
+            ctx.Output("OvertimeRate") = DataHelper.ToDouble(e("OvertimeRate"))
             If IsTrue(ctx.Input("IsCreate")) Then
                 Dim columns As String() = {"CompanyID", "DivisionID", "DepartmentID", "EmployeeID", "PayrollDate", "StartDate", "EndDate"}
                 ctx.Execute("INSERT OR REPLACE INTO PayrollChecks (" & String.Join(", ", columns.Concat(results.Keys)) & ") VALUES (" &
@@ -272,21 +271,9 @@ Namespace Procedures
 
 #End Region
 
-        Private Shared Function Key(ByVal ctx As ProcedureContext, ByVal ParamArray more() As Object) As Object()
-            Return New Object() {ctx.Input("CompanyID"), ctx.Input("DivisionID"), ctx.Input("DepartmentID")}.Concat(more).ToArray()
-        End Function
-
-        Private Shared Function IsTrue(ByVal value As Object) As Boolean
-            Return value IsNot Nothing AndAlso Not IsDBNull(value) AndAlso Convert.ToBoolean(value)
-        End Function
-
         Private Shared Function Dec(ByVal value As Object) As Decimal
             If value Is Nothing OrElse IsDBNull(value) Then Return 0
             Return Convert.ToDecimal(value, CultureInfo.InvariantCulture)
-        End Function
-
-        Private Shared Function Dbl(ByVal value As Object) As Double
-            Return CDbl(Dec(value))
         End Function
 
         Private Shared Function Money(ByVal value As Decimal) As Decimal

@@ -23,7 +23,7 @@ Namespace Procedures
                 " LEFT JOIN Terms t ON t.CompanyID = v.CompanyID AND t.DivisionID = v.DivisionID AND t.DepartmentID = v.DepartmentID AND t.TermsID = v.TermsID" &
                 " LEFT JOIN Warehouses w ON w.CompanyID = v.CompanyID AND w.DivisionID = v.DivisionID AND w.DepartmentID = v.DepartmentID AND w.WarehouseID = v.WarehouseID" &
                 " WHERE v.CompanyID = @p0 AND v.DivisionID = @p1 AND v.DepartmentID = @p2 AND v.VendorID = @p3",
-                Key(ctx, "VendorID", If(vendorAddress, 1, 0))))
+                Key(ctx, ctx.Input("VendorID"), If(vendorAddress, 1, 0))))
         End Sub
 
         ''' <summary>An item's description and costs (no row for an unknown item).</summary>
@@ -31,13 +31,13 @@ Namespace Procedures
         Public Shared Sub PopulateItemInfoSimple(ByVal ctx As ProcedureContext)
             ctx.Result = New DataSet()
             ctx.Result.Tables.Add(ctx.Query("SELECT ItemDescription, COALESCE(ItemCost, 0) AS ItemCost, COALESCE(OtherCost, 0) AS OtherCost, " &
-                "COALESCE(LaborCost, 0) AS LaborCost FROM InventoryItems" & KeyWhere & " AND ItemID = @p3", Key(ctx, "ItemID")))
+                "COALESCE(LaborCost, 0) AS LaborCost FROM InventoryItems" & KeyWhere & " AND ItemID = @p3", Key(ctx, ctx.Input("ItemID"))))
         End Sub
 
         ''' <summary>Receives every line of a posted, not yet received purchase in full (ReceivedQty = OrderQty).</summary>
         <StoredProcedure("enterprise.Purchase_Receive")>
         Public Shared Sub ReceivePurchase(ByVal ctx As ProcedureContext)
-            Dim header As DataTable = ctx.Query("SELECT Posted, Received FROM PurchaseHeader" & KeyWhere & " AND PurchaseNumber = @p3", Key(ctx, "PurchaseNumber"))
+            Dim header As DataTable = ctx.Query("SELECT Posted, Received FROM PurchaseHeader" & KeyWhere & " AND PurchaseNumber = @p3", Key(ctx, ctx.Input("PurchaseNumber")))
             If header.Rows.Count = 0 Then
                 ctx.Message = "The purchase does not exist."
             ElseIf Not IsTrue(header.Rows(0)("Posted")) Then
@@ -45,7 +45,7 @@ Namespace Procedures
             ElseIf IsTrue(header.Rows(0)("Received")) Then
                 ctx.Message = "The purchase is already received."
             Else
-                ctx.Execute("UPDATE PurchaseDetail SET ReceivedQty = OrderQty" & KeyWhere & " AND PurchaseNumber = @p3", Key(ctx, "PurchaseNumber"))
+                ctx.Execute("UPDATE PurchaseDetail SET ReceivedQty = OrderQty" & KeyWhere & " AND PurchaseNumber = @p3", Key(ctx, ctx.Input("PurchaseNumber")))
             End If
         End Sub
 
@@ -54,7 +54,7 @@ Namespace Procedures
         ''' nothing to post.</summary>
         <StoredProcedure("enterprise.Receiving_Post")>
         Public Shared Sub PostReceiving(ByVal ctx As ProcedureContext)
-            Dim k As Object() = Key(ctx, "PurchaseNumber")
+            Dim k As Object() = Key(ctx, ctx.Input("PurchaseNumber"))
             Dim header As DataTable = ctx.Query("SELECT WarehouseID, Received FROM PurchaseHeader" & KeyWhere & " AND PurchaseNumber = @p3", k)
             If header.Rows.Count = 0 OrElse IsTrue(header.Rows(0)("Received")) Then
                 ctx.Output("Success") = 1
@@ -65,7 +65,7 @@ Namespace Procedures
                 AddStock(ctx, line("ItemID"), If(IsDBNull(line("WarehouseID")), header.Rows(0)("WarehouseID"), line("WarehouseID")),
                          If(IsDBNull(line("WarehouseBinID")), "", line("WarehouseBinID")), CDbl(line("ReceivedQty")))
             Next
-            ctx.Execute("UPDATE PurchaseHeader SET Received = 1, ReceivedDate = @p4" & KeyWhere & " AND PurchaseNumber = @p3", Key(ctx, "PurchaseNumber", DateTime.Today))
+            ctx.Execute("UPDATE PurchaseHeader SET Received = 1, ReceivedDate = @p4" & KeyWhere & " AND PurchaseNumber = @p3", Key(ctx, ctx.Input("PurchaseNumber"), DateTime.Today))
             ctx.Output("Success") = 0
         End Sub
 
@@ -81,7 +81,7 @@ Namespace Procedures
 
         ''' <summary>Clears Posted of a document that is not received.</summary>
         Private Shared Sub UnPost(ByVal ctx As ProcedureContext, ByVal table As String)
-            Dim k As Object() = Key(ctx, "PurchaseNumber")
+            Dim k As Object() = Key(ctx, ctx.Input("PurchaseNumber"))
             Dim header As DataTable = ctx.Query("SELECT Received FROM [" & table & "]" & KeyWhere & " AND PurchaseNumber = @p3", k)
             If header.Rows.Count > 0 AndAlso IsTrue(header.Rows(0)("Received")) Then
                 ctx.Message = "A received document cannot be unposted."
@@ -98,7 +98,7 @@ Namespace Procedures
         Public Shared Sub CreateAssembly(ByVal ctx As ProcedureContext)
             Dim qty As Double = DataHelper.ToDouble(ctx.Output("QtyRequired"))
             Dim wh As Object = ctx.Input("WarehouseID"), bin As Object = ctx.Input("WarehouseBinID")
-            Dim k As Object() = Key(ctx, "AssemblyID")
+            Dim k As Object() = Key(ctx, ctx.Input("AssemblyID"))
             Dim parts As DataTable = ctx.Query("SELECT ItemID, NumberOfItemsInAssembly FROM InventoryAssembliesDetail" & KeyWhere & " AND AssemblyID = @p3", k)
             If qty <= 0 Then
                 ctx.Output("Result") = 2
@@ -133,34 +133,7 @@ Namespace Procedures
                 AddStock(ctx, item, wh, bin, -qty)
                 AddStock(ctx, item, toWh, toBin, qty)
                 ctx.Execute("UPDATE InventoryTransfer SET TransferQty = 0" & KeyWhere & " AND ItemID = @p3 AND WarehouseID = @p4 AND WarehouseBinID = @p5",
-                            Key(ctx, "ItemID", wh, bin))
-            End If
-        End Sub
-
-        Private Const KeyWhere As String = " WHERE CompanyID = @p0 AND DivisionID = @p1 AND DepartmentID = @p2"
-
-        ''' <summary>@p0..@p2 = the company, division and department of the call, @p3 = the input column, then more.</summary>
-        Private Shared Function Key(ByVal ctx As ProcedureContext, ByVal column As String, ByVal ParamArray more() As Object) As Object()
-            Return New Object() {ctx.Input("CompanyID"), ctx.Input("DivisionID"), ctx.Input("DepartmentID"), ctx.Input(column)}.Concat(more).ToArray()
-        End Function
-
-        Private Shared Function IsTrue(ByVal value As Object) As Boolean
-            Return Not IsDBNull(value) AndAlso Convert.ToBoolean(value)
-        End Function
-
-        Private Shared Function Stock(ByVal ctx As ProcedureContext, ByVal item As Object, ByVal wh As Object, ByVal bin As Object) As Double
-            Dim t As DataTable = ctx.Query("SELECT QtyOnHand FROM InventoryByWarehouse" & KeyWhere & " AND ItemID = @p3 AND WarehouseID = @p4 AND WarehouseBinID = @p5",
-                                           ctx.Input("CompanyID"), ctx.Input("DivisionID"), ctx.Input("DepartmentID"), item, wh, bin)
-            If t.Rows.Count = 0 OrElse IsDBNull(t.Rows(0)(0)) Then Return 0
-            Return CDbl(t.Rows(0)(0))
-        End Function
-
-        Private Shared Sub AddStock(ByVal ctx As ProcedureContext, ByVal item As Object, ByVal wh As Object, ByVal bin As Object, ByVal qty As Double)
-            Dim args As Object() = {ctx.Input("CompanyID"), ctx.Input("DivisionID"), ctx.Input("DepartmentID"), item, wh, bin, qty}
-            If ctx.Execute("UPDATE InventoryByWarehouse SET QtyOnHand = COALESCE(QtyOnHand, 0) + @p6" & KeyWhere &
-                           " AND ItemID = @p3 AND WarehouseID = @p4 AND WarehouseBinID = @p5", args) = 0 Then
-                ctx.Execute("INSERT INTO InventoryByWarehouse (CompanyID, DivisionID, DepartmentID, ItemID, WarehouseID, WarehouseBinID, QtyOnHand)" &
-                            " VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6)", args)
+                            Key(ctx, item, wh, bin))
             End If
         End Sub
     End Class

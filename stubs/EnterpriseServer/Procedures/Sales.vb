@@ -24,8 +24,7 @@ Namespace Procedures
                 " LEFT JOIN Terms t ON t.CompanyID = c.CompanyID AND t.DivisionID = c.DivisionID AND t.DepartmentID = c.DepartmentID AND t.TermsID = c.TermsID" &
                 " LEFT JOIN CustomerShipToLocations s ON s.CompanyID = c.CompanyID AND s.DivisionID = c.DivisionID AND s.DepartmentID = c.DepartmentID" &
                 " AND s.CustomerID = c.CustomerID AND s.ShipToID = c.CustomerShipToID" &
-                " WHERE c.CompanyID = @p0 AND c.DivisionID = @p1 AND c.DepartmentID = @p2 AND c.CustomerID = @p3",
-                ctx.Input("CompanyID"), ctx.Input("DivisionID"), ctx.Input("DepartmentID"), ctx.Input("CustomerID"))
+                " WHERE c.CompanyID = @p0 AND c.DivisionID = @p1 AND c.DepartmentID = @p2 AND c.CustomerID = @p3", Key(ctx, ctx.Input("CustomerID")))
             ctx.Result = New DataSet()
             ctx.Result.Tables.Add(info)
         End Sub
@@ -47,9 +46,7 @@ Namespace Procedures
         ''' </summary>
         <StoredProcedure("enterprise.Inventory_PopulateItemInfo")>
         Public Shared Sub PopulateItemInfo(ByVal ctx As ProcedureContext)
-            Dim co As Object = ctx.Input("CompanyID"), div As Object = ctx.Input("DivisionID"), dep As Object = ctx.Input("DepartmentID")
-            Dim items As DataTable = ctx.Query("SELECT * FROM InventoryItems WHERE CompanyID = @p0 AND DivisionID = @p1 AND DepartmentID = @p2 AND ItemID = @p3",
-                co, div, dep, ctx.Input("ItemID"))
+            Dim items As DataTable = ctx.Query("SELECT * FROM InventoryItems" & KeyWhere & " AND ItemID = @p3", Key(ctx, ctx.Input("ItemID")))
             If items.Rows.Count = 0 Then Return
             Dim item As DataRow = items.Rows(0)
 
@@ -57,18 +54,18 @@ Namespace Procedures
             Dim parent As Object = Nothing, numberColumn As String = Nothing
             ctx.Input.TryGetValue("ParentTable", parent)
             If warehouse Is Nothing AndAlso parent IsNot Nothing AndAlso s_NumberColumns.TryGetValue(CStr(parent), numberColumn) Then
-                Dim header As DataTable = ctx.Query("SELECT WarehouseID FROM [" & CStr(parent) & "] WHERE CompanyID = @p0 AND DivisionID = @p1 AND DepartmentID = @p2 AND [" &
-                    numberColumn & "] = @p3", co, div, dep, ctx.Input("TransactionNumber"))
+                Dim header As DataTable = ctx.Query("SELECT WarehouseID FROM [" & CStr(parent) & "]" & KeyWhere & " AND [" & numberColumn & "] = @p3",
+                    Key(ctx, ctx.Input("TransactionNumber")))
                 If header.Rows.Count > 0 AndAlso Not IsDBNull(header.Rows(0)(0)) Then warehouse = header.Rows(0)(0)
             End If
-            Dim stock As DataTable = ctx.Query("SELECT WarehouseID, WarehouseBinID FROM InventoryByWarehouse WHERE CompanyID = @p0 AND DivisionID = @p1" &
-                " AND DepartmentID = @p2 AND ItemID = @p3 AND (@p4 IS NULL OR WarehouseID = @p4) ORDER BY QtyOnHand DESC LIMIT 1", co, div, dep, item("ItemID"), warehouse)
+            Dim stock As DataTable = ctx.Query("SELECT WarehouseID, WarehouseBinID FROM InventoryByWarehouse" & KeyWhere &
+                " AND ItemID = @p3 AND (@p4 IS NULL OR WarehouseID = @p4) ORDER BY QtyOnHand DESC LIMIT 1", Key(ctx, item("ItemID"), warehouse))
             If stock.Rows.Count > 0 Then
                 If warehouse Is Nothing Then warehouse = stock.Rows(0)("WarehouseID")
                 If bin Is Nothing Then bin = stock.Rows(0)("WarehouseBinID")
             End If
-            Dim serials As DataTable = ctx.Query("SELECT SerialNumber, WarehouseID, COALESCE(WarehouseBinID, '') AS Bin FROM InventorySerialNumbers" &
-                " WHERE CompanyID = @p0 AND DivisionID = @p1 AND DepartmentID = @p2 AND ItemID = @p3 ORDER BY SerialNumber", co, div, dep, item("ItemID"))
+            Dim serials As DataTable = ctx.Query("SELECT SerialNumber, WarehouseID, COALESCE(WarehouseBinID, '') AS Bin FROM InventorySerialNumbers" & KeyWhere &
+                " AND ItemID = @p3 ORDER BY SerialNumber", Key(ctx, item("ItemID")))
             Dim serial As DataRow = serials.Select().FirstOrDefault(Function(s) Object.Equals(s("WarehouseID"), warehouse) AndAlso CStr(s("Bin")) = CStr(If(bin, "")))
 
             ctx.Output("Result") = 1
@@ -158,22 +155,18 @@ Namespace Procedures
                                    ByVal refusal As String, ByVal ParamArray blockers() As String)
             Dim doc As Document = Document.Find(ctx, table)
             If doc Is Nothing Then Return
-            If Flag(doc.Row, column) = value Then
+            If IsTrue(doc.Row(column)) = value Then
                 ctx.Message = doc.Label & " " & refusal & "."
                 Return
             End If
             For Each blocker As String In blockers
-                If Flag(doc.Row, blocker) Then
+                If IsTrue(doc.Row(blocker)) Then
                     ctx.Message = doc.Label & " is " & blocker.ToLowerInvariant() & " and cannot be unposted."
                     Return
                 End If
             Next
             doc.Execute(ctx, "UPDATE [" & table & "] SET [" & column & "] = @p0", "", value)
         End Sub
-
-        Private Shared Function Flag(ByVal row As DataRow, ByVal column As String) As Boolean
-            Return Not IsDBNull(row(column)) AndAlso Convert.ToBoolean(row(column))
-        End Function
 
 #End Region
 
@@ -184,9 +177,9 @@ Namespace Procedures
         Public Shared Sub RMAReceive(ByVal ctx As ProcedureContext)
             Dim doc As Document = Document.Find(ctx, "RMAHeader")
             If doc Is Nothing Then Return
-            If Not Flag(doc.Row, "Posted") Then
+            If Not IsTrue(doc.Row("Posted")) Then
                 ctx.Message = doc.Label & " must be posted before it is received."
-            ElseIf Flag(doc.Row, "Received") Then
+            ElseIf IsTrue(doc.Row("Received")) Then
                 ctx.Message = doc.Label & " is already received."
             Else
                 doc.Execute(ctx, "UPDATE [RMADetail] SET ReceivedQty = OrderQty", " AND COALESCE(ReceivedQty, 0) = 0")
@@ -201,17 +194,15 @@ Namespace Procedures
         Public Shared Sub RMAReceivingPost(ByVal ctx As ProcedureContext)
             Dim doc As Document = Document.Find(ctx, "RMAHeader")
             If doc Is Nothing Then Return
-            If Flag(doc.Row, "Received") Then
+            If IsTrue(doc.Row("Received")) Then
                 ctx.Message = doc.Label & " is already received."
                 Return
             End If
             Dim args As New List(Of Object)
-            For Each line As DataRow In ctx.Query("SELECT * FROM [RMADetail]" & doc.Where(args) & " AND ReceivedQty > 0", args.ToArray()).Rows
-                Dim key As Object() = {line("CompanyID"), line("DivisionID"), line("DepartmentID"), line("ItemID"),
-                    If(IsDBNull(line("WarehouseID")), doc.Row("WarehouseID"), line("WarehouseID")), If(IsDBNull(line("WarehouseBinID")), "", line("WarehouseBinID")), line("ReceivedQty")}
-                ctx.Execute("INSERT OR IGNORE INTO InventoryByWarehouse (CompanyID, DivisionID, DepartmentID, ItemID, WarehouseID, WarehouseBinID) VALUES (@p0, @p1, @p2, @p3, @p4, @p5)", key)
-                ctx.Execute("UPDATE InventoryByWarehouse SET QtyOnHand = QtyOnHand + @p6 WHERE CompanyID = @p0 AND DivisionID = @p1 AND DepartmentID = @p2" &
-                    " AND ItemID = @p3 AND WarehouseID = @p4 AND WarehouseBinID = @p5", key)
+            For Each line As DataRow In ctx.Query("SELECT * FROM [RMADetail]" & doc.Where(args) & " AND ReceivedQty > 0 AND ItemID IS NOT NULL", args.ToArray()).Rows
+                Dim wh As Object = If(IsDBNull(line("WarehouseID")), doc.Row("WarehouseID"), line("WarehouseID"))
+                If IsDBNull(wh) Then Continue For ' no warehouse to receive into: the line is skipped
+                AddStock(ctx, line("ItemID"), wh, If(IsDBNull(line("WarehouseBinID")), "", line("WarehouseBinID")), CDbl(line("ReceivedQty")))
             Next
             doc.Execute(ctx, "UPDATE [RMAHeader] SET Received = 1, ReceivedDate = @p0", "", DateTime.Today)
         End Sub
@@ -228,7 +219,7 @@ Namespace Procedures
             ''' <summary>The document, or Nothing with ctx.Message set when there is none.</summary>
             Public Shared Function Find(ByVal ctx As ProcedureContext, ByVal table As String) As Document
                 Dim doc As New Document With {.Input = ctx.Input}
-                doc.Keys = ctx.Query("PRAGMA table_info([" & table & "])").Select("pk > 0", "pk").Select(Function(r) CStr(r("name"))).ToList()
+                doc.Keys = Database.KeyColumns(ctx.Connection, table)
                 If Not doc.Keys.All(Function(k) ctx.Input.ContainsKey(k)) Then Throw New StoredProcedureException("incomplete key of " & table)
                 doc.Label = table.Replace("Header", "") & " " & CStr(ctx.Input(doc.Keys.Last()))
                 Dim args As New List(Of Object)

@@ -11,7 +11,7 @@
 '      its own name), put an error text into ctx.Message (the client throws it), and return a DataSet in
 '      ctx.Result when the client reads one. Use ctx.Query / ctx.Execute (parameters @p0, @p1 ...); they
 '      run in the call's transaction, which is committed when the procedure returns and rolled back when it
-'      throws.
+'      throws. ProcedureHelpers (below) gives the call's company key (KeyWhere, Key), IsTrue and the stock.
 ' Nothing else has to change: procedures are found by reflection over this assembly.
 Imports EnterpriseCommon.Core
 
@@ -53,6 +53,39 @@ Namespace Procedures
             Return EnterpriseServer.Core.Database.Execute(Connection, Transaction, sql, args)
         End Function
     End Class
+
+    ''' <summary>What the procedures share: the call's company key, flags and stock.</summary>
+    Friend Module ProcedureHelpers
+        Friend Const KeyWhere As String = " WHERE CompanyID = @p0 AND DivisionID = @p1 AND DepartmentID = @p2"
+
+        ''' <summary>@p0..@p2 = the company, division and department of the call, then more (@p3 ...).</summary>
+        Friend Function Key(ByVal ctx As ProcedureContext, ByVal ParamArray more() As Object) As Object()
+            Return New Object() {ctx.Input("CompanyID"), ctx.Input("DivisionID"), ctx.Input("DepartmentID")}.Concat(more).ToArray()
+        End Function
+
+        ''' <summary>A flag that is set: not Nothing, not NULL, and true.</summary>
+        Friend Function IsTrue(ByVal value As Object) As Boolean
+            Return value IsNot Nothing AndAlso Not IsDBNull(value) AndAlso Convert.ToBoolean(value)
+        End Function
+
+        ''' <summary>The quantity of the item on hand in the warehouse and bin (InventoryByWarehouse; none is 0).</summary>
+        Friend Function Stock(ByVal ctx As ProcedureContext, ByVal item As Object, ByVal wh As Object, ByVal bin As Object) As Double
+            Dim t As DataTable = ctx.Query("SELECT QtyOnHand FROM InventoryByWarehouse" & KeyWhere & " AND ItemID = @p3 AND WarehouseID = @p4 AND WarehouseBinID = @p5",
+                                           Key(ctx, item, wh, bin))
+            If t.Rows.Count = 0 OrElse IsDBNull(t.Rows(0)(0)) Then Return 0
+            Return CDbl(t.Rows(0)(0))
+        End Function
+
+        ''' <summary>Adds qty (may be negative) to the stock of the item in the warehouse and bin.</summary>
+        Friend Sub AddStock(ByVal ctx As ProcedureContext, ByVal item As Object, ByVal wh As Object, ByVal bin As Object, ByVal qty As Double)
+            Dim args As Object() = Key(ctx, item, wh, bin, qty)
+            If ctx.Execute("UPDATE InventoryByWarehouse SET QtyOnHand = COALESCE(QtyOnHand, 0) + @p6" & KeyWhere &
+                           " AND ItemID = @p3 AND WarehouseID = @p4 AND WarehouseBinID = @p5", args) = 0 Then
+                ctx.Execute("INSERT INTO InventoryByWarehouse (CompanyID, DivisionID, DepartmentID, ItemID, WarehouseID, WarehouseBinID, QtyOnHand)" &
+                            " VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6)", args)
+            End If
+        End Sub
+    End Module
 
     ''' <summary>Finds and runs the procedures marked with StoredProcedureAttribute.</summary>
     Public NotInheritable Class StoredProcedures

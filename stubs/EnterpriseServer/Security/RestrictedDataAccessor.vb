@@ -15,11 +15,9 @@ Namespace Security
 
         Public Property DataAccessor As IDataAccessor
 
+        ' The client's own rule; by name only, so that an unknown object is refused like one without a right.
         Private Shared Sub Check(ByVal objectName As String)
-            Dim s As SessionData = SessionData.ActiveInstance
-            If Not s.LoggedIn OrElse s.Permissions Is Nothing OrElse Not s.Permissions.ContainsKey(objectName) Then
-                Throw New AccessDeniedException(objectName, AccessType.Select, False)
-            End If
+            PermissionLoader.Load(New ObjectInfo With {.Name = objectName})
         End Sub
 
         Public Function GetDataPump(ByVal objectName As String, ByVal type As DBTableType) As IDataPump Implements IDataAccessor.GetDataPump
