@@ -46,7 +46,7 @@ Public Class DataPumpService
             p.FormFilters = ToFilterSet(formFilters)
             p.ExtraFilters = ToFilterSet(extraFilters)
             If searchExpr IsNot Nothing Then p.SearchExpr = SimpleXmlSerializer.Deserialize(Of QExpr)(searchExpr)
-            If positionHeader IsNot Nothing Then PositionHelper.ApplyPositionInfos(p, PositionHelper.FromJaggedArray(positionHeader))
+            PositionHelper.ApplyPositionInfos(p, PositionHelper.FromJaggedArray(positionHeader))
             Dim ds As DataSet = If(deltaDS, Accessor.GetSchema(objectName, TableType(isList)))
             p.Fill(ds, lookupOnly, tableToFill)
             positionHeader = PositionHelper.ToJaggedArray(PositionHelper.GrabPositionInfos(p, ds))

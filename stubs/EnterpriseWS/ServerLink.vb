@@ -8,24 +8,12 @@ Friend Module ServerLink
     Public Const DataNs As String = "http://www.enterprise.example/enterprise-web-services"
     Public Const SecurityNs As String = "http://services.example/enterprise-web-services"
 
-    Private s_Accessor As IDataAccessor
-
     ''' <summary>
     ''' ServerDataAccessor wrapped in RestrictedDataAccessor, as src/Core/DB.vb builds it for direct access;
     ''' one for the site. Its checks read SessionData, which is kept per ASP.NET session.
     ''' </summary>
-    Public ReadOnly Property Accessor As IDataAccessor
-        Get
-            SyncLock GetType(ServerLink)
-                If s_Accessor Is Nothing Then
-                    Dim restricted As New EnterpriseServer.Security.RestrictedDataAccessor
-                    restricted.DataAccessor = New EnterpriseServer.Core.ServerDataAccessor
-                    s_Accessor = restricted
-                End If
-                Return s_Accessor
-            End SyncLock
-        End Get
-    End Property
+    Public ReadOnly Accessor As IDataAccessor = New EnterpriseServer.Security.RestrictedDataAccessor With {
+        .DataAccessor = New EnterpriseServer.Core.ServerDataAccessor}
 
     ''' <summary>Runs a web method's body; an exception leaves as the fault the client's UnwrapException reverses.</summary>
     Public Function Run(Of T)(ByVal body As Func(Of T)) As T

@@ -8,19 +8,10 @@ Imports EnterpriseCommon.Discovery
 
 <TestFixture>
 Public Class FinanceTests
-
-    <SetUp>
-    Public Sub SetUp()
-        ResetDatabase()
-        Assert.IsTrue(LogIn())
-    End Sub
+    Inherits ServerFixture
 
     Private Shared Function AddLine(ByVal state As IDataEditState, ByVal table As String, ByVal ParamArray values() As Object) As DataRowView
-        Dim h As New Hashtable
-        For i As Integer = 0 To values.Length - 1 Step 2
-            h(values(i)) = values(i + 1)
-        Next
-        Return CType(ViewFacade.CreateView(state, table).AddNew(h), DataRowView)
+        Return CType(ViewFacade.CreateView(state, table).AddNew(Pairs(values)), DataRowView)
     End Function
 
     Private Shared Function Amounts(ByVal row As DataRow, ByVal ParamArray columns() As String) As Decimal()
@@ -29,10 +20,6 @@ Public Class FinanceTests
 
     Private Shared Function Row(ByVal table As DataTable, ByVal column As String, ByVal value As Object) As DataRow
         Return table.Rows.Cast(Of DataRow)().First(Function(r) Object.Equals(r(column), value))
-    End Function
-
-    Private Shared Function Load(ByVal objectName As String, ByVal key As FilterSet) As DataSet
-        Return DB.GetBusinessObject(objectName, key, DBTableType.EditView, DBTableMode.Existing).DataSet
     End Function
 
     <Test>
@@ -87,7 +74,7 @@ Public Class FinanceTests
         AddLine(pay, "PaymentsDetail", "DocumentNumber", "INV-91", "AppliedAmount", 80D)
         pay.Flush()
         Assert.AreEqual(200D, pay.BusinessObject.DataSet.Tables("PaymentsDetail").Columns("AppliedAmount").DefaultValue)
-        Dim saved As DataSet = Load("Payments", RecordKey("PaymentID", pay.Key.FilterSet("PaymentID")))
+        Dim saved As DataSet = LoadRecord("Payments", RecordKey("PaymentID", pay.Key.FilterSet("PaymentID"))).DataSet
         Assert.AreEqual(200D, saved.Tables(0).Rows(0)("Amount"))
         Assert.AreEqual({"STEELCO/5000", "STEELCO/5000"}, saved.Tables("PaymentsDetail").Rows.Cast(Of DataRow)().Select(Function(r) r("PayedID") & "/" & r("GLExpenseAccount")).ToArray())
 
@@ -157,7 +144,7 @@ Public Class FinanceTests
         ViewFacade.CreateView(group, "TaxGroupContent").ExecuteDelete(il)
         Assert.AreEqual(0.75, group.RowView("TotalPercent"))
         group.Accept()
-        Dim saved As DataSet = Load("TaxGroup", RecordKey("TaxGroupID", "STATE"))
+        Dim saved As DataSet = LoadRecord("TaxGroup", RecordKey("TaxGroupID", "STATE")).DataSet
         Assert.AreEqual(0.75, saved.Tables(0).Rows(0)("TotalPercent"))
         Assert.AreEqual("COUNTY", saved.Tables("TaxGroupContent").Rows.Cast(Of DataRow)().Single()("TaxGroupDetailID"))
 
@@ -199,7 +186,7 @@ Public Class FinanceTests
         financials.Rows(0)("CreditLimit") = 2500D
         cust.Accept()
 
-        Dim saved As DataSet = Load("Customer", RecordKey("CustomerID", "WAYNE"))
+        Dim saved As DataSet = LoadRecord("Customer", RecordKey("CustomerID", "WAYNE")).DataSet
         Assert.AreEqual("NET30", saved.Tables(0).Rows(0)("TermsID"))
         Assert.AreEqual(2500D, saved.Tables("CustomerFinancials").Rows(0)("CreditLimit"))
         Assert.AreEqual("Same", saved.Tables("CustomerShipToLocations").Rows(0)("ShipToID"))
@@ -235,18 +222,18 @@ Public Class FinanceTests
         Assert.That(msg.RowView("SystemMessageAt"), Iz.EqualTo(DateTime.Now).Within(1).Minutes)
         msg.RowView("SystemMessage") = "Closing at 5 pm"
         msg.Accept()
-        Assert.AreEqual("Closing at 5 pm", Load("Company", RecordKey("CompanyID", "DEMO")).Tables(0).Rows(0)("SystemMessage"))
+        Assert.AreEqual("Closing at 5 pm", LoadRecord("Company", RecordKey("CompanyID", "DEMO")).DataSet.Tables(0).Rows(0)("SystemMessage"))
     End Sub
 
     <Test>
     Public Sub RemainingPlugInsLoadAndRun()
         ' DefaultCurrentDate dates a ledger transaction without a date, leaving it to be saved.
-        Dim gl As DataTable = Load("GLTransaction", RecordKey("GLTransactionNumber", "900002")).Tables(0)
+        Dim gl As DataTable = LoadRecord("GLTransaction", RecordKey("GLTransactionNumber", "900002")).DataSet.Tables(0)
         Assert.That(gl.Rows(0)("GLTransactionDate"), Iz.EqualTo(DateTime.Now).Within(1).Minutes)
         Assert.AreEqual(DataRowState.Modified, gl.Rows(0).RowState)
 
         ' A customer without credit figures gets a new row; every customer ships to "Same".
-        Dim acme As DataSet = Load("Customer", RecordKey("CustomerID", "ACME"))
+        Dim acme As DataSet = LoadRecord("Customer", RecordKey("CustomerID", "ACME")).DataSet
         Assert.AreEqual(DataRowState.Added, acme.Tables("CustomerFinancials").Rows(0).RowState)
         Assert.AreEqual({"Same", "DEPOT"}, acme.Tables("CustomerShipToLocations").Rows.Cast(Of DataRow)().Select(Function(r) r("ShipToID")).ToArray())
 
@@ -269,7 +256,7 @@ Public Class FinanceTests
 
         ' Handlers with no field are loaded with their objects; run, they change nothing.
         For Each objectName As String In {"Company", "Customer", "Vendor", "BankReconciliation"}
-            Dim first As DataRow = DB.GetBusinessObject(objectName, Nothing, DBTableType.EditView, DBTableMode.Existing).DataSet.Tables(0).Rows(0)
+            Dim first As DataRow = LoadRecord(objectName, Nothing).DataSet.Tables(0).Rows(0)
             Dim before As Object() = first.ItemArray
             For Each handler As IFieldHandler In New ObjectLoader(Of IFieldHandler)("field-handler").LoadObjects(DB.DataAccessor.GetObjectInfo(objectName).FieldHandlers)
                 If handler.FieldNames.Length = 0 Then handler.Handle(first, Nothing)

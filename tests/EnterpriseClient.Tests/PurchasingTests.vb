@@ -7,20 +7,11 @@ Imports EnterpriseCommon.Core
 
 <TestFixture>
 Public Class PurchasingTests
-
-    <SetUp>
-    Public Sub SetUp()
-        ResetDatabase()
-        Assert.IsTrue(LogIn())
-    End Sub
+    Inherits ServerFixture
 
     Private Shared Function Stock(ByVal state As IDataEditState, ByVal item As String, ByVal warehouse As String, ByVal bin As String) As Double
         Dim row As DataRow = state.BusinessObject.DataSet.Tables("InventoryByWarehouse").Rows.Find({"DEMO", "DEFAULT", "DEFAULT", item, warehouse, bin})
         Return If(row Is Nothing, 0.0, CDbl(row("QtyOnHand")))
-    End Function
-
-    Private Shared Function Enabled(ByVal bo As IBusinessObject, ByVal action As String) As Boolean
-        Return bo.Actions.Single(Function(a) a.Name = action).ShouldEnable(bo, bo.DataSet.Tables(0).Rows(0))
     End Function
 
     Private Shared Function Values(ByVal row As DataRowView, ByVal ParamArray columns() As String) As Object()
@@ -58,8 +49,8 @@ Public Class PurchasingTests
                         "WorkOrderBOMUnitLabor", "WorkOrderBOMOtherCost", "WorkOrderBOMTotalCost"))
         wo.PerformAction("RecalcInventoryWorkOrder")
         Assert.AreEqual({141D, 141D}, Values(wo.RowView, "SubTotal", "Total"))
-        Dim completed As IBusinessObject = DB.GetBusinessObject("InventoryWorkOrder", RecordKey("WorkOrderNumber", "300002"), DBTableType.EditView, DBTableMode.Existing)
-        Assert.IsFalse(Enabled(completed, "RecalcInventoryWorkOrder"))
+        Dim completed As IBusinessObject = LoadRecord("InventoryWorkOrder", RecordKey("WorkOrderNumber", "300002"))
+        Assert.IsFalse(ActionEnabled(completed, "RecalcInventoryWorkOrder"))
     End Sub
 
     ' Purchase 200001 (posted) brings 10 frames and 20 wheels to MAIN/A1, which holds 5 and 12.
@@ -123,24 +114,24 @@ Public Class PurchasingTests
         Assert.AreEqual({"East warehouse", "77 Harbor Way", "Newark"}, Values(purchase.RowView, "ShippingName", "ShippingAddress1", "ShippingCity"))
 
         Dim posted As IDataEditState = OpenRecord("Purchase", "PurchaseHeader", RecordKey("PurchaseNumber", "200001"))
-        Assert.IsFalse(Enabled(posted.BusinessObject, "RecalcPurchase"))
+        Assert.IsFalse(ActionEnabled(posted.BusinessObject, "RecalcPurchase"))
         posted.PerformAction("UnPostPurchase")
         Assert.IsFalse(posted.RowView("Posted"))
-        Dim received As IBusinessObject = DB.GetBusinessObject("Purchase", RecordKey("PurchaseNumber", "200002"), DBTableType.EditView, DBTableMode.Existing)
-        Assert.IsFalse(Enabled(received, "UnPostPurchase"))
+        Dim received As IBusinessObject = LoadRecord("Purchase", RecordKey("PurchaseNumber", "200002"))
+        Assert.IsFalse(ActionEnabled(received, "UnPostPurchase"))
     End Sub
 
     ' 400001: 2 frames at 40.00 plus 5.00 freight; 400002 posted.
     <Test>
     Public Sub DebitMemoRecalcAndUnPost()
         Dim memo As IDataEditState = OpenRecord("DebitMemo", "DebitMemoHeader", RecordKey("PurchaseNumber", "400001"))
-        Assert.IsFalse(Enabled(memo.BusinessObject, "UnPostDebitMemo"))
+        Assert.IsFalse(ActionEnabled(memo.BusinessObject, "UnPostDebitMemo"))
         memo.PerformAction("RecalcDebitMemo")
         Assert.AreEqual({80D, 85D, 85D}, Values(memo.RowView, "SubTotal", "Total", "BalanceDue"))
         Dim posted As IDataEditState = OpenRecord("DebitMemo", "DebitMemoHeader", RecordKey("PurchaseNumber", "400002"))
         posted.PerformAction("UnPostDebitMemo")
         Assert.IsFalse(posted.RowView("Posted"))
-        Assert.IsTrue(Enabled(posted.BusinessObject, "RecalcDebitMemo"))
+        Assert.IsTrue(ActionEnabled(posted.BusinessObject, "RecalcDebitMemo"))
     End Sub
 
     <Test>
@@ -153,7 +144,7 @@ Public Class PurchasingTests
         item.RowView("ItemPricingCode") = "Wholesale"
         item.BusinessObject.Flush()
         Assert.AreEqual({"PARTS", DBNull.Value, "Wholesale"}, Values(item.RowView, "ItemFamilyID", "ItemCategoryID", "ItemPricingCode"))
-        Dim widget As IBusinessObject = DB.GetBusinessObject("InventoryItem", RecordKey("ItemID", "WIDGET"), DBTableType.EditView, DBTableMode.Existing)
+        Dim widget As IBusinessObject = LoadRecord("InventoryItem", RecordKey("ItemID", "WIDGET"))
         Assert.IsNull(widget.DataSet.Tables("InventoryPricingCode").GetChanges())
 
         Dim asm As IDataEditState = OpenRecord("InventoryAssembly", "InventoryAssemblies")

@@ -7,19 +7,10 @@ Imports EnterpriseCommon.Core
 
 <TestFixture>
 Public Class SalesTests
-
-    <SetUp>
-    Public Sub SetUp()
-        ResetDatabase()
-        Assert.IsTrue(LogIn())
-    End Sub
+    Inherits ServerFixture
 
     Private Shared Function Open(ByVal objectName As String, ByVal header As String, ByVal column As String, ByVal number As String) As IDataEditState
         Return OpenRecord(objectName, header, RecordKey(column, number))
-    End Function
-
-    Private Shared Function Enabled(ByVal doc As IDataEditState, ByVal action As String) As Boolean
-        Return doc.BusinessObject.Actions.First(Function(a) a.Name = action).ShouldEnable(doc.BusinessObject, doc.RowView.Row)
     End Function
 
     ' A quantity edit runs the <Doc>DetailRecalc handler on the line (credit memos have none); Recalc<Doc> totals the header.
@@ -39,7 +30,7 @@ Public Class SalesTests
         line("OrderQty") = 10
         doc.BusinessObject.Flush()
         Assert.AreEqual(If(objectName = "CreditMemo", 50D, 125D), CDec(line("Total")))
-        Assert.IsTrue(Enabled(doc, recalc))
+        Assert.IsTrue(ActionEnabled(doc.BusinessObject, recalc, doc.RowView.Row))
         doc.PerformAction(recalc)
         Assert.AreEqual(125D, CDec(line("Total")))
         Assert.AreEqual(CDec(total), CDec(doc.RowView("Total")))
@@ -88,11 +79,11 @@ Public Class SalesTests
     <TestCase("Return", "ReturnHeader", "OrderNumber", "900001", "UnPostReturn")>
     Public Sub PostThenUnPost(ByVal objectName As String, ByVal header As String, ByVal column As String, ByVal number As String, ByVal unpost As String)
         Dim doc As IDataEditState = Open(objectName, header, column, number)
-        Assert.IsFalse(Enabled(doc, unpost))
+        Assert.IsFalse(ActionEnabled(doc.BusinessObject, unpost, doc.RowView.Row))
         doc.PerformAction("PostAction")
         Assert.IsTrue(doc.RowView("Posted"))
-        Assert.IsFalse(Enabled(doc, "PostAction"))
-        Assert.IsTrue(Enabled(doc, unpost))
+        Assert.IsFalse(ActionEnabled(doc.BusinessObject, "PostAction", doc.RowView.Row))
+        Assert.IsTrue(ActionEnabled(doc.BusinessObject, unpost, doc.RowView.Row))
         StringAssert.EndsWith(number & " is already posted.", Assert.Throws(Of StoredProcedureException)(Sub() doc.PerformAction("PostAction")).Message)
         doc.PerformAction(unpost)
         Assert.IsFalse(doc.RowView("Posted"))
@@ -104,14 +95,14 @@ Public Class SalesTests
     <Test>
     Public Sub ReceivedRMAAddsToStock()
         Dim rma As IDataEditState = Open("RMA", "RMAHeader", "PurchaseNumber", "400002")
-        Assert.IsTrue(Enabled(rma, "ReceiveRMA"))
+        Assert.IsTrue(ActionEnabled(rma.BusinessObject, "ReceiveRMA", rma.RowView.Row))
         rma.PerformAction("ReceiveRMA")
         Assert.IsTrue(rma.RowView("Received"))
         Assert.AreEqual(2.0, rma.BusinessObject.DataSet.Tables("RMADetail").Rows(0)("ReceivedQty"))
         Dim stock As DataRow = rma.BusinessObject.DataSet.Tables("InventoryByWarehouse").Select("ItemID = 'GADGET' AND WarehouseID = 'MAIN' AND WarehouseBinID = 'A2'")(0)
         Assert.AreEqual(22.0, stock("QtyOnHand"))
         StringAssert.EndsWith("is already received.", Assert.Throws(Of StoredProcedureException)(Sub() rma.PerformAction("ReceiveRMA")).Message)
-        Assert.IsFalse(Enabled(rma, "UnPostRMA"))
+        Assert.IsFalse(ActionEnabled(rma.BusinessObject, "UnPostRMA", rma.RowView.Row))
         StringAssert.EndsWith("is received and cannot be unposted.", Assert.Throws(Of StoredProcedureException)(Sub() rma.PerformAction("UnPostRMA")).Message)
         Dim unposted As IDataEditState = Open("RMA", "RMAHeader", "PurchaseNumber", "400001")
         StringAssert.EndsWith("must be posted before it is received.", Assert.Throws(Of StoredProcedureException)(Sub() unposted.PerformAction("ReceiveRMA")).Message)
@@ -144,7 +135,7 @@ Public Class SalesTests
     <Test>
     Public Sub OrderOnHoldIsReleased()
         Dim order As IDataEditState = OpenOrder("100006")
-        Assert.IsTrue(Enabled(order, "ReleaseOrderOnHold"))
+        Assert.IsTrue(ActionEnabled(order.BusinessObject, "ReleaseOrderOnHold", order.RowView.Row))
         order.PerformAction("ReleaseOrderOnHold")
         Assert.IsFalse(order.RowView("OnHold"))
         StringAssert.EndsWith("100006 is not on hold.", Assert.Throws(Of StoredProcedureException)(Sub() order.PerformAction("ReleaseOrderOnHold")).Message)

@@ -43,4 +43,70 @@ Public Module TestServer
     Public Function OpenList(ByVal objectName As String, ByVal table As String) As IDataEditState
         Return EditFacade.Root.GetChildState(New DBDataKey(objectName, table, DBTableType.List))
     End Function
+
+    ''' <summary>A stored record as DB.GetBusinessObject loads it for editing (the first record when key is Nothing).</summary>
+    Public Function LoadRecord(ByVal objectName As String, ByVal key As FilterSet) As IBusinessObject
+        Return DB.GetBusinessObject(objectName, key, DBTableType.EditView, DBTableMode.Existing)
+    End Function
+
+    ''' <summary>Column values for a view's AddNew/ExecuteUpdate, given as name, value, name, value, ...</summary>
+    Public Function Pairs(ByVal ParamArray kv() As Object) As Hashtable
+        Dim h As New Hashtable
+        For i As Integer = 0 To kv.Length - 1 Step 2
+            h(kv(i)) = kv(i + 1)
+        Next
+        Return h
+    End Function
+
+    ''' <summary>Whether the object's action would be enabled on the row (by default its first header row).</summary>
+    Public Function ActionEnabled(ByVal bo As IBusinessObject, ByVal action As String, Optional ByVal row As DataRow = Nothing) As Boolean
+        Return bo.Actions.Single(Function(a) a.Name = action).ShouldEnable(bo, If(row, bo.DataSet.Tables(0).Rows(0)))
+    End Function
+
+    Public Function OrderNumbers(ByVal rows As IEnumerable) As String()
+        Return rows.Cast(Of DataRowView)().Select(Function(r) CStr(r("OrderNumber"))).ToArray()
+    End Function
+
+    Public Function FreePort() As Integer
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+        Return port
+    End Function
+
+    ''' <summary>Starts a stand-in program under Mono and waits for the line it writes once it listens.</summary>
+    Public Function StartStandIn(ByVal exe As String, ByVal args As String, ByVal what As String) As Diagnostics.Process
+        Dim info As New Diagnostics.ProcessStartInfo("mono", """" & exe & """ " & args) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim p As Diagnostics.Process = Diagnostics.Process.Start(info)
+        Assert.IsNotNull(p.StandardOutput.ReadLine(), what & " did not start")
+        Return p
+    End Function
+
+    ''' <summary>
+    ''' Lays out an ASP.NET site in folder as the client's web pages run in - the test's assemblies in bin, a web.config
+    ''' with UseDirectDataAccessor "false", WebServicesBase and the extra appSettings - and makes a T in its domain.
+    ''' </summary>
+    Public Function ClientSite(Of T)(ByVal folder As String, ByVal webServicesBase As String, ByVal ParamArray extra() As Xml.Linq.XElement) As T
+        IO.Directory.CreateDirectory(IO.Path.Combine(folder, "bin"))
+        For Each f As String In IO.Directory.GetFiles(TestContext.CurrentContext.TestDirectory, "*.dll")
+            IO.File.Copy(f, IO.Path.Combine(folder, "bin", IO.Path.GetFileName(f)))
+        Next
+        Dim config = <configuration><appSettings>
+                                        <add key="UseDirectDataAccessor" value="false"/>
+                                        <add key="WebServicesBase" value=<%= webServicesBase %>/>
+                                        <%= extra %>
+                                    </appSettings></configuration>
+        config.Save(IO.Path.Combine(folder, "web.config"))
+        Return CType(System.Web.Hosting.ApplicationHost.CreateApplicationHost(GetType(T), "/", folder), T)
+    End Function
 End Module
+
+''' <summary>A fixture whose every test starts on a new database, logged in as ADMIN.</summary>
+Public MustInherit Class ServerFixture
+    <SetUp>
+    Public Sub ResetAndLogIn()
+        ResetDatabase()
+        Assert.IsTrue(LogIn())
+    End Sub
+End Class

@@ -7,16 +7,7 @@ Imports EnterpriseCommon.Core
 
 <TestFixture>
 Public Class ServerTests
-
-    <SetUp>
-    Public Sub SetUp()
-        ResetDatabase()
-        Assert.IsTrue(LogIn())
-    End Sub
-
-    Private Shared Function Numbers(ByVal rows As IEnumerable) As String()
-        Return rows.Cast(Of DataRowView)().Select(Function(r) CStr(r("OrderNumber"))).ToArray()
-    End Function
+    Inherits ServerFixture
 
     <Test>
     Public Sub LogInChecksThePassword()
@@ -34,9 +25,9 @@ Public Class ServerTests
         Dim list As IDataEditState = OpenList("Order", "OrderHeader")
         Dim view As IView = ViewFacade.CreateView(list, "OrderHeader")
         Dim approx As Integer
-        Assert.AreEqual({"100007", "100006", "100005"}, Numbers(view.ExecuteSelect("OrderNumber DESC", 0, 3, approx)))
-        Assert.AreEqual({"100004", "100003", "100002"}, Numbers(view.ExecuteSelect("OrderNumber DESC", 3, 3, approx)))
-        Assert.AreEqual({"100001", "100002", "100003"}, Numbers(view.ExecuteSelect("OrderNumber", 0, 3, approx)))
+        Assert.AreEqual({"100007", "100006", "100005"}, OrderNumbers(view.ExecuteSelect("OrderNumber DESC", 0, 3, approx)))
+        Assert.AreEqual({"100004", "100003", "100002"}, OrderNumbers(view.ExecuteSelect("OrderNumber DESC", 3, 3, approx)))
+        Assert.AreEqual({"100001", "100002", "100003"}, OrderNumbers(view.ExecuteSelect("OrderNumber", 0, 3, approx)))
         Assert.AreEqual(7, list.BusinessObject.DataPump.GetPositionInfo("OrderHeader").ApproxRecords)
         Assert.Throws(Of ArgumentException)(Sub() view.ExecuteSelect("OrderNumber; DROP TABLE x", 0, 3, approx))
     End Sub
@@ -47,7 +38,7 @@ Public Class ServerTests
         Assert.AreEqual(3, order.BusinessObject.DataSet.Tables("OrderDetail").Rows.Count)
         order.RowView("Notes") = "call before delivery"
         order.Accept()
-        Dim again As IBusinessObject = DB.GetBusinessObject("Order", RecordKey("OrderNumber", "100003"), DBTableType.EditView, DBTableMode.Existing)
+        Dim again As IBusinessObject = LoadRecord("Order", RecordKey("OrderNumber", "100003"))
         Assert.AreEqual("call before delivery", again.DataSet.Tables("OrderHeader").Rows(0)("Notes"))
     End Sub
 
@@ -61,7 +52,7 @@ Public Class ServerTests
         ViewFacade.CreateView(order, "OrderDetail").AddNew(line)
         order.Flush()
         Assert.AreEqual("100008", order.Key.FilterSet("OrderNumber"))
-        Dim saved As IBusinessObject = DB.GetBusinessObject("Order", RecordKey("OrderNumber", "100008"), DBTableType.EditView, DBTableMode.Existing)
+        Dim saved As IBusinessObject = LoadRecord("Order", RecordKey("OrderNumber", "100008"))
         Assert.AreEqual("ACME", saved.DataSet.Tables("OrderHeader").Rows(0)("CustomerID"))
         Assert.AreEqual("WIDGET", saved.DataSet.Tables("OrderDetail").Rows(0)("ItemID"))
     End Sub
@@ -73,7 +64,7 @@ Public Class ServerTests
         Dim approx As Integer
         view.ExecuteSelect("OrderNumber", 0, 3, approx)
         Assert.AreEqual(1, view.ExecuteDelete(RecordKey("OrderNumber", "100001")))
-        Assert.AreEqual({"100002", "100003", "100004"}, Numbers(view.ExecuteSelect("OrderNumber", 0, 3, approx)))
+        Assert.AreEqual({"100002", "100003", "100004"}, OrderNumbers(view.ExecuteSelect("OrderNumber", 0, 3, approx)))
         Assert.Throws(Of DataException)(Sub() OpenOrder("100001"))
     End Sub
 
@@ -96,7 +87,7 @@ Public Class ServerTests
 
     <Test>
     Public Sub StoredProceduresRunByName()
-        Dim bo As IBusinessObject = DB.GetBusinessObject("Order", RecordKey("OrderNumber", "100003"), DBTableType.EditView, DBTableMode.Existing)
+        Dim bo As IBusinessObject = LoadRecord("Order", RecordKey("OrderNumber", "100003"))
         Dim args As FilterSet = RecordKey("OrderNumber", "100003")
         args("CommandText") = "UPDATE [OrderHeader] SET Memorize=1 WHERE " & FilterSet.CreateFromPrimaryKey(bo.DataSet.Tables(0).Rows(0)).ToSqlFilter()
         bo.DataPump.ExecuteStoredProc("enterprise.SysExec", Nothing, Nothing, args, Nothing, Nothing, True, 0)

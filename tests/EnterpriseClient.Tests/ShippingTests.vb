@@ -7,17 +7,12 @@ Imports EnterpriseCommon.Core
 ' time). Route 10001 -> 94105 is 8 zone steps (10.00); FedEx adds 1% of the 200.00 declared value.
 <TestFixture>
 Public Class ShippingTests
-    Private server As System.Diagnostics.Process
+    Private server As Diagnostics.Process
 
     <OneTimeSetUp>
     Public Sub StartRateServer()
         Dim port As Integer = New Uri(System.Configuration.ConfigurationManager.AppSettings("FedExRateUrl")).Port
-        Dim info As New System.Diagnostics.ProcessStartInfo("mono",
-            """" & IO.Path.Combine(TestContext.CurrentContext.TestDirectory, "ShippingRates.exe") & """ " & port)
-        info.UseShellExecute = False
-        info.RedirectStandardOutput = True
-        server = System.Diagnostics.Process.Start(info)
-        Assert.IsNotNull(server.StandardOutput.ReadLine(), "rate stand-in did not start on port " & port)
+        server = StartStandIn(IO.Path.Combine(TestContext.CurrentContext.TestDirectory, "ShippingRates.exe"), CStr(port), "rate stand-in on port " & port)
     End Sub
 
     <OneTimeTearDown>
@@ -59,7 +54,7 @@ Public Class ShippingTests
         Assert.IsTrue(LogIn())
         Dim document As EnterpriseClient.Edit.IDataEditState = OpenRecord(objectName, table, RecordKey(numberColumn, number))
         document.PerformAction("Recalc" & objectName & "Shipping")
-        Dim header As DataRow = DB.GetBusinessObject(objectName, RecordKey(numberColumn, number), DBTableType.EditView, DBTableMode.Existing).DataSet.Tables(table).Rows(0)
+        Dim header As DataRow = LoadRecord(objectName, RecordKey(numberColumn, number)).DataSet.Tables(table).Rows(0)
         Assert.AreEqual(freight, CDec(header("Freight")))
         Assert.AreEqual(5D, CDec(header("Handling")))
     End Sub

@@ -9,32 +9,15 @@ Imports EnterpriseCommon.Validation
 
 <TestFixture>
 Public Class ViewsAndStatesTests
-
-    <SetUp>
-    Public Sub SetUp()
-        ResetDatabase()
-        Assert.IsTrue(LogIn())
-    End Sub
+    Inherits ServerFixture
 
     Private Shared Function Rows(ByVal view As IView, ByVal column As String, Optional ByVal sort As String = Nothing) As Object()
         Dim approx As Integer
         Return view.ExecuteSelect(sort, 0, 0, approx).Cast(Of DataRowView)().Select(Function(r) r(column)).ToArray()
     End Function
 
-    Private Shared Function Values(ByVal ParamArray kv() As Object) As Hashtable
-        Dim h As New Hashtable
-        For i As Integer = 0 To kv.Length - 1 Step 2
-            h(kv(i)) = kv(i + 1)
-        Next
-        Return h
-    End Function
-
     Private Shared Function No(ByVal number As String) As FilterSet
         Return RecordKey("OrderNumber", number)
-    End Function
-
-    Private Shared Function Stored(ByVal objectName As String, ByVal key As FilterSet, Optional ByVal table As Integer = 0) As DataTable
-        Return DB.GetBusinessObject(objectName, key, DBTableType.EditView, DBTableMode.Existing).DataSet.Tables(table)
     End Function
 
     ''' <summary>An edit key; ExternalLookup keys name the relation "CustomerID".</summary>
@@ -53,10 +36,10 @@ Public Class ViewsAndStatesTests
         Assert.AreEqual({False, True}, {view.ShouldEnableField("CompanyID"), view.ShouldEnableField("CustomerID")})
         Assert.IsFalse(ViewFacade.CreateView(OpenOrder(), "OrderHeader").ShouldEnableField("OrderNumber"))
         Assert.IsTrue(ViewFacade.CreateView(OpenRecord("Customer", "CustomerInformation"), "CustomerInformation").ShouldEnableField("CustomerID"))
-        Assert.AreEqual(0, view.ExecuteUpdate(No("100004"), Values("Freight", "5")))
-        Assert.AreEqual(1, view.ExecuteUpdate(No("100003"), Values("Freight", "12.5", "ShippingName", Nothing)))
+        Assert.AreEqual(0, view.ExecuteUpdate(No("100004"), Pairs("Freight", "5")))
+        Assert.AreEqual(1, view.ExecuteUpdate(No("100003"), Pairs("Freight", "12.5", "ShippingName", Nothing)))
         Assert.AreEqual({12.5D, DBNull.Value}, {order.RowView("Freight"), order.RowView("ShippingName")})
-        Assert.Throws(Of ValidationException)(Sub() view.ExecuteUpdate(No("100003"), Values("Freight", "lots")))
+        Assert.Throws(Of ValidationException)(Sub() view.ExecuteUpdate(No("100003"), Pairs("Freight", "lots")))
     End Sub
 
     ' "OrderHeader.CustomerID": every customer under an empty choice; "OrderHeader.ShipToID": the ship-tos of the
@@ -78,9 +61,9 @@ Public Class ViewsAndStatesTests
         Dim customer = ViewFacade.CreateView(order, "CustomerInformation")
         Assert.AreEqual({"GLOBEX"}, Rows(customer, "CustomerID"))
         Assert.AreEqual({False, True}, {customer.ShouldEnableField("CustomerID"), customer.ShouldEnableField("CustomerName")})
-        Assert.AreEqual(1, customer.ExecuteUpdate(RecordKey("CustomerID", "GLOBEX"), Values("CustomerName", "Globex Corp.")))
+        Assert.AreEqual(1, customer.ExecuteUpdate(RecordKey("CustomerID", "GLOBEX"), Pairs("CustomerName", "Globex Corp.")))
         order.Accept()
-        Assert.AreEqual("Globex Corp.", Stored("Customer", RecordKey("CustomerID", "GLOBEX")).Rows(0)("CustomerName"))
+        Assert.AreEqual("Globex Corp.", LoadRecord("Customer", RecordKey("CustomerID", "GLOBEX")).DataSet.Tables(0).Rows(0)("CustomerName"))
         Dim financials = ViewFacade.CreateView(OpenRecord("Customer", "CustomerInformation", RecordKey("CustomerID", "GLOBEX")), "*CustomerFinancials")
         Assert.AreEqual({5000D}, Rows(financials, "CreditLimit"))
     End Sub
@@ -90,16 +73,16 @@ Public Class ViewsAndStatesTests
     Public Sub GridRowsAreUpdatedInPlace()
         Dim list = ViewFacade.CreateView(OpenList("Order", "OrderHeader"), "OrderHeader")
         Rows(list, "OrderNumber")
-        Assert.AreEqual(1, list.ExecuteUpdate(No("100002"), Values("Notes", "rush")))
-        Assert.AreEqual("rush", Stored("Order", No("100002")).Rows(0)("Notes"))
+        Assert.AreEqual(1, list.ExecuteUpdate(No("100002"), Pairs("Notes", "rush")))
+        Assert.AreEqual("rush", LoadRecord("Order", No("100002")).DataSet.Tables(0).Rows(0)("Notes"))
         Dim order = OpenOrder("100003")
         Dim lines = ViewFacade.CreateView(order, "OrderDetail")
         Assert.AreEqual({"WIDGET", "SERVICE", "GADGET"}, Rows(lines, "ItemID", "ItemID DESC"))
         Dim line = No("100003")
         line("OrderLineNumber") = 3
-        Assert.AreEqual(1, lines.ExecuteUpdate(line, Values("OrderQty", 5.0, "Description", Nothing)))
+        Assert.AreEqual(1, lines.ExecuteUpdate(line, Pairs("OrderQty", 5.0, "Description", Nothing)))
         order.Accept()
-        Dim saved = Stored("Order", No("100003"), 1).Select("", "OrderLineNumber")
+        Dim saved = LoadRecord("Order", No("100003")).DataSet.Tables(1).Select("", "OrderLineNumber")
         Assert.AreEqual({3, 5.0, DBNull.Value}, {saved.Length, saved(2)("OrderQty"), saved(2)("Description")})
     End Sub
 
@@ -112,14 +95,14 @@ Public Class ViewsAndStatesTests
         Dim view = ViewFacade.CreateView(line, "OrderDetail")
         Assert.AreEqual({"GADGET"}, Rows(view, "ItemID"))
         Assert.AreEqual({False, True}, {view.ShouldEnableField("OrderNumber"), view.ShouldEnableField("OrderQty")})
-        view.ExecuteUpdate(New Hashtable, Values("OrderQty", "3"))
+        view.ExecuteUpdate(New Hashtable, Pairs("OrderQty", "3"))
         Assert.Throws(Of InternalErrorException)(Sub() line.Flush())
         line.Accept()
         Dim added = order.GetChildState(Key("Order", "OrderDetail", EditMode.Plain))
         added.RowView("ItemID") = "MANUAL"
         added.Accept()
         order.Accept()
-        Dim saved = Stored("Order", No("100003"), 1).Select("", "OrderLineNumber")
+        Dim saved = LoadRecord("Order", No("100003")).DataSet.Tables(1).Select("", "OrderLineNumber")
         Assert.AreEqual({"WIDGET", "GADGET", "SERVICE", "MANUAL"}, saved.Select(Function(r) r("ItemID")).ToArray())
         Assert.AreEqual(3.0, saved(1)("OrderQty"))
     End Sub
@@ -159,7 +142,7 @@ Public Class ViewsAndStatesTests
         shipTo.Accept()
         Dim row = cust.BusinessObject.DataSet.Tables("CustomerShipToLocations").Select("ShipToID = 'DOCK'").Single()
         Assert.AreEqual({"Acme dock", DataRowState.Unchanged}, {row("ShipToName"), row.RowState})
-        Assert.AreEqual(1, Stored("Customer", RecordKey("CustomerID", "ACME"), 1).Select("ShipToID = 'DOCK'").Length)
+        Assert.AreEqual(1, LoadRecord("Customer", RecordKey("CustomerID", "ACME")).DataSet.Tables(1).Select("ShipToID = 'DOCK'").Length)
     End Sub
 
     ' A list runs an action on the loaded rows it names (others are skipped), reloads, and flushes its open records.
@@ -170,11 +153,11 @@ Public Class ViewsAndStatesTests
         ViewFacade.CreateView(list, "OrderHeader").ExecuteSelect("OrderNumber DESC", 0, 3, approx)
         list.PerformAction("PostAction", {No("100005"), No("100007"), No("100003")})
         Assert.AreEqual({True, False, True}, list.DataView.Cast(Of DataRowView)().Select(Function(r) r("Posted")).ToArray())
-        Assert.IsFalse(Stored("Order", No("100003")).Rows(0)("Posted"))
+        Assert.IsFalse(LoadRecord("Order", No("100003")).DataSet.Tables(0).Rows(0)("Posted"))
         Dim order = list.GetChildState(New DBDataKey("Order", "OrderHeader", DBTableType.Extension) With {.FilterSet = No("100006")})
         order.RowView("Notes") = "from the list"
         list.Flush()
-        Assert.AreEqual("from the list", Stored("Order", No("100006")).Rows(0)("Notes"))
+        Assert.AreEqual("from the list", LoadRecord("Order", No("100006")).DataSet.Tables(0).Rows(0)("Notes"))
     End Sub
 
     ' Reject drops the state and its edits; PartialAccept saves the order and its open line and keeps both states; an
@@ -190,7 +173,7 @@ Public Class ViewsAndStatesTests
         Dim line = order.GetChildState(Key("Order", "OrderDetail", EditMode.Plain, FilterSet.CreateFromPrimaryKey(order.BusinessObject.DataSet.Tables(1).Rows(0))))
         line.RowView("OrderQty") = 7.0
         order.PartialAccept()
-        Assert.AreEqual({"kept", 7.0}, {Stored("Order", No("100003")).Rows(0)("Notes"), Stored("Order", No("100003"), 1).Rows(0)("OrderQty")})
+        Assert.AreEqual({"kept", 7.0}, {LoadRecord("Order", No("100003")).DataSet.Tables(0).Rows(0)("Notes"), LoadRecord("Order", No("100003")).DataSet.Tables(1).Rows(0)("OrderQty")})
         Assert.AreSame(order, OpenOrder("100003"))
         Assert.AreEqual({line}, order.Children)
         Dim cust = OpenRecord("Customer", "CustomerInformation")

@@ -10,7 +10,7 @@ Imports EnterpriseCommon.Core
 
 <TestFixture>
 Public Class WebServiceTests
-    Private m_Host As System.Diagnostics.Process
+    Private m_Host As Diagnostics.Process
     Private m_Site As String
     Private m_Client As Client
 
@@ -32,28 +32,10 @@ Public Class WebServiceTests
         Dim hostDir As String = Path.GetFullPath(Path.Combine(testDir, "..", "..", "..", "..", "..", "stubs", "EnterpriseWS", "Host", "bin",
                                                                   Path.GetFileName(Path.GetDirectoryName(testDir)), "net48"))
         File.Delete(Path.Combine(hostDir, "site", "enterprise.db"))
-        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        probe.Start()
-        Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
-        probe.Stop()
-        Dim info As New System.Diagnostics.ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" {2}", Path.Combine(hostDir, "EnterpriseWSHost.exe"), Path.Combine(hostDir, "site"), port))
-        info.UseShellExecute = False
-        info.RedirectStandardOutput = True
-        m_Host = System.Diagnostics.Process.Start(info)
-        Assert.IsNotNull(m_Host.StandardOutput.ReadLine(), "web-service host did not start")
-
+        Dim port As Integer = FreePort()
+        m_Host = StartStandIn(Path.Combine(hostDir, "EnterpriseWSHost.exe"), """" & Path.Combine(hostDir, "site") & """ " & port, "web-service host")
         m_Site = Path.Combine(Path.GetTempPath(), "ws-client-" & port)
-        Directory.CreateDirectory(Path.Combine(m_Site, "bin"))
-        For Each f As String In Directory.GetFiles(testDir, "*.dll")
-            File.Copy(f, Path.Combine(m_Site, "bin", Path.GetFileName(f)))
-        Next
-        Dim config = <configuration><appSettings>
-                                            <add key="UseDirectDataAccessor" value="false"/>
-                                            <add key="WebServicesBase" value=<%= "http://localhost:" & port & "/" %>/>
-                                            <add key="BlockSize" value="3"/>
-                                        </appSettings></configuration>
-        config.Save(Path.Combine(m_Site, "web.config"))
-        m_Client = CType(System.Web.Hosting.ApplicationHost.CreateApplicationHost(GetType(Client), "/", m_Site), Client)
+        m_Client = ClientSite(Of Client)(m_Site, "http://localhost:" & port & "/", <add key="BlockSize" value="3"/>)
     End Sub
 
     <OneTimeTearDown>
@@ -83,9 +65,8 @@ Public Class WebServiceTests
         m_Client.Run(Sub()
                          Dim view As IView = ViewFacade.CreateView(OpenList("Order", "OrderHeader"), "OrderHeader")
                          Dim approx As Integer
-                         Dim numbers = Function(rows As IEnumerable) rows.Cast(Of DataRowView)().Select(Function(r) CStr(r("OrderNumber"))).ToArray()
-                         Assert.AreEqual({"100001", "100002", "100003"}, numbers(view.ExecuteSelect("OrderNumber", 0, 3, approx)))
-                         Assert.AreEqual({"100004", "100005", "100006"}, numbers(view.ExecuteSelect("OrderNumber", 3, 3, approx)))
+                         Assert.AreEqual({"100001", "100002", "100003"}, OrderNumbers(view.ExecuteSelect("OrderNumber", 0, 3, approx)))
+                         Assert.AreEqual({"100004", "100005", "100006"}, OrderNumbers(view.ExecuteSelect("OrderNumber", 3, 3, approx)))
                      End Sub)
     End Sub
 
@@ -96,7 +77,7 @@ Public Class WebServiceTests
                          Assert.AreEqual(3, order.BusinessObject.DataSet.Tables("OrderDetail").Rows.Count)
                          order.RowView("Notes") = "sent by SOAP"
                          order.Accept()
-                         Dim again As IBusinessObject = DB.GetBusinessObject("Order", RecordKey("OrderNumber", "100003"), DBTableType.EditView, DBTableMode.Existing)
+                         Dim again As IBusinessObject = LoadRecord("Order", RecordKey("OrderNumber", "100003"))
                          Assert.AreEqual("sent by SOAP", again.DataSet.Tables("OrderHeader").Rows(0)("Notes"))
 
                          Dim added As IDataEditState = OpenOrder()
@@ -106,7 +87,7 @@ Public Class WebServiceTests
                          added.Flush()
                          Dim number As String = CStr(added.Key.FilterSet("OrderNumber"))
                          Assert.AreNotEqual("DEFAULT", number)
-                         Dim saved As IBusinessObject = DB.GetBusinessObject("Order", RecordKey("OrderNumber", number), DBTableType.EditView, DBTableMode.Existing)
+                         Dim saved As IBusinessObject = LoadRecord("Order", RecordKey("OrderNumber", number))
                          Assert.AreEqual("ACME", saved.DataSet.Tables("OrderHeader").Rows(0)("CustomerID"))
                      End Sub)
     End Sub

@@ -23,17 +23,8 @@ Public Class WsProxyTests
 
     <Test>
     Public Sub ProxiesCallWebServicesBasePlusTheirFileName()
-        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
+        Dim port As Integer = FreePort()
         Dim site As String = Path.Combine(Path.GetTempPath(), "ws-proxy-" & port)
-        Directory.CreateDirectory(Path.Combine(site, "bin"))
-        For Each f As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
-            File.Copy(f, Path.Combine(site, "bin", Path.GetFileName(f)))
-        Next
-        File.WriteAllText(Path.Combine(site, "web.config"), "<configuration><appSettings><add key=""UseDirectDataAccessor"" value=""false"" />" &
-            "<add key=""WebServicesBase"" value=""http://localhost:" & port & "/ws"" /></appSettings></configuration>")
 
         ' Answers every call with an empty result (an empty array for both methods called).
         Dim http As New HttpListener()
@@ -62,7 +53,7 @@ Public Class WsProxyTests
         server.IsBackground = True
         server.Start()
         Try
-            CType(System.Web.Hosting.ApplicationHost.CreateApplicationHost(GetType(Page), "/", site), Page).CallTwoServices()
+            ClientSite(Of Page)(site, "http://localhost:" & port & "/ws").CallTwoServices()
         Finally
             http.Close()
             server.Join()
