@@ -25,6 +25,8 @@
 ' only when its value changes, so a second run writes nothing and queues no handler.
 ' The ByRef outputs of the detail methods return the line's figures; no caller reads them.
 ' The factor argument (proRateFactor) is used when >= 0; -1 means "not supplied" and gives 1.
+Imports EnterpriseCommon.Util
+
 Namespace EnterpriseCLR.Core
 
     Public Class RecalcHelper
@@ -210,8 +212,7 @@ Namespace EnterpriseCLR.Core
         End Sub
 
         Private Shared Function Num(ByVal row As DataRow, ByVal column As String) As Decimal
-            If Not row.Table.Columns.Contains(column) OrElse IsDBNull(row(column)) Then Return 0
-            Return Convert.ToDecimal(row(column))
+            Return If(row.Table.Columns.Contains(column), DataHelper.ToCurrency(row(column), 0D), 0D)
         End Function
 
         Private Shared Function Money(ByVal value As Decimal) As Decimal

@@ -119,17 +119,18 @@ Namespace Core
         Public Function ToJaggedArray() As String()()
             Dim rows As New List(Of String())
             For Each kv In Me
-                If kv.Value Is Nothing Then
-                    rows.Add(New String() {kv.Key, NothingType, Nothing})
-                ElseIf IsDBNull(kv.Value) Then
-                    rows.Add(New String() {kv.Key, GetType(DBNull).FullName, Nothing})
-                ElseIf TypeOf kv.Value Is Date Then
-                    rows.Add(New String() {kv.Key, GetType(Date).FullName, CDate(kv.Value).ToString("o", CultureInfo.InvariantCulture)})
-                Else
-                    rows.Add(New String() {kv.Key, kv.Value.GetType().FullName, Convert.ToString(kv.Value, CultureInfo.InvariantCulture)})
-                End If
+                Dim w As String() = ToWire(kv.Value)
+                rows.Add(New String() {kv.Key, w(0), w(1)})
             Next
             Return rows.ToArray()
+        End Function
+
+        ''' <summary>One value as {type name, invariant text}, as ToJaggedArray sends it.</summary>
+        Friend Shared Function ToWire(ByVal value As Object) As String()
+            If value Is Nothing Then Return New String() {NothingType, Nothing}
+            If IsDBNull(value) Then Return New String() {GetType(DBNull).FullName, Nothing}
+            If TypeOf value Is Date Then Return New String() {GetType(Date).FullName, CDate(value).ToString("o", CultureInfo.InvariantCulture)}
+            Return New String() {value.GetType().FullName, Convert.ToString(value, CultureInfo.InvariantCulture)}
         End Function
 
         ''' <summary>The inverse of ToJaggedArray; Nothing gives an empty set.</summary>
@@ -142,7 +143,7 @@ Namespace Core
             Return fs
         End Function
 
-        Private Shared Function ParseValue(ByVal typeName As String, ByVal text As String) As Object
+        Friend Shared Function ParseValue(ByVal typeName As String, ByVal text As String) As Object
             If typeName Is Nothing OrElse typeName = NothingType Then Return Nothing
             Dim t As Type = Type.GetType(typeName, True)
             If t Is GetType(DBNull) Then Return DBNull.Value

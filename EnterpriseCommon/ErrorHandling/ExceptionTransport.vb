@@ -79,8 +79,6 @@ Namespace ErrorHandling
 
         Private Shared Function FindType(ByVal name As String) As Type
             If String.IsNullOrEmpty(name) Then Return Nothing
-            Dim known As Type = Exceptions.KnownExceptions.Types.FirstOrDefault(Function(k) k.FullName = name)
-            If known IsNot Nothing Then Return known
             For Each asm In AppDomain.CurrentDomain.GetAssemblies()
                 Dim t As Type = asm.GetType(name, False)
                 If t IsNot Nothing Then Return t

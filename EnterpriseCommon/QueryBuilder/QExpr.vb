@@ -33,12 +33,10 @@ Namespace QueryBuilder
         <XmlArrayItem("Part")> _
         Public Property Wire As String()
             Get
-                Dim fs As New FilterSet
-                fs.Add("v", Value)
-                Return fs.ToJaggedArray()(0).Skip(1).ToArray()
+                Return FilterSet.ToWire(Value)
             End Get
             Set(ByVal v As String())
-                Value = FilterSet.CreateFromJaggedArray(New String()() {New String() {"v", v(0), If(v.Length > 1, v(1), Nothing)}})("v")
+                Value = FilterSet.ParseValue(v(0), If(v.Length > 1, v(1), Nothing))
             End Set
         End Property
 

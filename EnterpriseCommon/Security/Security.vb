@@ -18,7 +18,7 @@ Namespace Security
         Function CanDeleteRow(ByVal row As DataRow) As Boolean
     End Interface
 
-    ''' <summary>All rights, or (ReadOnlyPermissions) select only.</summary>
+    ''' <summary>All rights, or (canUpdate False) select only.</summary>
     Public Class DefaultAccessPermissions
         Implements IAccessPermissions
 
@@ -31,10 +31,6 @@ Namespace Security
         Public Sub New(ByVal canUpdate As Boolean)
             m_CanUpdate = canUpdate
         End Sub
-
-        Public Shared Function ReadOnlyPermissions() As DefaultAccessPermissions
-            Return New DefaultAccessPermissions(False)
-        End Function
 
         Public ReadOnly Property CanSelect() As Boolean Implements IAccessPermissions.CanSelect
             Get
@@ -59,13 +55,13 @@ Namespace Security
 
     ''' <summary>The rights of the logged-in user on an object, from the permissions stored at log-in.</summary>
     Public Class PermissionLoader
-        ''' <summary>Entry True: all rights; False: select only; none (and no "*" entry) or not logged in: AccessDeniedException.</summary>
+        ''' <summary>Entry True: all rights; False: select only; none or not logged in: AccessDeniedException.</summary>
         Public Shared Function Load(ByVal objInfo As ObjectInfo) As IAccessPermissions
             Dim session As SessionData = SessionData.ActiveInstance
             If Not session.LoggedIn Then Throw New AccessDeniedException(objInfo.Name, AccessType.Select, True)
             Dim canUpdate As Boolean
             If session.Permissions IsNot Nothing Then
-                If session.Permissions.TryGetValue(objInfo.Name, canUpdate) OrElse session.Permissions.TryGetValue("*", canUpdate) Then
+                If session.Permissions.TryGetValue(objInfo.Name, canUpdate) Then
                     Return New DefaultAccessPermissions(canUpdate)
                 End If
             End If
