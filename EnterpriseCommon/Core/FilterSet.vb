@@ -32,7 +32,7 @@ Namespace Core
         ''' <summary>An independent copy (the values themselves are shared).</summary>
         Public Function Clone() As FilterSet
             Dim fs As New FilterSet
-            For Each kv In Me
+            For Each kv As KeyValuePair(Of String, Object) In Me
                 fs.Add(kv.Key, kv.Value)
             Next
             Return fs
@@ -41,7 +41,7 @@ Namespace Core
         Public Overrides Function Equals(ByVal obj As Object) As Boolean
             Dim other As FilterSet = TryCast(obj, FilterSet)
             If other Is Nothing OrElse other.Count <> Count Then Return False
-            For Each kv In Me
+            For Each kv As KeyValuePair(Of String, Object) In Me
                 Dim v As Object = Nothing
                 If Not other.TryGetValue(kv.Key, v) Then Return False
                 If Not Object.Equals(kv.Value, v) Then Return False
@@ -51,9 +51,11 @@ Namespace Core
 
         Public Overrides Function GetHashCode() As Integer
             Dim h As Integer = 0
-            For Each kv In Me
+            For Each kv As KeyValuePair(Of String, Object) In Me
                 ' Order-independent, like the comparison; shifts and Xor cannot overflow.
-                h = h Xor ((kv.Key.GetHashCode() << 7) Xor If(kv.Value Is Nothing, 0, kv.Value.GetHashCode()))
+                Dim vh As Integer = 0
+                If kv.Value IsNot Nothing Then vh = kv.Value.GetHashCode()
+                h = h Xor ((kv.Key.GetHashCode() << 7) Xor vh)
             Next
             Return h
         End Function
@@ -84,7 +86,7 @@ Namespace Core
         ''' </summary>
         Public Function ToSqlFilter() As String
             Dim parts As New List(Of String)
-            For Each kv In Me
+            For Each kv As KeyValuePair(Of String, Object) In Me
                 Dim col As String = "[" & kv.Key & "]"
                 If kv.Value Is Nothing OrElse IsDBNull(kv.Value) Then
                     parts.Add(col & " IS NULL")
@@ -99,7 +101,7 @@ Namespace Core
         Public Shared Function SqlLiteral(ByVal value As Object) As String
             Select Case Type.GetTypeCode(value.GetType())
                 Case TypeCode.Boolean
-                    Return If(CBool(value), "true", "false")
+                    Return IIf(CBool(value), "true", "false").ToString()
                 Case TypeCode.Byte, TypeCode.SByte, TypeCode.Int16, TypeCode.UInt16, TypeCode.Int32, TypeCode.UInt32, _
                      TypeCode.Int64, TypeCode.UInt64, TypeCode.Single, TypeCode.Double, TypeCode.Decimal
                     Return Convert.ToString(value, CultureInfo.InvariantCulture)
@@ -118,7 +120,7 @@ Namespace Core
         ''' </summary>
         Public Function ToJaggedArray() As String()()
             Dim rows As New List(Of String())
-            For Each kv In Me
+            For Each kv As KeyValuePair(Of String, Object) In Me
                 Dim w As String() = ToWire(kv.Value)
                 rows.Add(New String() {kv.Key, w(0), w(1)})
             Next
@@ -138,7 +140,11 @@ Namespace Core
             Dim fs As New FilterSet
             If rows Is Nothing Then Return fs
             For Each r As String() In rows
-                fs(r(0)) = ParseValue(If(r.Length > 1, r(1), Nothing), If(r.Length > 2, r(2), Nothing))
+                Dim typeName As String = Nothing
+                Dim text As String = Nothing
+                If r.Length > 1 Then typeName = r(1)
+                If r.Length > 2 Then text = r(2)
+                fs(r(0)) = ParseValue(typeName, text)
             Next
             Return fs
         End Function
@@ -156,9 +162,13 @@ Namespace Core
 
         ''' <summary>"Name=Value&amp;Name=Value", each part URL-escaped: the key a page navigates to.</summary>
         Public Function ToCommandKey() As String
-            Return String.Join("&", Me.Select(Function(kv) Uri.EscapeDataString(kv.Key) & "=" & _
-                Uri.EscapeDataString(If(kv.Value Is Nothing OrElse IsDBNull(kv.Value), "", _
-                    Convert.ToString(kv.Value, CultureInfo.InvariantCulture)))))
+            Dim parts As New List(Of String)
+            For Each kv As KeyValuePair(Of String, Object) In Me
+                Dim text As String = ""
+                If kv.Value IsNot Nothing AndAlso Not IsDBNull(kv.Value) Then text = Convert.ToString(kv.Value, CultureInfo.InvariantCulture)
+                parts.Add(Uri.EscapeDataString(kv.Key) & "=" & Uri.EscapeDataString(text))
+            Next
+            Return String.Join("&", parts)
         End Function
     End Class
 End Namespace

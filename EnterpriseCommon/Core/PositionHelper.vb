@@ -16,17 +16,21 @@ Namespace Core
         End Function
 
         Public Shared Function ToJaggedArray(ByVal infos As Dictionary(Of String, PositionInfo)) As String()()
-            Return infos.Select(Function(kv) New String() {kv.Key, _
-                kv.Value.StartRecord.ToString(CultureInfo.InvariantCulture), _
-                kv.Value.MaxRecords.ToString(CultureInfo.InvariantCulture), _
-                kv.Value.OrderBy, _
-                kv.Value.ApproxRecords.ToString(CultureInfo.InvariantCulture)}).ToArray()
+            Dim rows As New List(Of String())
+            For Each kv As KeyValuePair(Of String, PositionInfo) In infos
+                rows.Add(New String() {kv.Key, _
+                    kv.Value.StartRecord.ToString(CultureInfo.InvariantCulture), _
+                    kv.Value.MaxRecords.ToString(CultureInfo.InvariantCulture), _
+                    kv.Value.OrderBy, _
+                    kv.Value.ApproxRecords.ToString(CultureInfo.InvariantCulture)})
+            Next
+            Return rows.ToArray()
         End Function
 
         Public Shared Function FromJaggedArray(ByVal rows As String()()) As Dictionary(Of String, PositionInfo)
             Dim result As New Dictionary(Of String, PositionInfo)
             If rows Is Nothing Then Return result
-            For Each r In rows
+            For Each r As String() In rows
                 Dim pi As New PositionInfo
                 pi.StartRecord = Integer.Parse(r(1), CultureInfo.InvariantCulture)
                 pi.MaxRecords = Integer.Parse(r(2), CultureInfo.InvariantCulture)
@@ -39,7 +43,7 @@ Namespace Core
 
         ''' <summary>Writes the given values into the pump's own PositionInfo objects.</summary>
         Public Shared Sub ApplyPositionInfos(ByVal pump As IDataPump, ByVal infos As Dictionary(Of String, PositionInfo))
-            For Each kv In infos
+            For Each kv As KeyValuePair(Of String, PositionInfo) In infos
                 Dim pi As PositionInfo = pump.GetPositionInfo(kv.Key)
                 pi.StartRecord = kv.Value.StartRecord
                 pi.MaxRecords = kv.Value.MaxRecords

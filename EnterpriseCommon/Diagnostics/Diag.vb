@@ -6,9 +6,17 @@ Namespace Diagnostics
     Public Module Diag
         ''' <summary>Logs the calling method with its arguments.</summary>
         Public Sub Trace(ByVal ParamArray args() As Object)
-            Dim m = New Global.System.Diagnostics.StackFrame(1).GetMethod()
-            Dim name As String = If(m Is Nothing, "?", If(m.DeclaringType Is Nothing, "", m.DeclaringType.Name & ".") & m.Name)
-            Write("trace", name & "(" & String.Join(", ", args.Select(Function(a) Convert.ToString(a))) & ")")
+            Dim m As Global.System.Reflection.MethodBase = New Global.System.Diagnostics.StackFrame(1).GetMethod()
+            Dim name As String = "?"
+            If m IsNot Nothing Then
+                name = m.Name
+                If m.DeclaringType IsNot Nothing Then name = m.DeclaringType.Name & "." & name
+            End If
+            Dim texts As New List(Of String)
+            For Each a As Object In args
+                texts.Add(Convert.ToString(a))
+            Next
+            Write("trace", name & "(" & String.Join(", ", texts) & ")")
         End Sub
 
         Public Sub Dbg(ByVal format As String, ByVal ParamArray args() As Object)

@@ -54,7 +54,7 @@ Namespace Discovery
             SyncLock s_Assemblies
                 If s_Types Is Nothing Then
                     s_Types = New Dictionary(Of String, Type)(StringComparer.OrdinalIgnoreCase)
-                    For Each asm In s_Assemblies
+                    For Each asm As Assembly In s_Assemblies
                         For Each t As Type In asm.GetTypes()
                             For Each a As LibAttribute In t.GetCustomAttributes(GetType(LibAttribute), False)
                                 Dim key As String = a.Category & "/" & a.Name
@@ -84,7 +84,11 @@ Namespace Discovery
         ''' <summary>One new object per descriptor, in order, each with the descriptor's properties set.</summary>
         Public Function LoadObjects(ByVal descriptors As ObjectDescriptor()) As T()
             If descriptors Is Nothing Then Return New T() {}
-            Return descriptors.Select(Function(d) LoadObject(d)).ToArray()
+            Dim result As New List(Of T)
+            For Each d As ObjectDescriptor In descriptors
+                result.Add(LoadObject(d))
+            Next
+            Return result.ToArray()
         End Function
 
         Private Function LoadObject(ByVal d As ObjectDescriptor) As T
@@ -94,14 +98,19 @@ Namespace Discovery
             End If
             Dim obj As Object = Activator.CreateInstance(type)
             If d.Properties IsNot Nothing Then
-                For Each p In d.Properties
+                For Each p As ObjectProperty In d.Properties
                     ' GetProperties lists a redeclared property of a subclass before its base's.
-                    Dim pi As PropertyInfo = type.GetProperties(BindingFlags.Public Or BindingFlags.Instance).FirstOrDefault( _
-                        Function(x) x.CanWrite AndAlso String.Equals(x.Name, p.Name, StringComparison.OrdinalIgnoreCase))
+                    Dim pi As PropertyInfo = Nothing
+                    For Each x As PropertyInfo In type.GetProperties(BindingFlags.Public Or BindingFlags.Instance)
+                        If x.CanWrite AndAlso String.Equals(x.Name, p.Name, StringComparison.OrdinalIgnoreCase) Then
+                            pi = x
+                            Exit For
+                        End If
+                    Next
                     If pi Is Nothing Then
                         Throw New InvalidOperationException(String.Format("{0} ""{1}"" ({2}) has no settable property {3}", m_Category, d.Name, type.FullName, p.Name))
                     End If
-                    pi.SetValue(obj, ConvertValue(If(p.Value, ""), pi.PropertyType), Nothing)
+                    pi.SetValue(obj, ConvertValue(IIf(p.Value Is Nothing, "", p.Value).ToString(), pi.PropertyType), Nothing)
                 Next
             End If
             Return CType(obj, T)
@@ -112,8 +121,10 @@ Namespace Discovery
             If target.IsEnum Then Return [Enum].Parse(target, text.Trim(), True)
             If target Is GetType(Boolean) Then
                 Select Case text.Trim().ToLowerInvariant()
-                    Case "true", "1", "yes" : Return True
-                    Case "false", "0", "no", "" : Return False
+                    Case "true", "1", "yes"
+                        Return True
+                    Case "false", "0", "no", ""
+                        Return False
                 End Select
             End If
             Return Convert.ChangeType(text.Trim(), target, CultureInfo.InvariantCulture)

@@ -20,18 +20,20 @@ Namespace ErrorHandling
             detail.AppendChild(e)
             AddText(e, "Message", Nothing, ex.Message)
             If TypeOf ex Is AccessDeniedException Then
-                Dim a = DirectCast(ex, AccessDeniedException)
+                Dim a As AccessDeniedException = DirectCast(ex, AccessDeniedException)
                 AddText(e, "Field", "ObjectName", a.ObjectName)
                 AddText(e, "Field", "Access", a.Access.ToString())
                 AddText(e, "Field", "ObjectWide", a.ObjectWide.ToString())
             ElseIf TypeOf ex Is ValidationException Then
-                Dim v = DirectCast(ex, ValidationException)
+                Dim v As ValidationException = DirectCast(ex, ValidationException)
                 AddText(e, "Field", "DetailMessage", v.DetailMessage)
                 AddText(e, "Field", "ProblemType", v.ProblemType.ToString())
                 AddText(e, "Field", "TableName", v.TableName)
-                For Each f In If(v.FieldNames, New String() {})
-                    AddText(e, "Field", "FieldName", f)
-                Next
+                If v.FieldNames IsNot Nothing Then
+                    For Each f As String In v.FieldNames
+                        AddText(e, "Field", "FieldName", f)
+                    Next
+                End If
             End If
             Return New SoapException(ex.Message, SoapException.ServerFaultCode, "", detail, ex)
         End Function
@@ -39,7 +41,7 @@ Namespace ErrorHandling
         Private Shared Sub AddText(ByVal parent As XmlElement, ByVal tag As String, ByVal name As String, ByVal text As String)
             Dim c As XmlElement = parent.OwnerDocument.CreateElement(tag)
             If name IsNot Nothing Then c.SetAttribute("name", name)
-            c.InnerText = If(text, "")
+            c.InnerText = IIf(text Is Nothing, "", text).ToString()
             parent.AppendChild(c)
         End Sub
 
@@ -53,21 +55,26 @@ Namespace ErrorHandling
             Dim e As XmlElement = TryCast(soap.Detail.SelectSingleNode("Exception"), XmlElement)
             If e Is Nothing Then Return ex
             Dim typeName As String = e.GetAttribute("type")
-            Dim msgNode = e.SelectSingleNode("Message")
-            Dim message As String = If(msgNode Is Nothing, soap.Message, msgNode.InnerText)
-            Dim field = Function(n As String) As String
-                            Dim f = e.SelectSingleNode("Field[@name='" & n & "']")
-                            Return If(f Is Nothing, Nothing, f.InnerText)
-                        End Function
+            Dim msgNode As XmlNode = e.SelectSingleNode("Message")
+            Dim message As String = soap.Message
+            If msgNode IsNot Nothing Then message = msgNode.InnerText
+            ' Field name to text, the first of a name; a missing name gives Nothing.
+            Dim field As New Hashtable
+            For Each f As XmlElement In e.SelectNodes("Field")
+                If Not field.ContainsKey(f.GetAttribute("name")) Then field(f.GetAttribute("name")) = f.InnerText
+            Next
 
             Select Case typeName
                 Case GetType(AccessDeniedException).FullName
                     Return New AccessDeniedException(field("ObjectName"), CType([Enum].Parse(GetType(AccessType), field("Access")), AccessType), _
                         Boolean.Parse(field("ObjectWide")))
                 Case GetType(ValidationException).FullName
-                    Dim names = e.SelectNodes("Field[@name='FieldName']").Cast(Of XmlNode)().Select(Function(n) n.InnerText).ToArray()
+                    Dim names As New List(Of String)
+                    For Each n As XmlNode In e.SelectNodes("Field[@name='FieldName']")
+                        names.Add(n.InnerText)
+                    Next
                     Return New ValidationException(Nothing, field("DetailMessage"), CType([Enum].Parse(GetType(ProblemType), field("ProblemType")), ProblemType), _
-                        field("TableName"), names)
+                        field("TableName"), names.ToArray())
             End Select
             ' Any other exception type (StoredProcedureException...) is rebuilt from its message when it is known here.
             Dim t As Type = FindType(typeName)
@@ -79,7 +86,7 @@ Namespace ErrorHandling
 
         Private Shared Function FindType(ByVal name As String) As Type
             If String.IsNullOrEmpty(name) Then Return Nothing
-            For Each asm In AppDomain.CurrentDomain.GetAssemblies()
+            For Each asm As System.Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
                 Dim t As Type = asm.GetType(name, False)
                 If t IsNot Nothing Then Return t
             Next

@@ -14,7 +14,10 @@ Namespace Meta
         ''' <summary>The table of that name, or Nothing.</summary>
         Public Function GetTableInfo(ByVal name As String) As TableInfo
             If Tables Is Nothing Then Return Nothing
-            Return Tables.FirstOrDefault(Function(t) String.Equals(t.Name, name, StringComparison.OrdinalIgnoreCase))
+            For Each t As TableInfo In Tables
+                If String.Equals(t.Name, name, StringComparison.OrdinalIgnoreCase) Then Return t
+            Next
+            Return Nothing
         End Function
     End Class
 
@@ -36,21 +39,28 @@ Namespace Meta
 
         Public Function GetLookupRelationInfo(ByVal name As String) As LookupRelationInfo
             If LookupRelations Is Nothing Then Return Nothing
-            Return LookupRelations.FirstOrDefault(Function(r) String.Equals(r.Name, name, StringComparison.OrdinalIgnoreCase))
+            For Each r As LookupRelationInfo In LookupRelations
+                If String.Equals(r.Name, name, StringComparison.OrdinalIgnoreCase) Then Return r
+            Next
+            Return Nothing
         End Function
 
         ''' <summary>The view filter of that name (a leading * included), or Nothing.</summary>
         Public Function GetViewFilterInfo(ByVal name As String) As ViewFilterInfo
             If ViewFilters Is Nothing Then Return Nothing
-            Return ViewFilters.FirstOrDefault(Function(v) String.Equals(v.Name, name, StringComparison.OrdinalIgnoreCase))
+            For Each v As ViewFilterInfo In ViewFilters
+                If String.Equals(v.Name, name, StringComparison.OrdinalIgnoreCase) Then Return v
+            Next
+            Return Nothing
         End Function
 
         ''' <summary>The table to refill when that column changes, or Nothing.</summary>
         Public Function GetLookupTriggerTable(ByVal column As String) As String
             If LookupTriggerFields Is Nothing Then Return Nothing
-            Dim t = LookupTriggerFields.FirstOrDefault(Function(f) String.Equals(f.Field, column, StringComparison.OrdinalIgnoreCase))
-            If t Is Nothing Then Return Nothing
-            Return t.Table
+            For Each t As LookupTriggerFieldInfo In LookupTriggerFields
+                If String.Equals(t.Field, column, StringComparison.OrdinalIgnoreCase) Then Return t.Table
+            Next
+            Return Nothing
         End Function
     End Class
 

@@ -36,7 +36,9 @@ Namespace QueryBuilder
                 Return FilterSet.ToWire(Value)
             End Get
             Set(ByVal v As String())
-                Value = FilterSet.ParseValue(v(0), If(v.Length > 1, v(1), Nothing))
+                Dim text As String = Nothing
+                If v.Length > 1 Then text = v(1)
+                Value = FilterSet.ParseValue(v(0), text)
             End Set
         End Property
 
@@ -92,14 +94,18 @@ Namespace QueryBuilder
         End Sub
 
         Public Sub New(ByVal items As IEnumerable(Of QExpr))
-            Me.Items = items.ToList()
+            Me.Items = New List(Of QExpr)(items)
         End Sub
 
         <XmlArrayItem("Expr")> Public Property Items As List(Of QExpr) = New List(Of QExpr)
 
         ''' <summary>The items in parentheses joined by AND; no item gives "".</summary>
         Public Overrides Function ToString() As String
-            Return String.Join(" AND ", Items.Select(Function(i) "(" & i.ToString() & ")"))
+            Dim parts As New List(Of String)
+            For Each i As QExpr In Items
+                parts.Add("(" & i.ToString() & ")")
+            Next
+            Return String.Join(" AND ", parts)
         End Function
     End Class
 End Namespace

@@ -78,7 +78,7 @@ Namespace Security
         Inherits Exception
 
         Public Sub New(ByVal objectName As String, ByVal access As AccessType, ByVal objectWide As Boolean)
-            MyBase.New(String.Format("{0} access to {1} denied{2}", access, objectName, If(objectWide, "", " for this row")))
+            MyBase.New(String.Format("{0} access to {1} denied{2}", access, objectName, IIf(objectWide, "", " for this row")))
             m_ObjectName = objectName
             m_Access = access
             m_ObjectWide = objectWide

@@ -21,9 +21,12 @@ Namespace Validation
         Public Sub Validate(ByVal row As DataRow) Implements IValidator.Validate
             If row.RowState = DataRowState.Deleted Then Return
             Dim table As DataTable = row.Table
-            Dim nulls = table.Columns.Cast(Of DataColumn)().Where(Function(c) Not c.AllowDBNull AndAlso Not c.AutoIncrement AndAlso IsDBNull(row(c))).ToArray()
-            If nulls.Length > 0 Then
-                Throw New ValidationException("Value required", ProblemType.NullValue, table.TableName, nulls)
+            Dim nulls As New List(Of DataColumn)
+            For Each c As DataColumn In table.Columns
+                If Not c.AllowDBNull AndAlso Not c.AutoIncrement AndAlso IsDBNull(row(c)) Then nulls.Add(c)
+            Next
+            If nulls.Count > 0 Then
+                Throw New ValidationException("Value required", ProblemType.NullValue, table.TableName, nulls.ToArray())
             End If
         End Sub
     End Class
@@ -41,11 +44,20 @@ Namespace Validation
         Inherits Exception
 
         Public Sub New(ByVal detailMessage As String, ByVal problemType As ProblemType, ByVal tableName As String, ByVal columns As DataColumn())
-            Me.New(Nothing, detailMessage, problemType, tableName, columns.Select(Function(c) c.ColumnName).ToArray())
+            Me.New(Nothing, detailMessage, problemType, tableName, ColumnNames(columns))
         End Sub
 
+        ' Me.New must come first in a constructor, so the names are gathered here.
+        Private Shared Function ColumnNames(ByVal columns As DataColumn()) As String()
+            Dim names As New List(Of String)
+            For Each c As DataColumn In columns
+                names.Add(c.ColumnName)
+            Next
+            Return names.ToArray()
+        End Function
+
         Public Sub New(ByVal inner As Exception, ByVal detailMessage As String, ByVal problemType As ProblemType, ByVal tableName As String, ByVal fieldNames As String())
-            MyBase.New(String.Format("{0} ({1}): {2}.{3}", detailMessage, problemType, tableName, String.Join(", ", If(fieldNames, New String() {}))), inner)
+            MyBase.New(String.Format("{0} ({1}): {2}.{3}", detailMessage, problemType, tableName, String.Join(", ", CType(IIf(fieldNames Is Nothing, New String() {}, fieldNames), String()))), inner)
             m_DetailMessage = detailMessage
             m_ProblemType = problemType
             m_TableName = tableName
