@@ -25,14 +25,22 @@ Public Class DataPumpService
 
     ''' <summary>The set column defaults as {"Table.Column", invariant value} rows (WsDataPump.ApplyDefaultValues).</summary>
     Private Shared Function Defaults(ByVal ds As DataSet) As String()()
-        Return (From t As DataTable In ds.Tables, c As DataColumn In t.Columns
-                Where Not IsDBNull(c.DefaultValue)
-                Select New String() {t.TableName & "." & c.ColumnName, Convert.ToString(c.DefaultValue, CultureInfo.InvariantCulture)}).ToArray()
+        Dim rows As New List(Of String())
+        For Each t As DataTable In ds.Tables
+            For Each c As DataColumn In t.Columns
+                If Not IsDBNull(c.DefaultValue) Then rows.Add(New String() {t.TableName & "." & c.ColumnName, Convert.ToString(c.DefaultValue, CultureInfo.InvariantCulture)})
+            Next
+        Next
+        Return rows.ToArray()
     End Function
 
     <WebMethod(EnableSession:=True)>
     Public Function GetFilters(ByVal objectName As String, ByVal isList As Boolean) As Xml.XmlElement
-        Return Run(Function() SimpleXmlSerializer.Serialize(Of FilterInfo())(Pump(objectName, isList, Nothing).Filters))
+        Try
+            Return SimpleXmlSerializer.Serialize(Of FilterInfo())(Pump(objectName, isList, Nothing).Filters)
+        Catch ex As Exception
+            Throw Fault(ex)
+        End Try
     End Function
 
     ''' <summary>
@@ -47,7 +55,8 @@ Public Class DataPumpService
             p.ExtraFilters = ToFilterSet(extraFilters)
             If searchExpr IsNot Nothing Then p.SearchExpr = SimpleXmlSerializer.Deserialize(Of QExpr)(searchExpr)
             PositionHelper.ApplyPositionInfos(p, PositionHelper.FromJaggedArray(positionHeader))
-            Dim ds As DataSet = If(deltaDS, Accessor.GetSchema(objectName, TableType(isList)))
+            Dim ds As DataSet = deltaDS
+            If ds Is Nothing Then ds = Accessor.GetSchema(objectName, TableType(isList))
             p.Fill(ds, lookupOnly, tableToFill)
             positionHeader = PositionHelper.ToJaggedArray(PositionHelper.GrabPositionInfos(p, ds))
             defValues = Defaults(ds)
@@ -59,17 +68,23 @@ Public Class DataPumpService
 
     <WebMethod(EnableSession:=True)>
     Public Function GetDefaultValues(ByVal objectName As String, ByVal isList As Boolean, ByVal sessionFilters As String()()) As String()()
-        Return Run(Function()
-                       Dim ds As DataSet = Accessor.GetSchema(objectName, TableType(isList))
-                       Pump(objectName, isList, sessionFilters).PopulateDefaultValues(ds)
-                       Return Defaults(ds)
-                   End Function)
+        Try
+            Dim ds As DataSet = Accessor.GetSchema(objectName, TableType(isList))
+            Pump(objectName, isList, sessionFilters).PopulateDefaultValues(ds)
+            Return Defaults(ds)
+        Catch ex As Exception
+            Throw Fault(ex)
+        End Try
     End Function
 
     ''' <summary>Saves the client's changes and returns the saved rows (server values, new keys).</summary>
     <WebMethod(EnableSession:=True)>
     Public Function Update(ByVal objectName As String, ByVal isList As Boolean, ByVal deltaDS As DataSet) As DataSet
-        Return Run(Function() Pump(objectName, isList, Nothing).Update(deltaDS, False))
+        Try
+            Return Pump(objectName, isList, Nothing).Update(deltaDS, False)
+        Catch ex As Exception
+            Throw Fault(ex)
+        End Try
     End Function
 
     <WebMethod(EnableSession:=True)>

@@ -5,6 +5,10 @@ Public Class LockService
 
     <WebMethod(EnableSession:=True)>
     Public Function Lock(ByVal key As String()(), ByVal objectName As String, ByVal tableName As String, ByVal userName As String, ByVal lockOn As Boolean) As Boolean
-        Return Run(Function() Accessor.GetLocker(ToFilterSet(key), objectName, tableName, userName).Lock(lockOn))
+        Try
+            Return Accessor.GetLocker(ToFilterSet(key), objectName, tableName, userName).Lock(lockOn)
+        Catch ex As Exception
+            Throw Fault(ex)
+        End Try
     End Function
 End Class

@@ -8,16 +8,28 @@ Public Class MetaInfoService
 
     <WebMethod(EnableSession:=True)>
     Public Function GetObjectInfo(ByVal objectName As String) As Xml.XmlElement
-        Return Run(Function() SimpleXmlSerializer.Serialize(Of ObjectInfo)(Accessor.GetObjectInfo(objectName)))
+        Try
+            Return SimpleXmlSerializer.Serialize(Of ObjectInfo)(Accessor.GetObjectInfo(objectName))
+        Catch ex As Exception
+            Throw Fault(ex)
+        End Try
     End Function
 
     <WebMethod(EnableSession:=True)>
     Public Function GetSchema(ByVal objectName As String, ByVal isList As Boolean) As DataSet
-        Return Run(Function() Accessor.GetSchema(objectName, TableType(isList)))
+        Try
+            Return Accessor.GetSchema(objectName, TableType(isList))
+        Catch ex As Exception
+            Throw Fault(ex)
+        End Try
     End Function
 
     <WebMethod(EnableSession:=True)>
     Public Function GetObjectNames() As String()
-        Return Run(Function() Accessor.GetObjectNames())
+        Try
+            Return Accessor.GetObjectNames()
+        Catch ex As Exception
+            Throw Fault(ex)
+        End Try
     End Function
 End Class

@@ -15,29 +15,15 @@ Friend Module ServerLink
     Public ReadOnly Accessor As IDataAccessor = New EnterpriseServer.Security.RestrictedDataAccessor With {
         .DataAccessor = New EnterpriseServer.Core.ServerDataAccessor}
 
-    ''' <summary>Runs a web method's body; an exception leaves as the fault the client's UnwrapException reverses.</summary>
-    Public Function Run(Of T)(ByVal body As Func(Of T)) As T
-        Try
-            Return body()
-        Catch ex As Exception
-            Throw Fault(ex)
-        End Try
-    End Function
-
-    Public Sub Run(ByVal body As Action)
-        Run(Function()
-                body()
-                Return True
-            End Function)
-    End Sub
-
+    ''' <summary>The fault a web method throws for an exception; the client's UnwrapException reverses it.</summary>
     Public Function Fault(ByVal ex As Exception) As SoapException
         Return EnterpriseCommon.ErrorHandling.ExceptionTransport.CreateSoapException(ex)
     End Function
 
     ''' <summary>isList on the wire is "type = DBTableType.Table" (src/WS/WsDataAccessor.vb).</summary>
     Public Function TableType(ByVal isList As Boolean) As DBTableType
-        Return If(isList, DBTableType.Table, DBTableType.EditView)
+        If isList Then Return DBTableType.Table
+        Return DBTableType.EditView
     End Function
 
     Public Function ToFilterSet(ByVal jagged As String()()) As FilterSet

@@ -14,25 +14,40 @@ Public Class TranslationService
 
     <WebMethod(EnableSession:=True)>
     Public Function TranslateLabel(ByVal language As String, ByVal labelName As String) As String
-        Return Run(Function() Translator(language).TranslateLabel(labelName))
+        Try
+            Return Translator(language).TranslateLabel(labelName)
+        Catch ex As Exception
+            Throw Fault(ex)
+        End Try
     End Function
 
     ''' <summary>DefValue Nothing is the one-argument Translate (src/WS/WsTranslator.vb).</summary>
     <WebMethod(EnableSession:=True)>
     Public Function Translate(ByVal language As String, ByVal ObjID As String, ByVal DefValue As String) As String
-        Return Run(Function() If(DefValue Is Nothing, Translator(language).Translate(ObjID), Translator(language).Translate(ObjID, DefValue)))
+        Try
+            If DefValue Is Nothing Then Return Translator(language).Translate(ObjID)
+            Return Translator(language).Translate(ObjID, DefValue)
+        Catch ex As Exception
+            Throw Fault(ex)
+        End Try
     End Function
 
     <WebMethod(EnableSession:=True)>
     Public Function TranslateDataSet(ByVal language As String, ByVal ds As DataSet) As DataSet
-        Return Run(Function()
-                       Translator(language).Translate(ds)
-                       Return ds
-                   End Function)
+        Try
+            Translator(language).Translate(ds)
+            Return ds
+        Catch ex As Exception
+            Throw Fault(ex)
+        End Try
     End Function
 
     <WebMethod(EnableSession:=True)>
     Public Function GetLanguageList() As DataSet
-        Return Run(Function() Accessor.GetTranslator().GetLanguageList())
+        Try
+            Return Accessor.GetTranslator().GetLanguageList()
+        Catch ex As Exception
+            Throw Fault(ex)
+        End Try
     End Function
 End Class

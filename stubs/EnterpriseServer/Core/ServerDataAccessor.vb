@@ -22,7 +22,13 @@ Namespace Core
         End Property
 
         Public Function GetObjectNames() As String() Implements IDataAccessor.GetObjectNames
-            Return Directory.GetFiles(MetaDirectory, "*.xml").Select(Function(f) Path.GetFileNameWithoutExtension(f)).OrderBy(Function(n) n).ToArray()
+            Dim files As String() = Directory.GetFiles(MetaDirectory, "*.xml")
+            Dim names(files.Length - 1) As String
+            For i As Integer = 0 To files.Length - 1
+                names(i) = Path.GetFileNameWithoutExtension(files(i))
+            Next
+            Array.Sort(names)
+            Return names
         End Function
 
         Public Function GetObjectInfo(ByVal objectName As String) As ObjectInfo Implements IDataAccessor.GetObjectInfo
@@ -64,13 +70,18 @@ Namespace Core
                 For Each ti As TableInfo In info.Tables
                     If type = DBTableType.List AndAlso ds.Tables.Count > 0 Then Exit For
                     Dim dt As DataTable = ds.Tables.Add(ti.Name)
-                    Dim sqlName As String = If(ti.GetSqlName(), ti.Name)
+                    Dim sqlName As String = ti.GetSqlName()
+                    If sqlName Is Nothing Then sqlName = ti.Name
                     Using cmd As SqliteCommand = Database.NewCommand(cn, Nothing, "SELECT * FROM [" & sqlName & "] LIMIT 0"), r As SqliteDataReader = cmd.ExecuteReader()
                         For i As Integer = 0 To r.FieldCount - 1
                             dt.Columns.Add(r.GetName(i), r.GetFieldType(i))
                         Next
                     End Using
-                    dt.PrimaryKey = Database.KeyColumns(cn, sqlName).Select(Function(c) dt.Columns(c)).ToArray()
+                    Dim key As New List(Of DataColumn)
+                    For Each c As String In Database.KeyColumns(cn, sqlName)
+                        key.Add(dt.Columns(c))
+                    Next
+                    dt.PrimaryKey = key.ToArray()
                     For Each r As DataRow In docNumbers.Select()
                         If String.Equals(CStr(r("TableName")), sqlName, StringComparison.OrdinalIgnoreCase) AndAlso dt.Columns.Contains(CStr(r("ColumnName"))) Then
                             dt.Columns(CStr(r("ColumnName"))).ExtendedProperties(DocNumberInfo.PropertyName) = True
@@ -90,11 +101,16 @@ Namespace Core
             For i As Integer = ds.Tables.Count - 2 To 0 Step -1
                 Dim parent As DataTable = ds.Tables(i)
                 If info.GetTableInfo(parent.TableName).IsLookup OrElse parent.PrimaryKey.Length = 0 Then Continue For
-                If Not parent.PrimaryKey.All(Function(c) child.Columns.Contains(c.ColumnName)) Then Continue For
-                Dim childCols As DataColumn() = parent.PrimaryKey.Select(Function(c) child.Columns(c.ColumnName)).ToArray()
+                Dim childCols(parent.PrimaryKey.Length - 1) As DataColumn
+                Dim hasKey As Boolean = True
+                For k As Integer = 0 To childCols.Length - 1
+                    childCols(k) = child.Columns(parent.PrimaryKey(k).ColumnName)
+                    If childCols(k) Is Nothing Then hasKey = False
+                Next
+                If Not hasKey Then Continue For
                 ds.Relations.Add(parent.TableName & child.TableName, parent.PrimaryKey, childCols)
                 For Each c As DataColumn In child.PrimaryKey
-                    If Not childCols.Contains(c) AndAlso (c.DataType Is GetType(Integer) OrElse c.DataType Is GetType(Long)) Then
+                    If Array.IndexOf(childCols, c) < 0 AndAlso (c.DataType Is GetType(Integer) OrElse c.DataType Is GetType(Long)) Then
                         c.AutoIncrement = True
                         c.AutoIncrementSeed = 1
                     End If

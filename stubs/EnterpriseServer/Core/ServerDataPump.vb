@@ -139,7 +139,7 @@ Namespace Core
                         col.DefaultValue = DateTime.Today
                     ElseIf col.DataType Is GetType(Boolean) Then
                         col.DefaultValue = False
-                    ElseIf IsNumeric(col.DataType) AndAlso Not col.AutoIncrement AndAlso Not dt.PrimaryKey.Contains(col) Then
+                    ElseIf IsNumeric(col.DataType) AndAlso Not col.AutoIncrement AndAlso Array.IndexOf(dt.PrimaryKey, col) < 0 Then
                         col.DefaultValue = Convert.ChangeType(0, col.DataType, CultureInfo.InvariantCulture)
                     End If
                 Next
@@ -153,7 +153,7 @@ Namespace Core
         End Sub
 
         Private Shared Function IsNumeric(ByVal t As Type) As Boolean
-            Return {GetType(Decimal), GetType(Double), GetType(Single), GetType(Integer), GetType(Long), GetType(Short)}.Contains(t)
+            Return Array.IndexOf(New Type() {GetType(Decimal), GetType(Double), GetType(Single), GetType(Integer), GetType(Long), GetType(Short)}, t) >= 0
         End Function
 
 #End Region
@@ -254,12 +254,17 @@ Namespace Core
             Dim key As FilterSet = FilterSet.CreateFromPrimaryKey(row)
             If key.Count = 0 Then Throw New InvalidOperationException("table without primary key: " & table)
             ' The object's detail tables after this one that hold its whole key lose the rows under it.
-            For Each ti As TableInfo In Enumerable.Reverse(m_Info.Tables)
+            For i As Integer = m_Info.Tables.Length - 1 To 0 Step -1
+                Dim ti As TableInfo = m_Info.Tables(i)
                 If String.Equals(ti.Name, table, StringComparison.OrdinalIgnoreCase) Then Exit For
                 If ti.IsLookup Then Continue For
                 Dim detail As String = SqlName(ti.Name)
                 Dim cols As List(Of String) = Database.Columns(cn, detail)
-                If key.Keys.All(Function(k) cols.Contains(k, StringComparer.OrdinalIgnoreCase)) Then
+                Dim hasKey As Boolean = True
+                For Each k As String In key.Keys
+                    If Not HasColumn(cols, k) Then hasKey = False
+                Next
+                If hasKey Then
                     Dim a As New List(Of Object)
                     Database.Execute(cn, tx, "DELETE FROM [" & detail & "]" & Database.Where(cols, a, key), a.ToArray())
                 End If
@@ -269,18 +274,36 @@ Namespace Core
         End Sub
 
         Private Sub Write(ByVal cn As SqliteConnection, ByVal tx As SqliteTransaction, ByVal row As DataRow, ByVal columns As List(Of String))
-            Dim cols As List(Of DataColumn) = row.Table.Columns.Cast(Of DataColumn)().Where(Function(c) columns.Contains(c.ColumnName, StringComparer.OrdinalIgnoreCase)).ToList()
-            Dim args As List(Of Object) = cols.Select(Function(c) row(c)).ToList()
+            Dim args As New List(Of Object)
+            Dim names As New List(Of String)
+            Dim params As New List(Of String)
+            Dim sets As New List(Of String)
+            For Each c As DataColumn In row.Table.Columns
+                If HasColumn(columns, c.ColumnName) Then
+                    names.Add("[" & c.ColumnName & "]")
+                    params.Add("@p" & args.Count)
+                    sets.Add("[" & c.ColumnName & "] = @p" & args.Count)
+                    args.Add(row(c))
+                End If
+            Next
             Dim sql As String
             If row.RowState = DataRowState.Added Then
-                sql = "INSERT INTO [" & SqlName(row.Table.TableName) & "] (" & String.Join(", ", cols.Select(Function(c) "[" & c.ColumnName & "]")) &
-                      ") VALUES (" & String.Join(", ", cols.Select(Function(c, i) "@p" & i)) & ")"
+                sql = "INSERT INTO [" & SqlName(row.Table.TableName) & "] (" & String.Join(", ", names) &
+                      ") VALUES (" & String.Join(", ", params) & ")"
             Else
-                sql = "UPDATE [" & SqlName(row.Table.TableName) & "] SET " & String.Join(", ", cols.Select(Function(c, i) "[" & c.ColumnName & "] = @p" & i)) &
+                sql = "UPDATE [" & SqlName(row.Table.TableName) & "] SET " & String.Join(", ", sets) &
                       KeyWhere(row, DataRowVersion.Original, args)
             End If
             Database.Execute(cn, tx, sql, args.ToArray())
         End Sub
+
+        ''' <summary>Whether the database columns name the column, in any case.</summary>
+        Private Shared Function HasColumn(ByVal columns As List(Of String), ByVal name As String) As Boolean
+            For Each c As String In columns
+                If String.Equals(c, name, StringComparison.OrdinalIgnoreCase) Then Return True
+            Next
+            Return False
+        End Function
 
 #End Region
 

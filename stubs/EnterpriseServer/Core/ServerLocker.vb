@@ -16,8 +16,13 @@ Namespace Core
         Public Sub New(ByVal key As FilterSet, ByVal tableName As String, ByVal userName As String)
             m_Table = tableName
             m_User = userName
-            m_Key = String.Join(";", key.Keys.OrderBy(Function(k) k, StringComparer.OrdinalIgnoreCase) _
-                .Select(Function(k) k & "=" & Convert.ToString(key(k), CultureInfo.InvariantCulture)))
+            Dim names As New List(Of String)(key.Keys)
+            names.Sort(StringComparer.OrdinalIgnoreCase)
+            Dim parts As New List(Of String)
+            For Each k As String In names
+                parts.Add(k & "=" & Convert.ToString(key(k), CultureInfo.InvariantCulture))
+            Next
+            m_Key = String.Join(";", parts)
         End Sub
 
         Public Function Lock(ByVal bLock As Boolean) As Boolean Implements ILocker.Lock

@@ -19,7 +19,12 @@ Namespace Core
 
         Private Shared Function List(ByVal sql As String, ByVal ParamArray args() As Object) As String()
             Using cn As SqliteConnection = Database.Open()
-                Return Database.Query(cn, Nothing, sql, args).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))).ToArray()
+                Dim rows As DataTable = Database.Query(cn, Nothing, sql, args)
+                Dim result(rows.Rows.Count - 1) As String
+                For i As Integer = 0 To rows.Rows.Count - 1
+                    result(i) = CStr(rows.Rows(i)(0))
+                Next
+                Return result
             End Using
         End Function
 
@@ -38,7 +43,7 @@ Namespace Core
         Public Function LogIn(ByVal company As String, ByVal division As String, ByVal department As String, ByVal username As String, ByVal password As String, ByVal machine As String, ByVal ip As String) As Boolean Implements ISecurityManager.LogIn
             LogOut()
             Dim found As String() = List("SELECT EmployeeID FROM PayrollEmployees WHERE CompanyID = @p0 AND DivisionID = @p1 AND DepartmentID = @p2 AND EmployeeID = @p3 AND EmployeePassword = @p4",
-                                         company, division, department, username, If(password, ""))
+                                         company, division, department, username, IIf(password Is Nothing, "", password))
             If found.Length = 0 Then Return False
             Dim s As SessionData = SessionData.ActiveInstance
             s.EmployeeID = found(0)

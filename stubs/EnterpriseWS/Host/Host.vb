@@ -6,6 +6,9 @@ Imports System.Web
 Imports System.Web.Hosting
 
 Module Program
+    ''' <summary>The site's SiteHost, which Serve hands every request to.</summary>
+    Private s_Host As SiteHost
+
     Function Main(ByVal args As String()) As Integer
         Dim siteDir As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "site")
         If args.Length > 0 Then siteDir = args(0)
@@ -14,20 +17,22 @@ Module Program
         siteDir = IO.Path.GetFullPath(siteDir)
 
         ' The site's AppDomain loads SiteHost from the copy of this exe in siteDir/bin.
-        Dim host = CType(ApplicationHost.CreateApplicationHost(GetType(SiteHost), "/", siteDir), SiteHost)
+        s_Host = CType(ApplicationHost.CreateApplicationHost(GetType(SiteHost), "/", siteDir), SiteHost)
         Dim listener As New HttpListener
         listener.Prefixes.Add("http://localhost:" & port & "/")
         listener.Start()
         Console.WriteLine("Serving {0} at http://localhost:{1}/", siteDir, port)
         Do
             Dim ctx As HttpListenerContext = listener.GetContext()
-            Threading.ThreadPool.QueueUserWorkItem(Sub() Serve(host, ctx))
+            Threading.ThreadPool.QueueUserWorkItem(AddressOf Serve, ctx)
         Loop
     End Function
 
-    Private Sub Serve(ByVal host As SiteHost, ByVal ctx As HttpListenerContext)
+    ''' <summary>Answers one request (state: its HttpListenerContext) through the site.</summary>
+    Private Sub Serve(ByVal state As Object)
+        Dim ctx As HttpListenerContext = CType(state, HttpListenerContext)
         Try
-            Dim req = ctx.Request
+            Dim req As HttpListenerRequest = ctx.Request
             Dim headers As New List(Of String())
             For Each name As String In req.Headers.AllKeys
                 headers.Add({name, req.Headers(name)})
@@ -36,15 +41,17 @@ Module Program
             req.InputStream.CopyTo(body)
             Dim path As String = req.Url.AbsolutePath
             Dim query As String = req.Url.Query.TrimStart("?"c)
-            Dim r As SiteResponse = host.Process(req.HttpMethod, path.TrimStart("/"c), query, headers.ToArray(), body.ToArray())
+            Dim r As SiteResponse = s_Host.Process(req.HttpMethod, path.TrimStart("/"c), query, headers.ToArray(), body.ToArray())
 
-            Dim res = ctx.Response
+            Dim res As HttpListenerResponse = ctx.Response
             res.StatusCode = r.Status
             For Each h As String() In r.Headers
                 Select Case h(0).ToLowerInvariant()
                     Case "content-length", "transfer-encoding", "connection", "keep-alive", "server"
-                    Case "content-type" : res.ContentType = h(1)
-                    Case Else : res.Headers.Add(h(0), h(1))
+                    Case "content-type"
+                        res.ContentType = h(1)
+                    Case Else
+                        res.Headers.Add(h(0), h(1))
                 End Select
             Next
             ' Each connection is closed after its response: one left open by a client's second AppDomain was seen to
@@ -123,7 +130,11 @@ Public Class ListenerWorkerRequest
     End Function
 
     Public Overrides Function GetUnknownRequestHeaders() As String()()
-        Return m_Headers.Where(Function(h) GetKnownRequestHeaderIndex(h(0)) < 0).ToArray()
+        Dim unknown As New List(Of String())
+        For Each h As String() In m_Headers
+            If GetKnownRequestHeaderIndex(h(0)) < 0 Then unknown.Add(h)
+        Next
+        Return unknown.ToArray()
     End Function
 
     Public Overrides Function GetPreloadedEntityBody() As Byte()
