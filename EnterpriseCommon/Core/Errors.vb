@@ -1,5 +1,3 @@
-Imports System.Runtime.Serialization
-
 Namespace Core
     ''' <summary>An error whose text a subclass translates through its own translator.</summary>
     <Serializable()> _
@@ -15,9 +13,6 @@ Namespace Core
         Public Sub New(ByVal errorText As String)
             MyBase.New(errorText)
         End Sub
-        Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-            MyBase.New(info, context)
-        End Sub
 
         Public MustOverride Function GetTranslator() As ITranslator
     End Class
@@ -30,9 +25,6 @@ Namespace Core
         Public Sub New(ByVal message As String)
             MyBase.New(message)
         End Sub
-        Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-            MyBase.New(info, context)
-        End Sub
     End Class
 
     ''' <summary>A state the program should never reach.</summary>
@@ -42,9 +34,6 @@ Namespace Core
 
         Public Sub New(ByVal message As String)
             MyBase.New(message)
-        End Sub
-        Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-            MyBase.New(info, context)
         End Sub
     End Class
 End Namespace

@@ -1,5 +1,4 @@
 Imports System.Globalization
-Imports System.Runtime.Serialization
 
 Namespace Core
     ''' <summary>
@@ -11,10 +10,6 @@ Namespace Core
         Inherits Dictionary(Of String, Object)
 
         Public Sub New()
-        End Sub
-
-        Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-            MyBase.New(info, context)
         End Sub
 
         ''' <summary>A missing name gives Nothing; setting adds or replaces.</summary>

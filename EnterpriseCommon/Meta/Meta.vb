@@ -64,8 +64,6 @@ Namespace Meta
     ''' <summary>A filter a list offers to its user.</summary>
     <Serializable()> _
     Public Class FilterInfo
-        <XmlAttribute()> Public Property Name As String
-        <XmlAttribute()> Public Property Field As String
     End Class
 
     ''' <summary>Filters a table's view by the values of the master row.</summary>

@@ -1,12 +1,9 @@
-Imports System.Runtime.Serialization
 Imports EnterpriseCommon.Core
 Imports EnterpriseCommon.Meta
 
 Namespace Security
     Public Enum AccessType
         [Select]
-        Insert
-        Update
         Delete
     End Enum
 
@@ -82,20 +79,6 @@ Namespace Security
             m_ObjectName = objectName
             m_Access = access
             m_ObjectWide = objectWide
-        End Sub
-
-        Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-            MyBase.New(info, context)
-            m_ObjectName = info.GetString("ObjectName")
-            m_Access = CType(info.GetInt32("Access"), AccessType)
-            m_ObjectWide = info.GetBoolean("ObjectWide")
-        End Sub
-
-        Public Overrides Sub GetObjectData(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-            MyBase.GetObjectData(info, context)
-            info.AddValue("ObjectName", m_ObjectName)
-            info.AddValue("Access", CInt(m_Access))
-            info.AddValue("ObjectWide", m_ObjectWide)
         End Sub
 
         Private ReadOnly m_ObjectName As String

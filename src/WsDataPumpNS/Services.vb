@@ -24,22 +24,15 @@ Namespace WsDataPumpNS
     Public Delegate Sub UpdateCompletedEventHandler(ByVal sender As Object, ByVal e As UpdateCompletedEventArgs)
 
     ''' <summary>
-    ''' SOAP client proxy for the data pump service, in the same generated style as the other proxies.
+    ''' SOAP client proxy for the data pump service, written by hand in the style of the other proxies.
     ''' The four ByRef parameters travel both ways: the server's values come back in results(1) and (2).
     ''' </summary>
-    <GeneratedCode("System.Web.Services", "2.0.50727.42"),  _
-     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
      System.ComponentModel.DesignerCategoryAttribute("code"),  _
      System.Web.Services.WebServiceBindingAttribute(Name:="DataPumpServiceSoap", [Namespace]:="http://www.enterprise.example/enterprise-web-services")>  _
     Public Class DataPumpService
         Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
 
-        Private GetFiltersOperationCompleted As System.Threading.SendOrPostCallback
-        Private GetDataSetOperationCompleted As System.Threading.SendOrPostCallback
-        Private GetDefaultValuesOperationCompleted As System.Threading.SendOrPostCallback
-        Private UpdateOperationCompleted As System.Threading.SendOrPostCallback
-        Private ExecuteStoredProcOperationCompleted As System.Threading.SendOrPostCallback
-        Private ExecuteStoredProcReturningDataSetOperationCompleted As System.Threading.SendOrPostCallback
         Private useDefaultCredentialsSetExplicitly As Boolean
 
         Public Sub New()
@@ -77,36 +70,11 @@ Namespace WsDataPumpNS
             End Set
         End Property
 
-        Public Event GetFiltersCompleted As GetFiltersCompletedEventHandler
-        Public Event GetDataSetCompleted As GetDataSetCompletedEventHandler
-        Public Event GetDefaultValuesCompleted As GetDefaultValuesCompletedEventHandler
-        Public Event UpdateCompleted As UpdateCompletedEventHandler
-        Public Event ExecuteStoredProcCompleted As ExecuteStoredProcCompletedEventHandler
-        Public Event ExecuteStoredProcReturningDataSetCompleted As ExecuteStoredProcReturningDataSetCompletedEventHandler
-
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.enterprise.example/enterprise-web-services/GetFilters", RequestNamespace:="http://www.enterprise.example/enterprise-web-services", ResponseNamespace:="http://www.enterprise.example/enterprise-web-services", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
         Public Function GetFilters(ByVal objectName As String, ByVal isList As Boolean) As System.Xml.XmlElement
             Dim results() As Object = Me.Invoke("GetFilters", New Object() {objectName, isList})
             Return CType(results(0),System.Xml.XmlElement)
         End Function
-
-        Public Overloads Sub GetFiltersAsync(ByVal objectName As String, ByVal isList As Boolean)
-            Me.GetFiltersAsync(objectName, isList, Nothing)
-        End Sub
-
-        Public Overloads Sub GetFiltersAsync(ByVal objectName As String, ByVal isList As Boolean, ByVal userState As Object)
-            If (Me.GetFiltersOperationCompleted Is Nothing) Then
-                Me.GetFiltersOperationCompleted = AddressOf Me.OnGetFiltersOperationCompleted
-            End If
-            Me.InvokeAsync("GetFilters", New Object() {objectName, isList}, Me.GetFiltersOperationCompleted, userState)
-        End Sub
-
-        Private Sub OnGetFiltersOperationCompleted(ByVal arg As Object)
-            If (Not (Me.GetFiltersCompletedEvent) Is Nothing) Then
-                Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
-                RaiseEvent GetFiltersCompleted(Me, New GetFiltersCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
-            End If
-        End Sub
 
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.enterprise.example/enterprise-web-services/GetDataSet", RequestNamespace:="http://www.enterprise.example/enterprise-web-services", ResponseNamespace:="http://www.enterprise.example/enterprise-web-services", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
         Public Function GetDataSet(ByVal objectName As String, ByVal isList As Boolean, <System.Xml.Serialization.XmlArrayItemAttribute("ArrayOfString"), System.Xml.Serialization.XmlArrayItemAttribute(NestingLevel:=1)> ByVal sessionFilters As String()(), <System.Xml.Serialization.XmlArrayItemAttribute("ArrayOfString"), System.Xml.Serialization.XmlArrayItemAttribute(NestingLevel:=1)> ByVal formFilters As String()(), ByVal lookupOnly As Boolean, ByVal searchExpr As System.Xml.XmlElement, <System.Xml.Serialization.XmlArrayItemAttribute("ArrayOfString"), System.Xml.Serialization.XmlArrayItemAttribute(NestingLevel:=1)> ByRef defValues As String()(), <System.Xml.Serialization.XmlArrayItemAttribute("ArrayOfString"), System.Xml.Serialization.XmlArrayItemAttribute(NestingLevel:=1)> ByVal extraFilters As String()(), ByVal tableToFill As String, <System.Xml.Serialization.XmlArrayItemAttribute("ArrayOfString"), System.Xml.Serialization.XmlArrayItemAttribute(NestingLevel:=1)> ByRef positionHeader As String()(), ByVal deltaDS As System.Data.DataSet) As System.Data.DataSet
@@ -116,71 +84,17 @@ Namespace WsDataPumpNS
             Return CType(results(0),System.Data.DataSet)
         End Function
 
-        Public Overloads Sub GetDataSetAsync(ByVal objectName As String, ByVal isList As Boolean, ByVal sessionFilters As String()(), ByVal formFilters As String()(), ByVal lookupOnly As Boolean, ByVal searchExpr As System.Xml.XmlElement, ByVal defValues As String()(), ByVal extraFilters As String()(), ByVal tableToFill As String, ByVal positionHeader As String()(), ByVal deltaDS As System.Data.DataSet)
-            Me.GetDataSetAsync(objectName, isList, sessionFilters, formFilters, lookupOnly, searchExpr, defValues, extraFilters, tableToFill, positionHeader, deltaDS, Nothing)
-        End Sub
-
-        Public Overloads Sub GetDataSetAsync(ByVal objectName As String, ByVal isList As Boolean, ByVal sessionFilters As String()(), ByVal formFilters As String()(), ByVal lookupOnly As Boolean, ByVal searchExpr As System.Xml.XmlElement, ByVal defValues As String()(), ByVal extraFilters As String()(), ByVal tableToFill As String, ByVal positionHeader As String()(), ByVal deltaDS As System.Data.DataSet, ByVal userState As Object)
-            If (Me.GetDataSetOperationCompleted Is Nothing) Then
-                Me.GetDataSetOperationCompleted = AddressOf Me.OnGetDataSetOperationCompleted
-            End If
-            Me.InvokeAsync("GetDataSet", New Object() {objectName, isList, sessionFilters, formFilters, lookupOnly, searchExpr, defValues, extraFilters, tableToFill, positionHeader, deltaDS}, Me.GetDataSetOperationCompleted, userState)
-        End Sub
-
-        Private Sub OnGetDataSetOperationCompleted(ByVal arg As Object)
-            If (Not (Me.GetDataSetCompletedEvent) Is Nothing) Then
-                Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
-                RaiseEvent GetDataSetCompleted(Me, New GetDataSetCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
-            End If
-        End Sub
-
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.enterprise.example/enterprise-web-services/GetDefaultValues", RequestNamespace:="http://www.enterprise.example/enterprise-web-services", ResponseNamespace:="http://www.enterprise.example/enterprise-web-services", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
         Public Function GetDefaultValues(ByVal objectName As String, ByVal isList As Boolean, <System.Xml.Serialization.XmlArrayItemAttribute("ArrayOfString"), System.Xml.Serialization.XmlArrayItemAttribute(NestingLevel:=1)> ByVal sessionFilters As String()()) As <System.Xml.Serialization.XmlArrayItemAttribute("ArrayOfString"), System.Xml.Serialization.XmlArrayItemAttribute(NestingLevel:=1)> String()()
             Dim results() As Object = Me.Invoke("GetDefaultValues", New Object() {objectName, isList, sessionFilters})
             Return CType(results(0),String()())
         End Function
 
-        Public Overloads Sub GetDefaultValuesAsync(ByVal objectName As String, ByVal isList As Boolean, ByVal sessionFilters As String()())
-            Me.GetDefaultValuesAsync(objectName, isList, sessionFilters, Nothing)
-        End Sub
-
-        Public Overloads Sub GetDefaultValuesAsync(ByVal objectName As String, ByVal isList As Boolean, ByVal sessionFilters As String()(), ByVal userState As Object)
-            If (Me.GetDefaultValuesOperationCompleted Is Nothing) Then
-                Me.GetDefaultValuesOperationCompleted = AddressOf Me.OnGetDefaultValuesOperationCompleted
-            End If
-            Me.InvokeAsync("GetDefaultValues", New Object() {objectName, isList, sessionFilters}, Me.GetDefaultValuesOperationCompleted, userState)
-        End Sub
-
-        Private Sub OnGetDefaultValuesOperationCompleted(ByVal arg As Object)
-            If (Not (Me.GetDefaultValuesCompletedEvent) Is Nothing) Then
-                Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
-                RaiseEvent GetDefaultValuesCompleted(Me, New GetDefaultValuesCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
-            End If
-        End Sub
-
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.enterprise.example/enterprise-web-services/Update", RequestNamespace:="http://www.enterprise.example/enterprise-web-services", ResponseNamespace:="http://www.enterprise.example/enterprise-web-services", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
         Public Function Update(ByVal objectName As String, ByVal isList As Boolean, ByVal deltaDS As System.Data.DataSet) As System.Data.DataSet
             Dim results() As Object = Me.Invoke("Update", New Object() {objectName, isList, deltaDS})
             Return CType(results(0),System.Data.DataSet)
         End Function
-
-        Public Overloads Sub UpdateAsync(ByVal objectName As String, ByVal isList As Boolean, ByVal deltaDS As System.Data.DataSet)
-            Me.UpdateAsync(objectName, isList, deltaDS, Nothing)
-        End Sub
-
-        Public Overloads Sub UpdateAsync(ByVal objectName As String, ByVal isList As Boolean, ByVal deltaDS As System.Data.DataSet, ByVal userState As Object)
-            If (Me.UpdateOperationCompleted Is Nothing) Then
-                Me.UpdateOperationCompleted = AddressOf Me.OnUpdateOperationCompleted
-            End If
-            Me.InvokeAsync("Update", New Object() {objectName, isList, deltaDS}, Me.UpdateOperationCompleted, userState)
-        End Sub
-
-        Private Sub OnUpdateOperationCompleted(ByVal arg As Object)
-            If (Not (Me.UpdateCompletedEvent) Is Nothing) Then
-                Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
-                RaiseEvent UpdateCompleted(Me, New UpdateCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
-            End If
-        End Sub
 
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.enterprise.example/enterprise-web-services/ExecuteStoredProc", RequestNamespace:="http://www.enterprise.example/enterprise-web-services", ResponseNamespace:="http://www.enterprise.example/enterprise-web-services", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
         Public Function ExecuteStoredProc(ByVal objectName As String, ByVal isList As Boolean, ByVal name As String, ByVal messageParamName As String, ByRef messageParamOut As String, <System.Xml.Serialization.XmlArrayItemAttribute("ArrayOfString"), System.Xml.Serialization.XmlArrayItemAttribute(NestingLevel:=1)> ByVal args As String()(), <System.Xml.Serialization.XmlArrayItemAttribute("ArrayOfString"), System.Xml.Serialization.XmlArrayItemAttribute(NestingLevel:=1)> ByRef outputArgs As String()(), ByVal deltaDS As System.Data.DataSet, ByVal commandTimeout As Integer) As System.Data.DataSet
@@ -190,24 +104,6 @@ Namespace WsDataPumpNS
             Return CType(results(0),System.Data.DataSet)
         End Function
 
-        Public Overloads Sub ExecuteStoredProcAsync(ByVal objectName As String, ByVal isList As Boolean, ByVal name As String, ByVal messageParamName As String, ByVal messageParamOut As String, ByVal args As String()(), ByVal outputArgs As String()(), ByVal deltaDS As System.Data.DataSet, ByVal commandTimeout As Integer)
-            Me.ExecuteStoredProcAsync(objectName, isList, name, messageParamName, messageParamOut, args, outputArgs, deltaDS, commandTimeout, Nothing)
-        End Sub
-
-        Public Overloads Sub ExecuteStoredProcAsync(ByVal objectName As String, ByVal isList As Boolean, ByVal name As String, ByVal messageParamName As String, ByVal messageParamOut As String, ByVal args As String()(), ByVal outputArgs As String()(), ByVal deltaDS As System.Data.DataSet, ByVal commandTimeout As Integer, ByVal userState As Object)
-            If (Me.ExecuteStoredProcOperationCompleted Is Nothing) Then
-                Me.ExecuteStoredProcOperationCompleted = AddressOf Me.OnExecuteStoredProcOperationCompleted
-            End If
-            Me.InvokeAsync("ExecuteStoredProc", New Object() {objectName, isList, name, messageParamName, messageParamOut, args, outputArgs, deltaDS, commandTimeout}, Me.ExecuteStoredProcOperationCompleted, userState)
-        End Sub
-
-        Private Sub OnExecuteStoredProcOperationCompleted(ByVal arg As Object)
-            If (Not (Me.ExecuteStoredProcCompletedEvent) Is Nothing) Then
-                Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
-                RaiseEvent ExecuteStoredProcCompleted(Me, New ExecuteStoredProcCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
-            End If
-        End Sub
-
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.enterprise.example/enterprise-web-services/ExecuteStoredProcReturningDataSet", RequestNamespace:="http://www.enterprise.example/enterprise-web-services", ResponseNamespace:="http://www.enterprise.example/enterprise-web-services", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
         Public Function ExecuteStoredProcReturningDataSet(ByVal objectName As String, ByVal isList As Boolean, ByVal name As String, ByVal messageParamName As String, ByRef messageParamOut As String, <System.Xml.Serialization.XmlArrayItemAttribute("ArrayOfString"), System.Xml.Serialization.XmlArrayItemAttribute(NestingLevel:=1)> ByVal args As String()(), <System.Xml.Serialization.XmlArrayItemAttribute("ArrayOfString"), System.Xml.Serialization.XmlArrayItemAttribute(NestingLevel:=1)> ByRef outputArgs As String()(), ByVal deltaDS As System.Data.DataSet) As System.Data.DataSet
             Dim results() As Object = Me.Invoke("ExecuteStoredProcReturningDataSet", New Object() {objectName, isList, name, messageParamName, messageParamOut, args, outputArgs, deltaDS})
@@ -215,28 +111,6 @@ Namespace WsDataPumpNS
             outputArgs = CType(results(2),String()())
             Return CType(results(0),System.Data.DataSet)
         End Function
-
-        Public Overloads Sub ExecuteStoredProcReturningDataSetAsync(ByVal objectName As String, ByVal isList As Boolean, ByVal name As String, ByVal messageParamName As String, ByVal messageParamOut As String, ByVal args As String()(), ByVal outputArgs As String()(), ByVal deltaDS As System.Data.DataSet)
-            Me.ExecuteStoredProcReturningDataSetAsync(objectName, isList, name, messageParamName, messageParamOut, args, outputArgs, deltaDS, Nothing)
-        End Sub
-
-        Public Overloads Sub ExecuteStoredProcReturningDataSetAsync(ByVal objectName As String, ByVal isList As Boolean, ByVal name As String, ByVal messageParamName As String, ByVal messageParamOut As String, ByVal args As String()(), ByVal outputArgs As String()(), ByVal deltaDS As System.Data.DataSet, ByVal userState As Object)
-            If (Me.ExecuteStoredProcReturningDataSetOperationCompleted Is Nothing) Then
-                Me.ExecuteStoredProcReturningDataSetOperationCompleted = AddressOf Me.OnExecuteStoredProcReturningDataSetOperationCompleted
-            End If
-            Me.InvokeAsync("ExecuteStoredProcReturningDataSet", New Object() {objectName, isList, name, messageParamName, messageParamOut, args, outputArgs, deltaDS}, Me.ExecuteStoredProcReturningDataSetOperationCompleted, userState)
-        End Sub
-
-        Private Sub OnExecuteStoredProcReturningDataSetOperationCompleted(ByVal arg As Object)
-            If (Not (Me.ExecuteStoredProcReturningDataSetCompletedEvent) Is Nothing) Then
-                Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
-                RaiseEvent ExecuteStoredProcReturningDataSetCompleted(Me, New ExecuteStoredProcReturningDataSetCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
-            End If
-        End Sub
-
-        Public Shadows Sub CancelAsync(ByVal userState As Object)
-            MyBase.CancelAsync(userState)
-        End Sub
 
         Private Function IsLocalFileSystemWebService(ByVal url As String) As Boolean
             If ((url Is Nothing)  _
@@ -252,172 +126,53 @@ Namespace WsDataPumpNS
         End Function
     End Class
 
-    <GeneratedCode("System.Web.Services", "2.0.50727.42"),  _
-     System.Diagnostics.DebuggerStepThroughAttribute(),  _
-     System.ComponentModel.DesignerCategoryAttribute("code")>  _
+    ' The six classes below exist because the delegates at the top name them; the proxy makes no asynchronous calls.
     Public Class GetFiltersCompletedEventArgs
         Inherits System.ComponentModel.AsyncCompletedEventArgs
 
-        Private results() As Object
-
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        Friend Sub New(ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
             MyBase.New(exception, cancelled, userState)
-            Me.results = results
         End Sub
-
-        Public ReadOnly Property Result() As System.Xml.XmlElement
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0),System.Xml.XmlElement)
-            End Get
-        End Property
     End Class
 
-    <GeneratedCode("System.Web.Services", "2.0.50727.42"),  _
-     System.Diagnostics.DebuggerStepThroughAttribute(),  _
-     System.ComponentModel.DesignerCategoryAttribute("code")>  _
     Public Class GetDataSetCompletedEventArgs
         Inherits System.ComponentModel.AsyncCompletedEventArgs
 
-        Private results() As Object
-
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        Friend Sub New(ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
             MyBase.New(exception, cancelled, userState)
-            Me.results = results
         End Sub
-
-        Public ReadOnly Property Result() As System.Data.DataSet
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0),System.Data.DataSet)
-            End Get
-        End Property
-
-        Public ReadOnly Property defValues() As String()()
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(1),String()())
-            End Get
-        End Property
-
-        Public ReadOnly Property positionHeader() As String()()
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(2),String()())
-            End Get
-        End Property
     End Class
 
-    <GeneratedCode("System.Web.Services", "2.0.50727.42"),  _
-     System.Diagnostics.DebuggerStepThroughAttribute(),  _
-     System.ComponentModel.DesignerCategoryAttribute("code")>  _
     Public Class GetDefaultValuesCompletedEventArgs
         Inherits System.ComponentModel.AsyncCompletedEventArgs
 
-        Private results() As Object
-
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        Friend Sub New(ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
             MyBase.New(exception, cancelled, userState)
-            Me.results = results
         End Sub
-
-        Public ReadOnly Property Result() As String()()
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0),String()())
-            End Get
-        End Property
     End Class
 
-    <GeneratedCode("System.Web.Services", "2.0.50727.42"),  _
-     System.Diagnostics.DebuggerStepThroughAttribute(),  _
-     System.ComponentModel.DesignerCategoryAttribute("code")>  _
     Public Class UpdateCompletedEventArgs
         Inherits System.ComponentModel.AsyncCompletedEventArgs
 
-        Private results() As Object
-
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        Friend Sub New(ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
             MyBase.New(exception, cancelled, userState)
-            Me.results = results
         End Sub
-
-        Public ReadOnly Property Result() As System.Data.DataSet
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0),System.Data.DataSet)
-            End Get
-        End Property
     End Class
 
-    <GeneratedCode("System.Web.Services", "2.0.50727.42"),  _
-     System.Diagnostics.DebuggerStepThroughAttribute(),  _
-     System.ComponentModel.DesignerCategoryAttribute("code")>  _
     Public Class ExecuteStoredProcCompletedEventArgs
         Inherits System.ComponentModel.AsyncCompletedEventArgs
 
-        Private results() As Object
-
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        Friend Sub New(ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
             MyBase.New(exception, cancelled, userState)
-            Me.results = results
         End Sub
-
-        Public ReadOnly Property Result() As System.Data.DataSet
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0),System.Data.DataSet)
-            End Get
-        End Property
-
-        Public ReadOnly Property messageParamOut() As String
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(1),String)
-            End Get
-        End Property
-
-        Public ReadOnly Property outputArgs() As String()()
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(2),String()())
-            End Get
-        End Property
     End Class
 
-    <GeneratedCode("System.Web.Services", "2.0.50727.42"),  _
-     System.Diagnostics.DebuggerStepThroughAttribute(),  _
-     System.ComponentModel.DesignerCategoryAttribute("code")>  _
     Public Class ExecuteStoredProcReturningDataSetCompletedEventArgs
         Inherits System.ComponentModel.AsyncCompletedEventArgs
 
-        Private results() As Object
-
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        Friend Sub New(ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
             MyBase.New(exception, cancelled, userState)
-            Me.results = results
         End Sub
-
-        Public ReadOnly Property Result() As System.Data.DataSet
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0),System.Data.DataSet)
-            End Get
-        End Property
-
-        Public ReadOnly Property messageParamOut() As String
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(1),String)
-            End Get
-        End Property
-
-        Public ReadOnly Property outputArgs() As String()()
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(2),String()())
-            End Get
-        End Property
     End Class
 End Namespace
 
