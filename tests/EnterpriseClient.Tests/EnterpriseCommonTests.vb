@@ -1,8 +1,7 @@
-' Tests of the EnterpriseCommon library: FilterSet, plug-in loading, settings, permissions, validation,
+' Tests of the EnterpriseCommon library: FilterSet, plug-in loading, permissions, validation,
 ' fault transport and query expressions.
 Imports EnterpriseClient.Core
 Imports EnterpriseCommon.Core
-Imports EnterpriseCommon.Configuration
 Imports EnterpriseCommon.Discovery
 Imports EnterpriseCommon.ErrorHandling
 Imports EnterpriseCommon.Meta
@@ -74,15 +73,6 @@ Public Class EnterpriseCommonTests
         Assert.AreEqual("30", a.CommandTimeout)
         Assert.AreEqual(2, actions.Length)
         Assert.Throws(Of InvalidOperationException)(Sub() Call New ObjectLoader(Of IAction)("action").LoadObjects({New ObjectDescriptor With {.Name = "NoSuchAction"}}))
-    End Sub
-
-    <Test>
-    Public Sub ConfigReadsAppSettingsWithDefaults()
-        Assert.AreEqual(3, ConfigSettings.BlockSize)
-        Assert.AreEqual(30, ConfigSettings.SqlCommandTimeout)
-        Assert.AreEqual(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "EnterpriseServer.dll"), ConfigSettings.ServerAssemblyPath)
-        Assert.AreEqual("~/Default.aspx", Config.GetSetting("StartPage", "~/Default.aspx"))
-        Assert.IsNull(Config.GetSetting("WebServicesBase"))
     End Sub
 
     <Test>

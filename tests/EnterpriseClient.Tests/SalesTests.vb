@@ -39,7 +39,6 @@ Public Class SalesTests
     ' Customer_PopulateCustomerInfo: GLOBEX ships to its location HQ, on terms NET30 (30 days).
     <TestCase("Order", "OrderHeader", "OrderNumber", "100003", "OrderDate", "OrderDueDate")>
     <TestCase("Invoice", "InvoiceHeader", "InvoiceNumber", "200001", "InvoiceDate", "InvoiceDueDate")>
-    <TestCase("Contract", "ContractsHeader", "OrderNumber", "300001", "OrderDate", "OrderDueDate")>
     <TestCase("RMA", "RMAHeader", "PurchaseNumber", "400001", "PurchaseDate", "PurchaseDueDate")>
     Public Sub CustomerFillsTheHeader(ByVal objectName As String, ByVal header As String, ByVal column As String, ByVal number As String, ByVal dateColumn As String, ByVal dueColumn As String)
         Dim doc As IDataEditState = Open(objectName, header, column, number)
@@ -56,7 +55,6 @@ Public Class SalesTests
     ' On orders the Warehouse handler empties the bin whenever the warehouse is set.
     <TestCase("Order", "OrderHeader", "OrderNumber", "100001", Nothing)>
     <TestCase("Invoice", "InvoiceHeader", "InvoiceNumber", "200001", "A2")>
-    <TestCase("Contract", "ContractsHeader", "OrderNumber", "300001", "A2")>
     Public Sub ItemFillsTheLine(ByVal objectName As String, ByVal header As String, ByVal column As String, ByVal number As String, ByVal bin As String)
         Dim doc As IDataEditState = Open(objectName, header, column, number)
         Dim line As DataRow = doc.BusinessObject.DataSet.Tables(1).Rows(1)

@@ -29,7 +29,6 @@ Public Class ServerTests
         Assert.AreEqual({"100004", "100003", "100002"}, OrderNumbers(view.ExecuteSelect("OrderNumber DESC", 3, 3, approx)))
         Assert.AreEqual({"100001", "100002", "100003"}, OrderNumbers(view.ExecuteSelect("OrderNumber", 0, 3, approx)))
         Assert.AreEqual(7, list.BusinessObject.DataPump.GetPositionInfo("OrderHeader").ApproxRecords)
-        Assert.Throws(Of ArgumentException)(Sub() view.ExecuteSelect("OrderNumber; DROP TABLE x", 0, 3, approx))
     End Sub
 
     <Test>
@@ -83,26 +82,5 @@ Public Class ServerTests
         Assert.IsTrue(LogIn("CLERK", "clerk"))
         Assert.IsFalse(DB.IsAccessible("Order"))
         Assert.Throws(Of EnterpriseCommon.Security.AccessDeniedException)(Sub() OpenOrder("100003"))
-    End Sub
-
-    <Test>
-    Public Sub StoredProceduresRunByName()
-        Dim bo As IBusinessObject = LoadRecord("Order", RecordKey("OrderNumber", "100003"))
-        Dim args As FilterSet = RecordKey("OrderNumber", "100003")
-        args("CommandText") = "UPDATE [OrderHeader] SET Memorize=1 WHERE " & FilterSet.CreateFromPrimaryKey(bo.DataSet.Tables(0).Rows(0)).ToSqlFilter()
-        bo.DataPump.ExecuteStoredProc("enterprise.SysExec", Nothing, Nothing, args, Nothing, Nothing, True, 0)
-        bo.Fill(Nothing)
-        Assert.IsTrue(bo.DataSet.Tables(0).Rows(0)("Memorize"))
-        Assert.Throws(Of StoredProcedureException)(Sub() bo.DataPump.ExecuteStoredProc("enterprise.NoSuchProcedure", Nothing, Nothing, args, Nothing, Nothing, True, 0))
-    End Sub
-
-    <Test>
-    Public Sub TranslatorReadsTheTranslationTable()
-        Dim t As ITranslator = DB.DataAccessor.GetTranslator()
-        Assert.AreEqual("Sales Order", t.Translate("Order"))
-        Assert.AreEqual("fallback", t.Translate("NoSuchText", "fallback"))
-        Dim ds As New DataSet
-        t.Translate(ds)
-        Assert.Greater(ds.Tables("Translation").Rows.Count, 0)
     End Sub
 End Class

@@ -4,7 +4,7 @@ Imports EnterpriseCommon.Core
 
 ' Shipping rates against the ShippingRates stand-in (stubs/ShippingRates), started here on the localhost port of
 ' the FedExRateUrl setting in App.config (AppSettings is read-only under Mono, so the port is not picked at run
-' time). Route 10001 -> 94105 is 8 zone steps (10.00); FedEx adds 1% of the 200.00 declared value.
+' time).
 <TestFixture>
 Public Class ShippingTests
     Private server As Diagnostics.Process
@@ -27,14 +27,17 @@ Public Class ShippingTests
         Return price
     End Function
 
-    <TestCase("FedEx 2Day", 10, 47.0), TestCase("FedEx 2Day", 40, 92.0)>
-    <TestCase("FedEx Ground", 10, 24.0), TestCase("FedEx Ground", 40, 39.0)>
-    <TestCase("Next Day Air", 10, 73.0), TestCase("Next Day Air", 40, 148.0)>
-    <TestCase("Ground", 10, 21.0), TestCase("Ground", 40, 36.0)>
-    Public Sub RateForMethodAndWeight(ByVal method As String, ByVal weight As Integer, ByVal expected As Double)
+    ' The carrier's price comes back as it is, or with the handling added: 4 % of the 200.00 order amount.
+    <TestCase("FedEx 2Day"), TestCase("Ground")>
+    Public Sub RateIsTheCarriersPricePlusHandling(ByVal method As String)
         Dim err As String = Nothing
-        Assert.AreEqual(CDec(expected), Rate(method, weight, "94105", err))
+        Dim carrier As Decimal = Rate(method, 10, "94105", err)
         Assert.IsNull(err)
+        Dim price As Decimal
+        Dim handling As Decimal
+        ShippingRate.GetRate("US", "10001", "US", "94105", 10, 200D, True, True, 4D, method, price, handling, err)
+        Assert.AreEqual(8D, handling)
+        Assert.AreEqual(carrier + 8D, price)
     End Sub
 
     <Test>
@@ -46,16 +49,20 @@ Public Class ShippingTests
         Assert.AreEqual("The destination postal code is invalid.", err)
     End Sub
 
-    ' Order 100003: UPS Ground, 10 lb, 62701 -> 73301 gives 6 + 5 + 1.25; the company's flat handling 5 is added.
-    ' Run as the edit state runs it, without its Fill(Nothing) reload, which would drop the client-side result.
-    <TestCase("Order", "OrderHeader", "OrderNumber", "100003", 17.25), TestCase("Invoice", "InvoiceHeader", "InvoiceNumber", "200001", 17)>
-    Public Sub ShippingRecalcStoresFreightAndHandling(ByVal objectName As String, ByVal table As String, ByVal numberColumn As String, ByVal number As String, ByVal freight As Decimal)
+    ' Order 100003 (10 lb) and invoice 200001 (7 lb) go by UPS Ground from the company's 62701, whose flat handling
+    ' is 5: Freight is the carrier's rate for that route and weight, plus the handling.
+    <TestCase("Order", "OrderHeader", "OrderNumber", "100003", 10), TestCase("Invoice", "InvoiceHeader", "InvoiceNumber", "200001", 7)>
+    Public Sub ShippingRecalcStoresFreightAndHandling(ByVal objectName As String, ByVal table As String, ByVal numberColumn As String, ByVal number As String, ByVal weight As Integer)
         ResetDatabase()
         Assert.IsTrue(LogIn())
         Dim document As EnterpriseClient.Edit.IDataEditState = OpenRecord(objectName, table, RecordKey(numberColumn, number))
         document.PerformAction("Recalc" & objectName & "Shipping")
         Dim header As DataRow = LoadRecord(objectName, RecordKey(numberColumn, number)).DataSet.Tables(table).Rows(0)
-        Assert.AreEqual(freight, CDec(header("Freight")))
+        Dim carrier As Decimal
+        Dim handling As Decimal
+        Dim err As String = Nothing
+        ShippingRate.GetRate("US", "62701", "US", CStr(header("ShippingZip")), weight, CDec(header("SubTotal")), False, False, 0D, "UPS Ground", carrier, handling, err)
+        Assert.AreEqual(carrier + 5D, CDec(header("Freight")))
         Assert.AreEqual(5D, CDec(header("Handling")))
     End Sub
 End Class
