@@ -110,6 +110,17 @@ Public Class FinanceTests
         Assert.AreEqual({4900D, 100D}, {Row(accounts, "GLAccountNumber", "1000")("GLAccountBalance"), Row(accounts, "GLAccountNumber", "6400")("GLAccountBalance")})
     End Sub
 
+    ' SQLite keeps a whole amount as an integer; a sum of a later account must not lose its cents by that.
+    <Test>
+    Public Sub GLTransactionWithCentsIsPosted()
+        Dim gl As IDataEditState = OpenRecord("GLTransaction", "LedgerTransactions")
+        AddLine(gl, "LedgerTransactionsDetail", "GLAccountNumber", "6400", "GLDebitAmount", 5160.3D, "GLCreditAmount", 0D)
+        AddLine(gl, "LedgerTransactionsDetail", "GLAccountNumber", "1000", "GLDebitAmount", 0D, "GLCreditAmount", 5160.3D)
+        Dim result As FilterSet = Nothing
+        gl.PerformAction("PostGLTransaction", Nothing, Nothing, result)
+        Assert.AreEqual(1, result("IsValid"))
+    End Sub
+
     <Test>
     Public Sub PayrollIsComputed()
         Dim emp As IDataEditState = OpenRecord("Payroll", "PayrollEmployeesDetail", RecordKey("EmployeeID", "CLERK"))

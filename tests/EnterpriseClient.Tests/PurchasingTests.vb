@@ -66,6 +66,28 @@ Public Class PurchasingTests
         Assert.That(Sub() unposted.PerformAction("ReceivePurchase"), Throws.TypeOf(Of StoredProcedureException).With.Message.Contains("not posted"))
     End Sub
 
+    ' Only 2 of the 10 frames of 200001 came; the wheels' quantity is left empty and so received in full.
+    <Test>
+    Public Sub PartialReceiptKeepsTheTypedQuantity()
+        Dim purchase As IDataEditState = OpenRecord("Purchase", "PurchaseHeader", RecordKey("PurchaseNumber", "200001"))
+        purchase.BusinessObject.DataSet.Tables("PurchaseDetail").Rows(0)("ReceivedQty") = 2.0
+        purchase.PerformAction("ReceivePurchase")
+        Assert.AreEqual({7.0, 32.0}, {Stock(purchase, "FRAME", "MAIN", "A1"), Stock(purchase, "WHEEL", "MAIN", "A1")})
+    End Sub
+
+    <Test>
+    Public Sub NewPurchaseIsPostedAndReceived()
+        Dim purchase As IDataEditState = OpenRecord("Purchase", "PurchaseHeader")
+        purchase.RowView("VendorID") = "STEELCO"
+        purchase.BusinessObject.Flush()
+        Assert.That(Sub() purchase.PerformAction("PostAction"), Throws.TypeOf(Of StoredProcedureException).With.Message.Contains("without lines"))
+        ViewFacade.CreateView(purchase, "PurchaseDetail").AddNew(Pairs("ItemID", "WHEEL", "WarehouseID", "MAIN", "WarehouseBinID", "A1", "OrderQty", 4.0))
+        purchase.PerformAction("PostAction")
+        Assert.IsTrue(purchase.RowView("Posted"))
+        purchase.PerformAction("ReceivePurchase")
+        Assert.AreEqual(16.0, Stock(purchase, "WHEEL", "MAIN", "A1"))
+    End Sub
+
     ' A cart takes 1 frame and 4 wheels; MAIN/A1 holds 5 frames and 12 wheels.
     <Test>
     Public Sub AssemblyIsCreatedOnlyFromEnoughComponents()

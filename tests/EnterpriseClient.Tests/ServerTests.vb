@@ -4,6 +4,7 @@ Imports EnterpriseClient.Core
 Imports EnterpriseClient.Edit
 Imports EnterpriseClient.Views
 Imports EnterpriseCommon.Core
+Imports EnterpriseCommon.Security
 
 <TestFixture>
 Public Class ServerTests
@@ -83,6 +84,17 @@ Public Class ServerTests
         Assert.IsTrue(LogIn("CLERK", "clerk"))
         Assert.IsFalse(DB.IsAccessible("Order"))
         Assert.Throws(Of EnterpriseCommon.Security.AccessDeniedException)(Sub() OpenOrder("100003"))
+    End Sub
+
+    ' CLERK may read customers, not change them; a list writes without an edit state's check.
+    <Test>
+    Public Sub ReadOnlyObjectIsNotUpdatedThroughItsList()
+        Assert.IsTrue(LogIn("CLERK", "clerk"))
+        Dim view As IView = ViewFacade.CreateView(OpenList("Customer", "CustomerInformation"), "CustomerInformation")
+        Dim approx As Integer
+        view.ExecuteSelect("CustomerID", 0, 3, approx)
+        Dim ex As AccessDeniedException = Assert.Throws(Of AccessDeniedException)(Sub() view.ExecuteUpdate(RecordKey("CustomerID", "ACME"), Pairs("CustomerName", "Renamed")))
+        Assert.AreEqual(AccessType.Update, ex.Access)
     End Sub
 
     <Test>

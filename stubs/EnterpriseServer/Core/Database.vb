@@ -70,9 +70,16 @@ Namespace Core
             Return cmd
         End Function
 
+        ''' <summary>
+        ''' The rows a query reads. A column of no declared type (a sum, an expression) holds each value as
+        ''' SQLite gives it, so that a whole first value (stored as INTEGER) does not cut the decimals of the others.
+        ''' </summary>
         Public Shared Function Query(ByVal cn As SqliteConnection, ByVal tx As SqliteTransaction, ByVal sql As String, ByVal ParamArray args() As Object) As DataTable
             Using cmd As SqliteCommand = NewCommand(cn, tx, sql, args), r As SqliteDataReader = cmd.ExecuteReader()
                 Dim dt As New DataTable
+                For i As Integer = 0 To r.FieldCount - 1
+                    dt.Columns.Add(r.GetName(i), IIf(r.GetDataTypeName(i) = "", GetType(Object), r.GetFieldType(i)))
+                Next
                 dt.Load(r)
                 Return dt
             End Using

@@ -34,7 +34,7 @@ Namespace Procedures
                 "COALESCE(LaborCost, 0) AS LaborCost FROM InventoryItems" & KeyWhere & " AND ItemID = @p3", Key(ctx, ctx.Input("ItemID"))))
         End Sub
 
-        ''' <summary>Receives every line of a posted, not yet received purchase in full (ReceivedQty = OrderQty).</summary>
+        ''' <summary>Receives the full quantity of the lines without a received quantity of a posted, not yet received purchase.</summary>
         <StoredProcedure("enterprise.Purchase_Receive")>
         Public Shared Sub ReceivePurchase(ByVal ctx As ProcedureContext)
             Dim header As DataTable = ctx.Query("SELECT Posted, Received FROM PurchaseHeader" & KeyWhere & " AND PurchaseNumber = @p3", Key(ctx, ctx.Input("PurchaseNumber")))
@@ -45,13 +45,13 @@ Namespace Procedures
             ElseIf IsTrue(header.Rows(0)("Received")) Then
                 ctx.Message = "The purchase is already received."
             Else
-                ctx.Execute("UPDATE PurchaseDetail SET ReceivedQty = OrderQty" & KeyWhere & " AND PurchaseNumber = @p3", Key(ctx, ctx.Input("PurchaseNumber")))
+                ctx.Execute("UPDATE PurchaseDetail SET ReceivedQty = OrderQty" & KeyWhere & " AND PurchaseNumber = @p3 AND COALESCE(ReceivedQty, 0) = 0", Key(ctx, ctx.Input("PurchaseNumber")))
             End If
         End Sub
 
         ''' <summary>Puts the received quantities of a purchase into stock (the line's warehouse, else the
-        ''' header's; bin '' when none) and marks it received. Success stays 0 when done, 1 when there was
-        ''' nothing to post.</summary>
+        ''' header's, a line with neither is skipped; bin '' when none) and marks it received. Success stays 0
+        ''' when done, 1 when there was nothing to post.</summary>
         <StoredProcedure("enterprise.Receiving_Post")>
         Public Shared Sub PostReceiving(ByVal ctx As ProcedureContext)
             Dim k As Object() = Key(ctx, ctx.Input("PurchaseNumber"))
@@ -62,11 +62,37 @@ Namespace Procedures
             End If
             For Each line As DataRow In ctx.Query("SELECT ItemID, WarehouseID, WarehouseBinID, ReceivedQty FROM PurchaseDetail" & KeyWhere &
                     " AND PurchaseNumber = @p3 AND ReceivedQty > 0 AND ItemID IS NOT NULL", k).Rows
-                AddStock(ctx, line("ItemID"), If(IsDBNull(line("WarehouseID")), header.Rows(0)("WarehouseID"), line("WarehouseID")),
-                         If(IsDBNull(line("WarehouseBinID")), "", line("WarehouseBinID")), CDbl(line("ReceivedQty")))
+                Dim wh As Object = If(IsDBNull(line("WarehouseID")), header.Rows(0)("WarehouseID"), line("WarehouseID"))
+                If IsDBNull(wh) Then Continue For ' no warehouse to receive into: the line is skipped
+                AddStock(ctx, line("ItemID"), wh, If(IsDBNull(line("WarehouseBinID")), "", line("WarehouseBinID")), CDbl(line("ReceivedQty")))
             Next
             ctx.Execute("UPDATE PurchaseHeader SET Received = 1, ReceivedDate = @p4" & KeyWhere & " AND PurchaseNumber = @p3", Key(ctx, ctx.Input("PurchaseNumber"), DateTime.Today))
             ctx.Output("Success") = 0
+        End Sub
+
+        <StoredProcedure("enterprise.Purchase_Post")>
+        Public Shared Sub PostPurchase(ByVal ctx As ProcedureContext)
+            Post(ctx, "PurchaseHeader", "PurchaseDetail")
+        End Sub
+
+        <StoredProcedure("enterprise.DebitMemo_Post")>
+        Public Shared Sub PostDebitMemo(ByVal ctx As ProcedureContext)
+            Post(ctx, "DebitMemoHeader", "DebitMemoDetail")
+        End Sub
+
+        ''' <summary>Sets Posted of a saved, unposted document that has lines.</summary>
+        Private Shared Sub Post(ByVal ctx As ProcedureContext, ByVal table As String, ByVal detailTable As String)
+            Dim k As Object() = Key(ctx, ctx.Input("PurchaseNumber"))
+            Dim header As DataTable = ctx.Query("SELECT Posted FROM [" & table & "]" & KeyWhere & " AND PurchaseNumber = @p3", k)
+            If header.Rows.Count = 0 OrElse "DEFAULT".Equals(ctx.Input("PurchaseNumber")) Then
+                ctx.Message = "The document is not saved."
+            ElseIf IsTrue(header.Rows(0)("Posted")) Then
+                ctx.Message = "The document is already posted."
+            ElseIf ctx.Query("SELECT 1 FROM [" & detailTable & "]" & KeyWhere & " AND PurchaseNumber = @p3", k).Rows.Count = 0 Then
+                ctx.Message = "A document without lines cannot be posted."
+            Else
+                ctx.Execute("UPDATE [" & table & "] SET Posted = 1" & KeyWhere & " AND PurchaseNumber = @p3", k)
+            End If
         End Sub
 
         <StoredProcedure("enterprise.Purchase_UnPost")>

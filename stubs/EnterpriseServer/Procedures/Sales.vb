@@ -188,10 +188,11 @@ Namespace Procedures
 
         ''' <summary>
         ''' Adds each line's received quantity to the stock of its warehouse (or the RMA's) and bin, and marks the
-        ''' RMA received. Success stays as seeded (0): the client reads a non-zero result as a failure.
+        ''' RMA received. Success is 0 when done, 1 when there was nothing to post.
         ''' </summary>
         <StoredProcedure("enterprise.RMAReceiving_Post")>
         Public Shared Sub RMAReceivingPost(ByVal ctx As ProcedureContext)
+            ctx.Output("Success") = 1
             Dim doc As Document = Document.Find(ctx, "RMAHeader")
             If doc Is Nothing Then Return
             If IsTrue(doc.Row("Received")) Then
@@ -205,6 +206,7 @@ Namespace Procedures
                 AddStock(ctx, line("ItemID"), wh, If(IsDBNull(line("WarehouseBinID")), "", line("WarehouseBinID")), CDbl(line("ReceivedQty")))
             Next
             doc.Execute(ctx, "UPDATE [RMAHeader] SET Received = 1, ReceivedDate = @p0", "", DateTime.Today)
+            ctx.Output("Success") = 0
         End Sub
 
 #End Region
