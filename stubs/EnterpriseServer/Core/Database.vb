@@ -65,7 +65,7 @@ Namespace Core
         Public Shared Function NewCommand(ByVal cn As SqliteConnection, ByVal tx As SqliteTransaction, ByVal sql As String, ByVal ParamArray args() As Object) As SqliteCommand
             Dim cmd As New SqliteCommand(sql, cn, tx)
             For i As Integer = 0 To args.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, If(args(i), DBNull.Value))
+                cmd.Parameters.AddWithValue("@p" & i, IIf(args(i) Is Nothing, DBNull.Value, args(i)))
             Next
             Return cmd
         End Function
@@ -106,7 +106,10 @@ Namespace Core
             SyncLock cache
                 Dim cols As List(Of String) = Nothing
                 If cache.TryGetValue(table, cols) Then Return cols
-                cols = Query(cn, Nothing, "PRAGMA table_info([" & table & "])").Select(filter, sort).Select(Function(r) CStr(r("name"))).ToList()
+                cols = New List(Of String)
+                For Each r As DataRow In Query(cn, Nothing, "PRAGMA table_info([" & table & "])").Select(filter, sort)
+                    cols.Add(CStr(r("name")))
+                Next
                 If cols.Count > 0 Then cache(table) = cols
                 Return cols
             End SyncLock
@@ -136,7 +139,13 @@ Namespace Core
             For Each fs As IDictionary(Of String, Object) In filterSets
                 If fs Is Nothing Then Continue For
                 For Each kv As KeyValuePair(Of String, Object) In fs
-                    Dim name As String = columns.FirstOrDefault(Function(c) String.Equals(c, kv.Key, StringComparison.OrdinalIgnoreCase))
+                    Dim name As String = Nothing
+                    For Each c As String In columns
+                        If String.Equals(c, kv.Key, StringComparison.OrdinalIgnoreCase) Then
+                            name = c
+                            Exit For
+                        End If
+                    Next
                     If name Is Nothing Then Continue For
                     If kv.Value Is Nothing OrElse IsDBNull(kv.Value) Then
                         parts.Add("[" & name & "] IS NULL")

@@ -89,8 +89,14 @@ Namespace Procedures
             For Each column As String In Database.Columns(ctx.Connection, "BankReconciliationSummary")
                 If ctx.Input.ContainsKey(column) AndAlso Not values.ContainsKey(column) Then values(column) = ctx.Input(column)
             Next
-            ctx.Execute("INSERT INTO BankReconciliationSummary (" & String.Join(", ", values.Keys.Select(Function(c) "[" & c & "]")) & ") VALUES (" &
-                        String.Join(", ", values.Keys.Select(Function(c, i) "@p" & i)) & ")", values.Values.ToArray())
+            Dim names As New List(Of String)
+            Dim params As New List(Of String)
+            For Each c As String In values.Keys
+                names.Add("[" & c & "]")
+                params.Add("@p" & params.Count)
+            Next
+            ctx.Execute("INSERT INTO BankReconciliationSummary (" & String.Join(", ", names) & ") VALUES (" &
+                        String.Join(", ", params) & ")", New List(Of Object)(values.Values).ToArray())
         End Sub
 
 #End Region
@@ -119,9 +125,13 @@ Namespace Procedures
                 " FROM LedgerTransactionsDetail d LEFT JOIN LedgerChartOfAccounts a ON a.CompanyID = d.CompanyID AND a.DivisionID = d.DivisionID" &
                 " AND a.DepartmentID = d.DepartmentID AND a.GLAccountNumber = d.GLAccountNumber" &
                 " WHERE d.CompanyID = @p0 AND d.DivisionID = @p1 AND d.DepartmentID = @p2 AND d.GLTransactionNumber = @p3 GROUP BY d.GLAccountNumber", number)
-            Dim disbalance As Decimal = lines.Rows.Cast(Of DataRow)().Sum(Function(r) Math.Round(Dec(r("Debit")) - Dec(r("Credit")), 2))
+            Dim disbalance As Decimal = 0
+            Dim unknown As DataRow = Nothing
+            For Each r As DataRow In lines.Rows
+                disbalance += Math.Round(Dec(r("Debit")) - Dec(r("Credit")), 2)
+                If unknown Is Nothing AndAlso CLng(r("Known")) = 0 Then unknown = r
+            Next
             ctx.Output("DisbalanceAmount") = CDbl(disbalance)
-            Dim unknown As DataRow = lines.Rows.Cast(Of DataRow)().FirstOrDefault(Function(r) CLng(r("Known")) = 0)
             If head.Rows.Count = 0 Then
                 ctx.Message = "The transaction does not exist."
             ElseIf IsTrue(head.Rows(0)(0)) Then
@@ -153,8 +163,13 @@ Namespace Procedures
         Public Shared Sub SaveEmployeeDetails(ByVal ctx As ProcedureContext)
             Dim employee As Object() = Key(ctx, ctx.Input("EmployeeID"))
             ctx.Execute("INSERT OR IGNORE INTO PayrollEmployeesDetail (CompanyID, DivisionID, DepartmentID, EmployeeID) VALUES (@p0, @p1, @p2, @p3)", employee)
-            ctx.Execute("UPDATE PayrollEmployeesDetail SET " & String.Join(", ", s_PayFields.Select(Function(f, i) "[" & f & "] = @p" & (i + 4))) & KeyWhere & " AND EmployeeID = @p3",
-                        employee.Concat(s_PayFields.Select(Function(f) ctx.Input(f))).ToArray())
+            Dim sets As New List(Of String)
+            Dim args As New List(Of Object)(employee)
+            For Each f As String In s_PayFields
+                sets.Add("[" & f & "] = @p" & args.Count)
+                args.Add(ctx.Input(f))
+            Next
+            ctx.Execute("UPDATE PayrollEmployeesDetail SET " & String.Join(", ", sets) & KeyWhere & " AND EmployeeID = @p3", args.ToArray())
         End Sub
 
         ''' <summary>
@@ -173,7 +188,8 @@ Namespace Procedures
                 Return
             End If
             Dim e As DataRow = found.Rows(0)
-            Dim regular, overtime As Double, gross, commission, additions, deductions, preTax As Decimal
+            Dim regular, overtime As Double
+            Dim gross, commission, additions, deductions, preTax As Decimal
             If Convert.ToString(e("PayType")) = "Hourly" Then
                 Dim hours As Double = DataHelper.ToDouble(e("LastHours"))
                 regular = Math.Min(hours, 40)
@@ -182,9 +198,12 @@ Namespace Procedures
             Else
                 Dim periods As Integer = 12
                 Select Case Convert.ToString(e("PayFrequency"))
-                    Case "Weekly" : periods = 52
-                    Case "Biweekly" : periods = 26
-                    Case "Semimonthly" : periods = 24
+                    Case "Weekly"
+                        periods = 52
+                    Case "Biweekly"
+                        periods = 26
+                    Case "Semimonthly"
+                        periods = 24
                 End Select
                 gross = Money(Dec(e("Salary")) / periods)
             End If
@@ -197,13 +216,19 @@ Namespace Procedures
             For Each item As DataRow In ctx.Query("SELECT PayrollItemTypeID, ItemAmount, ItemPercent FROM PayrollItems" & where & " AND ApplyItem = 1 AND COALESCE(Employer, 0) = 0", Key(ctx, ctx.Input("EmployeeID"))).Rows
                 Dim amount As Decimal = Money(Dec(item("ItemAmount")) + gross * Dec(item("ItemPercent")) / 100)
                 Select Case Convert.ToString(item("PayrollItemTypeID"))
-                    Case "Addition" : additions += amount
-                    Case "PreTax" : preTax += amount : deductions += amount
-                    Case Else : deductions += amount
+                    Case "Addition"
+                        additions += amount
+                    Case "PreTax"
+                        preTax += amount
+                        deductions += amount
+                    Case Else
+                        deductions += amount
                 End Select
             Next
             Dim wages As Decimal = gross + additions
-            Dim fit As Decimal = Money((wages - preTax) * 0.1D), fica As Decimal = Money(wages * 0.062D), medicare As Decimal = Money(wages * 0.0145D)
+            Dim fit As Decimal = Money((wages - preTax) * 0.1D)
+            Dim fica As Decimal = Money(wages * 0.062D)
+            Dim medicare As Decimal = Money(wages * 0.0145D)
             Dim earlier As Decimal = Total(ctx, "SELECT SUM(Gross) FROM PayrollChecks" & where & " AND PayrollDate >= @p4 AND PayrollDate < @p5",
                                            Key(ctx, ctx.Input("EmployeeID"), New DateTime(CDate(ctx.Input("PayrollDate")).Year, 1, 1), ctx.Input("PayrollDate")))
             Dim net As Decimal = wages - deductions - fit - fica - medicare
@@ -219,10 +244,20 @@ Namespace Procedures
             ctx.Output("HourlyRate") = DataHelper.ToDouble(e("HourlyRate"))
             ctx.Output("OvertimeRate") = DataHelper.ToDouble(e("OvertimeRate"))
             If IsTrue(ctx.Input("IsCreate")) Then
-                Dim columns As String() = {"CompanyID", "DivisionID", "DepartmentID", "EmployeeID", "PayrollDate", "StartDate", "EndDate"}
-                ctx.Execute("INSERT OR REPLACE INTO PayrollChecks (" & String.Join(", ", columns.Concat(results.Keys)) & ") VALUES (" &
-                            String.Join(", ", Enumerable.Range(0, columns.Length + results.Count).Select(Function(i) "@p" & i)) & ")",
-                            columns.Select(Function(c) ctx.Input(c)).Concat(results.Values).ToArray())
+                Dim columns As New List(Of String)
+                Dim params As New List(Of String)
+                Dim values As New List(Of Object)
+                For Each c As String In {"CompanyID", "DivisionID", "DepartmentID", "EmployeeID", "PayrollDate", "StartDate", "EndDate"}
+                    columns.Add(c)
+                    params.Add("@p" & values.Count)
+                    values.Add(ctx.Input(c))
+                Next
+                For Each kv As KeyValuePair(Of String, Object) In results
+                    columns.Add(kv.Key)
+                    params.Add("@p" & values.Count)
+                    values.Add(kv.Value)
+                Next
+                ctx.Execute("INSERT OR REPLACE INTO PayrollChecks (" & String.Join(", ", columns) & ") VALUES (" & String.Join(", ", params) & ")", values.ToArray())
             End If
         End Sub
 
@@ -238,18 +273,26 @@ Namespace Procedures
         <StoredProcedure("enterprise.Company_Create")>
         Public Shared Sub CreateCompany(ByVal ctx As ProcedureContext)
             Dim newKey As Object() = {ctx.Input("NewCompanyID"), ctx.Input("NewDivisionID"), ctx.Input("NewDepartmentID")}
-            If newKey.Any(Function(v) String.IsNullOrWhiteSpace(Convert.ToString(v))) Then
-                ctx.Output("Ret") = 2
-                Return
-            End If
+            For Each v As Object In newKey
+                If String.IsNullOrWhiteSpace(Convert.ToString(v)) Then
+                    ctx.Output("Ret") = 2
+                    Return
+                End If
+            Next
             If ctx.Query("SELECT 1 FROM Companies" & KeyWhere, newKey).Rows.Count > 0 Then
                 ctx.Output("Ret") = 1
                 Return
             End If
-            Dim args As Object() = Key(ctx).Concat(newKey).Concat({ctx.Input("EmployeeID")}).ToArray()
-            Dim columns As List(Of String) = Database.Columns(ctx.Connection, "Companies").Skip(3).ToList()
-            Dim copied As IEnumerable(Of String) = columns.Select(Function(c) If(c.StartsWith("Period"), "0", If(c.StartsWith("SystemMessage"), "NULL", "[" & c & "]")))
-            ctx.Execute("INSERT INTO Companies (CompanyID, DivisionID, DepartmentID, " & String.Join(", ", columns.Select(Function(c) "[" & c & "]")) & ")" &
+            Dim args As Object() = Key(ctx, newKey(0), newKey(1), newKey(2), ctx.Input("EmployeeID"))
+            Dim columns As New List(Of String)
+            Dim copied As New List(Of String)
+            For Each c As String In Database.Columns(ctx.Connection, "Companies")
+                columns.Add("[" & c & "]")
+                copied.Add(IIf(c.StartsWith("Period"), "0", IIf(c.StartsWith("SystemMessage"), "NULL", "[" & c & "]")))
+            Next
+            columns.RemoveRange(0, 3)
+            copied.RemoveRange(0, 3)
+            ctx.Execute("INSERT INTO Companies (CompanyID, DivisionID, DepartmentID, " & String.Join(", ", columns) & ")" &
                         " SELECT @p3, @p4, @p5, " & String.Join(", ", copied) & " FROM Companies" & KeyWhere, args)
             ctx.Execute("INSERT INTO PayrollEmployees (CompanyID, DivisionID, DepartmentID, EmployeeID, EmployeePassword, EmployeeName)" &
                         " SELECT @p3, @p4, @p5, EmployeeID, EmployeePassword, EmployeeName FROM PayrollEmployees" & KeyWhere & " AND EmployeeID = @p6", args)
@@ -264,7 +307,13 @@ Namespace Procedures
             Dim args As New List(Of Object)
             Dim where As String = Database.Where({"CompanyID", "DivisionID", "DepartmentID"}, args, ctx.Input)
             For Each r As DataRow In ctx.Query("SELECT * FROM Companies" & where, args.ToArray()).Rows
-                Dim period As Integer = Enumerable.Range(1, 14).FirstOrDefault(Function(p) Not IsTrue(r("Period" & p & "Closed")))
+                Dim period As Integer = 0
+                For p As Integer = 1 To 14
+                    If Not IsTrue(r("Period" & p & "Closed")) Then
+                        period = p
+                        Exit For
+                    End If
+                Next
                 If period > 0 Then ctx.Execute("UPDATE Companies SET Period" & period & "Closed = 1" & KeyWhere, r("CompanyID"), r("DivisionID"), r("DepartmentID"))
             Next
         End Sub

@@ -23,7 +23,7 @@ Namespace Procedures
                 " LEFT JOIN Terms t ON t.CompanyID = v.CompanyID AND t.DivisionID = v.DivisionID AND t.DepartmentID = v.DepartmentID AND t.TermsID = v.TermsID" &
                 " LEFT JOIN Warehouses w ON w.CompanyID = v.CompanyID AND w.DivisionID = v.DivisionID AND w.DepartmentID = v.DepartmentID AND w.WarehouseID = v.WarehouseID" &
                 " WHERE v.CompanyID = @p0 AND v.DivisionID = @p1 AND v.DepartmentID = @p2 AND v.VendorID = @p3",
-                Key(ctx, ctx.Input("VendorID"), If(vendorAddress, 1, 0))))
+                Key(ctx, ctx.Input("VendorID"), IIf(vendorAddress, 1, 0))))
         End Sub
 
         ''' <summary>An item's description and costs (no row for an unknown item).</summary>
@@ -62,9 +62,9 @@ Namespace Procedures
             End If
             For Each line As DataRow In ctx.Query("SELECT ItemID, WarehouseID, WarehouseBinID, ReceivedQty FROM PurchaseDetail" & KeyWhere &
                     " AND PurchaseNumber = @p3 AND ReceivedQty > 0 AND ItemID IS NOT NULL", k).Rows
-                Dim wh As Object = If(IsDBNull(line("WarehouseID")), header.Rows(0)("WarehouseID"), line("WarehouseID"))
+                Dim wh As Object = IIf(IsDBNull(line("WarehouseID")), header.Rows(0)("WarehouseID"), line("WarehouseID"))
                 If IsDBNull(wh) Then Continue For ' no warehouse to receive into: the line is skipped
-                AddStock(ctx, line("ItemID"), wh, If(IsDBNull(line("WarehouseBinID")), "", line("WarehouseBinID")), CDbl(line("ReceivedQty")))
+                AddStock(ctx, line("ItemID"), wh, IIf(IsDBNull(line("WarehouseBinID")), "", line("WarehouseBinID")), CDbl(line("ReceivedQty")))
             Next
             ctx.Execute("UPDATE PurchaseHeader SET Received = 1, ReceivedDate = @p4" & KeyWhere & " AND PurchaseNumber = @p3", Key(ctx, ctx.Input("PurchaseNumber"), DateTime.Today))
             ctx.Output("Success") = 0
@@ -123,14 +123,19 @@ Namespace Procedures
         <StoredProcedure("enterprise.Inventory_CreateAssembly")>
         Public Shared Sub CreateAssembly(ByVal ctx As ProcedureContext)
             Dim qty As Double = DataHelper.ToDouble(ctx.Output("QtyRequired"))
-            Dim wh As Object = ctx.Input("WarehouseID"), bin As Object = ctx.Input("WarehouseBinID")
+            Dim wh As Object = ctx.Input("WarehouseID")
+            Dim bin As Object = ctx.Input("WarehouseBinID")
             Dim k As Object() = Key(ctx, ctx.Input("AssemblyID"))
             Dim parts As DataTable = ctx.Query("SELECT ItemID, NumberOfItemsInAssembly FROM InventoryAssembliesDetail" & KeyWhere & " AND AssemblyID = @p3", k)
+            Dim tooFew As Boolean = False
+            For Each p As DataRow In parts.Rows
+                If Stock(ctx, p("ItemID"), wh, bin) < CDbl(p("NumberOfItemsInAssembly")) * qty Then tooFew = True
+            Next
             If qty <= 0 Then
                 ctx.Output("Result") = 2
             ElseIf parts.Rows.Count = 0 Then
                 ctx.Output("Result") = 3
-            ElseIf parts.Rows.Cast(Of DataRow)().Any(Function(p) Stock(ctx, p("ItemID"), wh, bin) < CDbl(p("NumberOfItemsInAssembly")) * qty) Then
+            ElseIf tooFew Then
                 ctx.Output("Result") = 0
             Else
                 For Each p As DataRow In parts.Rows
@@ -146,8 +151,11 @@ Namespace Procedures
         ''' clears TransferQty of the transfer form.</summary>
         <StoredProcedure("enterprise.Inventory_Transfer")>
         Public Shared Sub TransferInventory(ByVal ctx As ProcedureContext)
-            Dim item As Object = ctx.Input("ItemID"), wh As Object = ctx.Input("WarehouseID"), bin As Object = ctx.Input("WarehouseBinID")
-            Dim toWh As Object = ctx.Input("TransferWarehouseID"), toBin As Object = ctx.Input("TransferWarehouseBinID")
+            Dim item As Object = ctx.Input("ItemID")
+            Dim wh As Object = ctx.Input("WarehouseID")
+            Dim bin As Object = ctx.Input("WarehouseBinID")
+            Dim toWh As Object = ctx.Input("TransferWarehouseID")
+            Dim toBin As Object = ctx.Input("TransferWarehouseBinID")
             Dim qty As Double = DataHelper.ToDouble(ctx.Input("TransferQty"))
             If qty <= 0 Then
                 ctx.Message = "The transfer quantity should be more than 0."

@@ -50,8 +50,10 @@ Namespace Procedures
             If items.Rows.Count = 0 Then Return
             Dim item As DataRow = items.Rows(0)
 
-            Dim warehouse As Object = Seeded(ctx, "WarehouseID"), bin As Object = Seeded(ctx, "WarehouseBinID")
-            Dim parent As Object = Nothing, numberColumn As String = Nothing
+            Dim warehouse As Object = Seeded(ctx, "WarehouseID")
+            Dim bin As Object = Seeded(ctx, "WarehouseBinID")
+            Dim parent As Object = Nothing
+            Dim numberColumn As String = Nothing
             ctx.Input.TryGetValue("ParentTable", parent)
             If warehouse Is Nothing AndAlso parent IsNot Nothing AndAlso s_NumberColumns.TryGetValue(CStr(parent), numberColumn) Then
                 Dim header As DataTable = ctx.Query("SELECT WarehouseID FROM [" & CStr(parent) & "]" & KeyWhere & " AND [" & numberColumn & "] = @p3",
@@ -66,19 +68,29 @@ Namespace Procedures
             End If
             Dim serials As DataTable = ctx.Query("SELECT SerialNumber, WarehouseID, COALESCE(WarehouseBinID, '') AS Bin FROM InventorySerialNumbers" & KeyWhere &
                 " AND ItemID = @p3 ORDER BY SerialNumber", Key(ctx, item("ItemID")))
-            Dim serial As DataRow = serials.Select().FirstOrDefault(Function(s) Object.Equals(s("WarehouseID"), warehouse) AndAlso CStr(s("Bin")) = CStr(If(bin, "")))
+            Dim serial As DataRow = Nothing
+            For Each s As DataRow In serials.Rows
+                If Object.Equals(s("WarehouseID"), warehouse) AndAlso CStr(s("Bin")) = CStr(IIf(bin Is Nothing, "", bin)) Then
+                    serial = s
+                    Exit For
+                End If
+            Next
 
             ctx.Output("Result") = 1
             ctx.Output("Description") = item("ItemDescription")
             ctx.Output("ItemUOM") = item("ItemUOM")
             ctx.Output("ItemWeight") = item("ItemWeight")
-            ctx.Output("WarehouseID") = If(warehouse, DBNull.Value)
-            ctx.Output("WarehouseBinID") = If(bin Is Nothing OrElse "".Equals(bin), DBNull.Value, bin)
+            ctx.Output("WarehouseID") = IIf(warehouse Is Nothing, DBNull.Value, warehouse)
+            ctx.Output("WarehouseBinID") = IIf(bin Is Nothing OrElse "".Equals(bin), DBNull.Value, bin)
             ctx.Output("GLAccount") = item("GLItemSalesAccount")
             ctx.Output("ItemCost") = item("ItemCost")
             ctx.Output("ItemPrice") = item("Price")
             ctx.Output("Serialized") = serials.Rows.Count > 0
-            ctx.Output("SerialNumber") = If(serial Is Nothing, DBNull.Value, serial("SerialNumber"))
+            If serial Is Nothing Then
+                ctx.Output("SerialNumber") = DBNull.Value
+            Else
+                ctx.Output("SerialNumber") = serial("SerialNumber")
+            End If
             ctx.Output("Taxable") = item("Taxable")
             ctx.Output("TaxGroupID") = item("TaxGroupID")
         End Sub
@@ -201,9 +213,9 @@ Namespace Procedures
             End If
             Dim args As New List(Of Object)
             For Each line As DataRow In ctx.Query("SELECT * FROM [RMADetail]" & doc.Where(args) & " AND ReceivedQty > 0 AND ItemID IS NOT NULL", args.ToArray()).Rows
-                Dim wh As Object = If(IsDBNull(line("WarehouseID")), doc.Row("WarehouseID"), line("WarehouseID"))
+                Dim wh As Object = IIf(IsDBNull(line("WarehouseID")), doc.Row("WarehouseID"), line("WarehouseID"))
                 If IsDBNull(wh) Then Continue For ' no warehouse to receive into: the line is skipped
-                AddStock(ctx, line("ItemID"), wh, If(IsDBNull(line("WarehouseBinID")), "", line("WarehouseBinID")), CDbl(line("ReceivedQty")))
+                AddStock(ctx, line("ItemID"), wh, IIf(IsDBNull(line("WarehouseBinID")), "", line("WarehouseBinID")), CDbl(line("ReceivedQty")))
             Next
             doc.Execute(ctx, "UPDATE [RMAHeader] SET Received = 1, ReceivedDate = @p0", "", DateTime.Today)
             ctx.Output("Success") = 0
@@ -222,8 +234,10 @@ Namespace Procedures
             Public Shared Function Find(ByVal ctx As ProcedureContext, ByVal table As String) As Document
                 Dim doc As New Document With {.Input = ctx.Input}
                 doc.Keys = Database.KeyColumns(ctx.Connection, table)
-                If Not doc.Keys.All(Function(k) ctx.Input.ContainsKey(k)) Then Throw New StoredProcedureException("incomplete key of " & table)
-                doc.Label = table.Replace("Header", "") & " " & CStr(ctx.Input(doc.Keys.Last()))
+                For Each k As String In doc.Keys
+                    If Not ctx.Input.ContainsKey(k) Then Throw New StoredProcedureException("incomplete key of " & table)
+                Next
+                doc.Label = table.Replace("Header", "") & " " & CStr(ctx.Input(doc.Keys(doc.Keys.Count - 1)))
                 Dim args As New List(Of Object)
                 Dim rows As DataTable = ctx.Query("SELECT * FROM [" & table & "]" & doc.Where(args), args.ToArray())
                 If rows.Rows.Count = 0 Then

@@ -60,7 +60,9 @@ Namespace Procedures
 
         ''' <summary>@p0..@p2 = the company, division and department of the call, then more (@p3 ...).</summary>
         Friend Function Key(ByVal ctx As ProcedureContext, ByVal ParamArray more() As Object) As Object()
-            Return New Object() {ctx.Input("CompanyID"), ctx.Input("DivisionID"), ctx.Input("DepartmentID")}.Concat(more).ToArray()
+            Dim args As New List(Of Object)(New Object() {ctx.Input("CompanyID"), ctx.Input("DivisionID"), ctx.Input("DepartmentID")})
+            args.AddRange(more)
+            Return args.ToArray()
         End Function
 
         ''' <summary>A flag that is set: not Nothing, not NULL, and true.</summary>
@@ -137,11 +139,11 @@ Namespace Procedures
             End Using
             messageParamOut = ctx.Message
             If outputArgs IsNot Nothing Then
-                For Each key As String In outputArgs.Keys.ToList()
+                For Each key As String In New List(Of String)(outputArgs.Keys)
                     outputArgs(key) = ctx.Output(key.TrimStart("@"c))
                 Next
                 ' A message parameter that is also an output (e.g. "@PostingResult") carries the message too.
-                Dim msgKey As String = If(messageParamName, "").TrimStart("@"c)
+                Dim msgKey As String = (messageParamName & "").TrimStart("@"c)
                 If ctx.Message IsNot Nothing AndAlso outputArgs.ContainsKey(msgKey) Then outputArgs(msgKey) = ctx.Message
             End If
             Return ctx.Result
