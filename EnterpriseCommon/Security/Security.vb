@@ -4,6 +4,7 @@ Imports EnterpriseCommon.Meta
 Namespace Security
     Public Enum AccessType
         [Select]
+        Update
         Delete
     End Enum
 
