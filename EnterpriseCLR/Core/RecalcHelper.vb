@@ -16,10 +16,10 @@
 '              WorkOrderBOMTotalCost = Quantity * (UnitCost + UnitLabor + OtherCost) out
 '   Header in  DiscountAmount, or DiscountPers (vendor documents) / AllowanceDiscountPerc (customer
 '              documents): when > 0, DiscountAmount = SubTotal * percent / 100 is written;
-'              Freight, Handling, AmountPaid
+'              Freight (it already holds the handling, see Shipping's GetRate), AmountPaid
 '   Header out SubTotal = sum of line totals, TaxableSubTotal = sum of taxable line totals,
 '              TaxAmount = sum of line taxes, DiscountAmount (see above),
-'              Total = SubTotal - DiscountAmount + TaxAmount + Freight + Handling,
+'              Total = SubTotal - DiscountAmount + TaxAmount + Freight (Handling is not added again),
 '              BalanceDue = Total - AmountPaid, TotalWeight = sum of line weights
 ' Nulls count as 0 (Taxable as False). Money is rounded to 2 places, weights to 4. A column is written
 ' only when its value changes, so a second run writes nothing and queues no handler.
@@ -201,7 +201,7 @@ Namespace EnterpriseCLR.Core
                     discount = Money(subTotal * discountPercent / 100)
                     SetValue(h, "DiscountAmount", discount)
                 End If
-                Dim total As Decimal = Money(subTotal - discount + tax + Num(h, "Freight") + Num(h, "Handling"))
+                Dim total As Decimal = Money(subTotal - discount + tax + Num(h, "Freight"))
                 SetValue(h, "SubTotal", subTotal)
                 SetValue(h, "TaxableSubTotal", taxable)
                 SetValue(h, "TaxAmount", tax)

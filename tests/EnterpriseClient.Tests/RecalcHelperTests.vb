@@ -49,7 +49,7 @@ Public Class RecalcHelperTests
     End Sub
 
     <Test>
-    Public Sub HeaderRollsUpItsOwnLinesWithFreightAndHandling()
+    Public Sub HeaderRollsUpItsOwnLinesWithFreightNotHandling()
         Dim ds = Doc("Invoice", HeaderCols, LineCols)
         Dim h = ds.Tables("InvoiceHeader").Rows.Add("1", Nothing, Nothing, 5, Nothing, 12, 3)
         ds.Tables("InvoiceHeader").Rows.Add("2")
@@ -57,7 +57,7 @@ Public Class RecalcHelperTests
         Line(ds, "Invoice", "1", 2, 20, 50, False, 10, 1)
         Line(ds, "Invoice", "2", 1, 999)
         RecalcHelper.RecalcInvoice(ds)
-        Assert.AreEqual({120D, 100D, 10D, 140D, 4D}, {h("SubTotal"), h("TaxableSubTotal"), h("TaxAmount"), h("Total"), h("TotalWeight")})
+        Assert.AreEqual({120D, 100D, 10D, 137D, 4D}, {h("SubTotal"), h("TaxableSubTotal"), h("TaxAmount"), h("Total"), h("TotalWeight")})
         Assert.AreEqual(999D, ds.Tables("InvoiceHeader").Rows(1)("Total"))
     End Sub
 

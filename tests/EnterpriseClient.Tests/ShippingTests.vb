@@ -46,10 +46,11 @@ Public Class ShippingTests
         Assert.AreEqual("The destination postal code is invalid.", err)
     End Sub
 
-    ' Order 100003: UPS Ground, 10 lb, 62701 -> 73301 gives 6 + 5 + 1.25; the company's flat handling 5 is added.
+    ' Order 100003: UPS Ground, 10 lb, 62701 -> 73301 gives 6 + 5 + 1.25; the company's flat handling 5 is added to
+    ' the freight, and the total (subtotal + tax + freight) does not add it again.
     ' Run as the edit state runs it, without its Fill(Nothing) reload, which would drop the client-side result.
-    <TestCase("Order", "OrderHeader", "OrderNumber", "100003", 17.25), TestCase("Invoice", "InvoiceHeader", "InvoiceNumber", "200001", 17)>
-    Public Sub ShippingRecalcStoresFreightAndHandling(ByVal objectName As String, ByVal table As String, ByVal numberColumn As String, ByVal number As String, ByVal freight As Decimal)
+    <TestCase("Order", "OrderHeader", "OrderNumber", "100003", 17.25, 238.19), TestCase("Invoice", "InvoiceHeader", "InvoiceNumber", "200001", 17, 86.13)>
+    Public Sub ShippingRecalcStoresFreightAndHandling(ByVal objectName As String, ByVal table As String, ByVal numberColumn As String, ByVal number As String, ByVal freight As Decimal, ByVal total As Decimal)
         ResetDatabase()
         Assert.IsTrue(LogIn())
         Dim document As EnterpriseClient.Edit.IDataEditState = OpenRecord(objectName, table, RecordKey(numberColumn, number))
@@ -57,5 +58,6 @@ Public Class ShippingTests
         Dim header As DataRow = LoadRecord(objectName, RecordKey(numberColumn, number)).DataSet.Tables(table).Rows(0)
         Assert.AreEqual(freight, CDec(header("Freight")))
         Assert.AreEqual(5D, CDec(header("Handling")))
+        Assert.AreEqual(total, CDec(header("Total")))
     End Sub
 End Class
