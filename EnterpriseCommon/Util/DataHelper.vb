@@ -15,7 +15,7 @@ Namespace Util
                 wanted.Add(New KeyValuePair(Of DataColumn, Object)(col, ToColumnType(de.Value, col)))
             Next
             For Each rv As DataRowView In view
-                If wanted.All(Function(w) Object.Equals(rv.Row(w.Key, rv.RowVersion), w.Value)) Then Return rv
+                If wanted.All(Function(w) Object.Equals(rv(w.Key.ColumnName), w.Value)) Then Return rv
             Next
             If mustExist Then
                 Throw New InvalidOperationException("no row in " & view.Table.TableName & " matches " & _
