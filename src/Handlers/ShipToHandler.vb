@@ -8,7 +8,7 @@ Imports EnterpriseCommon.Util
 Namespace Handlers
 ''' <summary>
 ''' Copies the customer's own address into the shipping fields when ShipToID is "same", in any
-''' letter case.
+''' letter case, and the customer's ship-to location's address for any other ShipToID.
 ''' </summary>
 <FieldHandlerAttribute("ShipTo")>
 Public Class ShipToHandler
@@ -69,6 +69,16 @@ Public Class ShipToHandler
                 End If
 
                 Diag.Assert(elems.Length = 1, "too many rows selected using primary key criteria")
+                row.BeginEdit()
+                row("ShippingName") = elems(0)("ShipToName")
+                row("ShippingAddress1") = elems(0)("ShipToAddress1")
+                row("ShippingAddress2") = elems(0)("ShipToAddress2")
+                row("ShippingAddress3") = elems(0)("ShipToAddress3")
+                row("ShippingCity") = elems(0)("ShipToCity")
+                row("ShippingState") = elems(0)("ShipToState")
+                row("ShippingZip") = elems(0)("ShipToZip")
+                row("ShippingCountry") = elems(0)("ShipToCountry")
+                row.EndEdit()
             End If
         End If
     End Sub

@@ -132,6 +132,16 @@ Public Class SalesTests
         Assert.AreEqual(DBNull.Value, line("WarehouseBinID"))
     End Sub
 
+    ' Order 100007 (ACME): the customer's named ship-to DEPOT gives the shipping address.
+    <Test>
+    Public Sub NamedShipToFillsTheShippingAddress()
+        Dim order As IDataEditState = OpenOrder("100007")
+        order.RowView("ShipToID") = "DEPOT"
+        order.BusinessObject.Flush()
+        Assert.AreEqual({"Acme depot", "88 Canyon Drive", "Tucson", "AZ", "85701"},
+                        {order.RowView("ShippingName"), order.RowView("ShippingAddress1"), order.RowView("ShippingCity"), order.RowView("ShippingState"), order.RowView("ShippingZip")})
+    End Sub
+
     <Test>
     Public Sub OrderOnHoldIsReleased()
         Dim order As IDataEditState = OpenOrder("100006")
