@@ -120,6 +120,10 @@ Public Class DataEventManager
                         changedFieldHandler.GetType(), _
                         changedFieldHandler.TargetTable)
 
+                    ' A handler that reloaded the record (Fill clears the queue) dropped this
+                    ' handler's pending change, so it is not run.
+                    If Not m_Changes.ContainsKey(changedFieldHandler) Then Continue For
+
                     ' get the pending change
                     Dim changedFieldEvent As RowValuePair = m_Changes(changedFieldHandler)
 

@@ -65,6 +65,16 @@ Public Class FinanceTests
         Assert.AreEqual({1200D, 750D}, Amounts(printed, "BankRecCreditOS", "BankRecDebitOS"))
     End Sub
 
+    ' A new reconciliation: the bank typed first reloads the record, which drops the account's pending change.
+    <Test>
+    Public Sub NewReconciliationReloadsForItsBank()
+        Dim rec As IDataEditState = OpenRecord("BankReconciliation", "BankReconciliation")
+        rec.RowView("BankID") = "CHECKING"
+        rec.RowView("GLBankAccount") = "1000"
+        rec.BusinessObject.Flush()
+        Assert.AreEqual({2000D, 875D}, Amounts(rec.BusinessObject.DataSet.Tables(0).Rows(0), "PeriodCredit", "PeriodDebit"))
+    End Sub
+
     <Test>
     Public Sub PaymentIsAppliedAcrossItsLines()
         Dim pay As IDataEditState = OpenRecord("Payments", "PaymentsHeader")
