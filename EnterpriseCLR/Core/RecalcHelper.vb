@@ -150,19 +150,28 @@ Namespace EnterpriseCLR.Core
                 Dim cost As Decimal = Money(Num(row, "WorkOrderBOMQuantity") * (Num(row, "WorkOrderBOMUnitCost") + _
                     Num(row, "WorkOrderBOMUnitLabor") + Num(row, "WorkOrderBOMOtherCost")))
                 SetValue(row, "WorkOrderBOMTotalCost", cost)
-                total = CDbl(cost) : basis = 0 : tax = 0 : taxPercent = 0
+                total = CDbl(cost)
+                basis = 0
+                tax = 0
+                taxPercent = 0
                 Return 0
             End If
-            Dim f As Decimal = If(factor >= 0, CDec(factor), 1D)
+            Dim f As Decimal = 1D
+            If factor >= 0 Then f = CDec(factor)
             Dim lineTotal As Decimal = Money(Num(row, "OrderQty") * Num(row, "ItemUnitPrice") * (1 - Num(row, "DiscountPerc") / 100) * f)
             Dim taxable As Boolean = row.Table.Columns.Contains("Taxable") AndAlso Not IsDBNull(row("Taxable")) AndAlso Convert.ToBoolean(row("Taxable"))
-            Dim pct As Decimal = If(taxable, Num(row, "TaxPercent"), 0D)
+            Dim pct As Decimal = 0D
+            If taxable Then pct = Num(row, "TaxPercent")
             Dim lineTax As Decimal = Money(lineTotal * pct / 100)
             Dim weight As Decimal = Math.Round(Num(row, "OrderQty") * Num(row, "ItemWeight"), 4)
             SetValue(row, "Total", lineTotal)
             SetValue(row, "TaxAmount", lineTax)
             SetValue(row, "TotalWeight", weight)
-            total = CDbl(lineTotal) : basis = If(taxable, total, 0) : tax = CDbl(lineTax) : taxPercent = CDbl(pct)
+            total = CDbl(lineTotal)
+            basis = 0
+            If taxable Then basis = total
+            tax = CDbl(lineTax)
+            taxPercent = CDbl(pct)
             Return weight
         End Function
 
@@ -174,25 +183,44 @@ Namespace EnterpriseCLR.Core
             Dim relation As DataRelation = Nothing
             Dim keys As New List(Of String)
             If detail IsNot Nothing Then
-                relation = header.ChildRelations.Cast(Of DataRelation)().FirstOrDefault(Function(r) r.ChildTable Is detail)
-                keys = (From c In header.PrimaryKey Where detail.Columns.Contains(c.ColumnName) Select c.ColumnName).ToList()
+                For Each r As DataRelation In header.ChildRelations
+                    If r.ChildTable Is detail Then
+                        relation = r
+                        Exit For
+                    End If
+                Next
+                For Each c As DataColumn In header.PrimaryKey
+                    If detail.Columns.Contains(c.ColumnName) Then keys.Add(c.ColumnName)
+                Next
             End If
 
             For Each h As DataRow In header.Rows
                 If h.RowState = DataRowState.Deleted Then Continue For
-                Dim lines As IEnumerable(Of DataRow) = New DataRow() {}
+                Dim lines As New List(Of DataRow)
                 If relation IsNot Nothing Then
-                    lines = h.GetChildRows(relation)
+                    lines.AddRange(h.GetChildRows(relation))
                 ElseIf detail IsNot Nothing Then
-                    lines = detail.Rows.Cast(Of DataRow)().Where(Function(d) d.RowState <> DataRowState.Deleted AndAlso _
-                        keys.All(Function(k) d(k).ToString() = h(k).ToString()))
+                    For Each d As DataRow In detail.Rows
+                        If d.RowState = DataRowState.Deleted Then Continue For
+                        Dim sameKeys As Boolean = True
+                        For Each k As String In keys
+                            If d(k).ToString() <> h(k).ToString() Then
+                                sameKeys = False
+                                Exit For
+                            End If
+                        Next
+                        If sameKeys Then lines.Add(d)
+                    Next
                 End If
 
                 Dim subTotal As Decimal = 0, taxable As Decimal = 0, tax As Decimal = 0, weight As Decimal = 0
-                For Each d As DataRow In lines.Where(Function(x) x.RowState <> DataRowState.Deleted).ToList()
+                For Each d As DataRow In lines
+                    If d.RowState = DataRowState.Deleted Then Continue For
                     Dim lineTotal, basis, lineTax, pct As Double
                     weight += RecalcLine(d, -1, lineTotal, basis, lineTax, pct)
-                    subTotal += CDec(lineTotal) : taxable += CDec(basis) : tax += CDec(lineTax)
+                    subTotal += CDec(lineTotal)
+                    taxable += CDec(basis)
+                    tax += CDec(lineTax)
                 Next
 
                 Dim discount As Decimal = Num(h, "DiscountAmount")
@@ -212,7 +240,8 @@ Namespace EnterpriseCLR.Core
         End Sub
 
         Private Shared Function Num(ByVal row As DataRow, ByVal column As String) As Decimal
-            Return If(row.Table.Columns.Contains(column), DataHelper.ToCurrency(row(column), 0D), 0D)
+            If Not row.Table.Columns.Contains(column) Then Return 0D
+            Return DataHelper.ToCurrency(row(column), 0D)
         End Function
 
         Private Shared Function Money(ByVal value As Decimal) As Decimal

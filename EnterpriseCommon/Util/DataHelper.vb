@@ -15,11 +15,21 @@ Namespace Util
                 wanted.Add(New KeyValuePair(Of DataColumn, Object)(col, ToColumnType(de.Value, col)))
             Next
             For Each rv As DataRowView In view
-                If wanted.All(Function(w) Object.Equals(rv(w.Key.ColumnName), w.Value)) Then Return rv
+                Dim matches As Boolean = True
+                For Each w As KeyValuePair(Of DataColumn, Object) In wanted
+                    If Not Object.Equals(rv(w.Key.ColumnName), w.Value) Then
+                        matches = False
+                        Exit For
+                    End If
+                Next
+                If matches Then Return rv
             Next
             If mustExist Then
-                Throw New InvalidOperationException("no row in " & view.Table.TableName & " matches " & _
-                    String.Join(", ", wanted.Select(Function(w) w.Key.ColumnName & "=" & Convert.ToString(w.Value))))
+                Dim pairs As New List(Of String)
+                For Each w As KeyValuePair(Of DataColumn, Object) In wanted
+                    pairs.Add(w.Key.ColumnName & "=" & Convert.ToString(w.Value))
+                Next
+                Throw New InvalidOperationException("no row in " & view.Table.TableName & " matches " & String.Join(", ", pairs))
             End If
             Return Nothing
         End Function
@@ -49,7 +59,8 @@ Namespace Util
         ''' table's first visible row.
         ''' </summary>
         Public Shared Function NewDetailRowView(ByVal view As DataView) As DataRowView
-            Dim sibling As DataRow = If(view.Count > 0, view(0).Row, Nothing)
+            Dim sibling As DataRow = Nothing
+            If view.Count > 0 Then sibling = view(0).Row
             Dim rv As DataRowView = view.AddNew()
             For Each rel As DataRelation In view.Table.ParentRelations
                 Dim parent As DataRow = Nothing
@@ -66,7 +77,9 @@ Namespace Util
         ''' <summary>True when the column links the table's rows to a master table.</summary>
         Public Shared Function IsLinkedKeyField(ByVal table As DataTable, ByVal field As String) As Boolean
             For Each rel As DataRelation In table.ParentRelations
-                If rel.ChildColumns.Any(Function(c) String.Equals(c.ColumnName, field, StringComparison.OrdinalIgnoreCase)) Then Return True
+                For Each c As DataColumn In rel.ChildColumns
+                    If String.Equals(c.ColumnName, field, StringComparison.OrdinalIgnoreCase) Then Return True
+                Next
             Next
             Return False
         End Function
