@@ -50,9 +50,10 @@ Public Class ShippingTests
     End Sub
 
     ' Order 100003 (10 lb) and invoice 200001 (7 lb) go by UPS Ground from the company's 62701, whose flat handling
-    ' is 5: Freight is the carrier's rate for that route and weight, plus the handling.
-    <TestCase("Order", "OrderHeader", "OrderNumber", "100003", 10), TestCase("Invoice", "InvoiceHeader", "InvoiceNumber", "200001", 7)>
-    Public Sub ShippingRecalcStoresFreightAndHandling(ByVal objectName As String, ByVal table As String, ByVal numberColumn As String, ByVal number As String, ByVal weight As Integer)
+    ' is 5: Freight is the carrier's rate for that route and weight, plus the handling, and the total (subtotal + tax
+    ' + freight) does not add the handling again.
+    <TestCase("Order", "OrderHeader", "OrderNumber", "100003", 10, 238.19), TestCase("Invoice", "InvoiceHeader", "InvoiceNumber", "200001", 7, 86.13)>
+    Public Sub ShippingRecalcStoresFreightAndHandling(ByVal objectName As String, ByVal table As String, ByVal numberColumn As String, ByVal number As String, ByVal weight As Integer, ByVal total As Decimal)
         ResetDatabase()
         Assert.IsTrue(LogIn())
         Dim document As EnterpriseClient.Edit.IDataEditState = OpenRecord(objectName, table, RecordKey(numberColumn, number))
@@ -64,5 +65,6 @@ Public Class ShippingTests
         ShippingRate.GetRate("US", "62701", "US", CStr(header("ShippingZip")), weight, CDec(header("SubTotal")), False, False, 0D, "UPS Ground", carrier, handling, err)
         Assert.AreEqual(carrier + 5D, CDec(header("Freight")))
         Assert.AreEqual(5D, CDec(header("Handling")))
+        Assert.AreEqual(total, CDec(header("Total")))
     End Sub
 End Class
