@@ -148,6 +148,7 @@ Public Class PurchasingTests
     Public Sub DebitMemoRecalcAndUnPost()
         Dim memo As IDataEditState = OpenRecord("DebitMemo", "DebitMemoHeader", RecordKey("PurchaseNumber", "400001"))
         Assert.IsFalse(ActionEnabled(memo.BusinessObject, "UnPostDebitMemo"))
+        memo.RowView("Total") = 0D
         memo.PerformAction("RecalcDebitMemo")
         Assert.AreEqual({80D, 85D, 85D}, Values(memo.RowView, "SubTotal", "Total", "BalanceDue"))
         Dim posted As IDataEditState = OpenRecord("DebitMemo", "DebitMemoHeader", RecordKey("PurchaseNumber", "400002"))

@@ -39,12 +39,12 @@ INSERT INTO [PurchaseDetail] (CompanyID, DivisionID, DepartmentID, PurchaseNumbe
     ('DEMO', 'DEFAULT', 'DEFAULT', '200002', 1, 'WIDGET', 'EAST', 'B1', 'Blue widget', 10, 10, 'EA', 1.5, 15.0, 7.00, 0, 0, 0, 70.00, 0, '5000'),
     ('DEMO', 'DEFAULT', 'DEFAULT', '200003', 1, 'WIDGET', 'MAIN', 'A1', 'Blue widget', 5, 0, 'EA', 1.5, 7.5, 7.00, 0, 0, 0, 35.00, 0, '5000');
 
--- 400001 not posted (totals not yet computed); 400002 posted, not received.
+-- 400001 not posted; 400002 posted, not received.
 INSERT INTO [DebitMemoHeader] (CompanyID, DivisionID, DepartmentID, PurchaseNumber, PurchaseDate, VendorID, CurrencyID, SubTotal, DiscountPers, DiscountAmount, TaxableSubTotal, TaxAmount, Freight, Handling, Total, AmountPaid, BalanceDue, Posted, Received) VALUES
-    ('DEMO', 'DEFAULT', 'DEFAULT', '400001', '2024-03-05', 'STEELCO', 'USD', 0, 0, 0, 0, 0, 5.00, 0, 0, 0, 0, 0, 0),
+    ('DEMO', 'DEFAULT', 'DEFAULT', '400001', '2024-03-05', 'STEELCO', 'USD', 80.00, 0, 0, 0, 0, 5.00, 0, 85.00, 0, 85.00, 0, 0),
     ('DEMO', 'DEFAULT', 'DEFAULT', '400002', '2024-03-09', 'PARTSINC', 'USD', 14.00, 0, 0, 0, 0, 0, 0, 14.00, 0, 14.00, 1, 0);
 INSERT INTO [DebitMemoDetail] (CompanyID, DivisionID, DepartmentID, PurchaseNumber, PurchaseLineNumber, ItemID, Description, OrderQty, ItemUnitPrice, DiscountPerc, Taxable, TaxPercent, Total, TaxAmount) VALUES
-    ('DEMO', 'DEFAULT', 'DEFAULT', '400001', 1, 'FRAME', 'Steel frame, bent', 2, 40.00, 0, 0, 0, 0, 0),
+    ('DEMO', 'DEFAULT', 'DEFAULT', '400001', 1, 'FRAME', 'Steel frame, bent', 2, 40.00, 0, 0, 0, 80.00, 0),
     ('DEMO', 'DEFAULT', 'DEFAULT', '400002', 1, 'WIDGET', 'Blue widget, scratched', 2, 7.00, 0, 0, 0, 14.00, 0);
 
 -- 300001 open, 300002 completed.
