@@ -22,7 +22,10 @@ Module Program
             Next
 
             Dim key As New FilterSet
-            key("CompanyID") = "DEMO" : key("DivisionID") = "DEFAULT" : key("DepartmentID") = "DEFAULT" : key("OrderNumber") = "100003"
+            key("CompanyID") = "DEMO"
+            key("DivisionID") = "DEFAULT"
+            key("DepartmentID") = "DEFAULT"
+            key("OrderNumber") = "100003"
             Dim orderKey As New DBDataKey("Order", "OrderHeader", DBTableType.EditView)
             orderKey.FilterSet = key
             Dim order As IDataEditState = EditFacade.Root.GetChildState(orderKey)
