@@ -70,14 +70,9 @@ Public Class ShipToHandler
 
                 Diag.Assert(elems.Length = 1, "too many rows selected using primary key criteria")
                 row.BeginEdit()
-                row("ShippingName") = elems(0)("ShipToName")
-                row("ShippingAddress1") = elems(0)("ShipToAddress1")
-                row("ShippingAddress2") = elems(0)("ShipToAddress2")
-                row("ShippingAddress3") = elems(0)("ShipToAddress3")
-                row("ShippingCity") = elems(0)("ShipToCity")
-                row("ShippingState") = elems(0)("ShipToState")
-                row("ShippingZip") = elems(0)("ShipToZip")
-                row("ShippingCountry") = elems(0)("ShipToCountry")
+                For Each part As String In New String() {"Name", "Address1", "Address2", "Address3", "City", "State", "Zip", "Country"}
+                    row("Shipping" & part) = elems(0)("ShipTo" & part)
+                Next
                 row.EndEdit()
             End If
         End If
