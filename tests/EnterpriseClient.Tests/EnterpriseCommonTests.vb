@@ -31,7 +31,7 @@ Public Class EnterpriseCommonTests
     Public Sub FilterSetSqlFilterSelectsTheMatchingRow()
         Dim fs As New FilterSet From {{"Name", "O'Hara"}, {"Qty", 5}, {"Price", 2.5D}, {"Paid", True}, {"Due", #3/4/2024#}, {"Note", DBNull.Value}}
         Assert.AreEqual("[Name] = 'O''Hara' AND [Qty] = 5 AND [Price] = 2.5 AND [Paid] = true AND [Due] = '2024-03-04 00:00:00' AND [Note] IS NULL", fs.ToSqlFilter())
-        Dim found = Orders().Select(fs.ToSqlFilter())
+        Dim found As DataRow() = Orders().Select(fs.ToSqlFilter())
         Assert.AreEqual(1, found.Length)
         Assert.AreEqual(DBNull.Value, found(0)("Note"))
     End Sub
@@ -65,7 +65,7 @@ Public Class EnterpriseCommonTests
             New ObjectProperty With {.Name = "TableType", .Value = "EditView"},
             New ObjectProperty With {.Name = "CommandTimeout", .Value = "abc"}}}
         Dim actions As IAction() = New ObjectLoader(Of IAction)("action").LoadObjects({spc, New ObjectDescriptor With {.Name = "PrintAction"}})
-        Dim a = CType(actions(0), EnterpriseClient.Actions.StoredProcedureCall)
+        Dim a As EnterpriseClient.Actions.StoredProcedureCall = CType(actions(0), EnterpriseClient.Actions.StoredProcedureCall)
         Assert.AreEqual("Post", a.Name)
         Assert.AreEqual("enterprise.Order_Post", a.StoredProcedureName)
         Assert.IsTrue(a.Hidden)
@@ -78,7 +78,8 @@ Public Class EnterpriseCommonTests
     <Test>
     Public Sub PermissionLoaderFollowsTheStoredPermissions()
         Dim s As SessionData = SessionData.ActiveInstance
-        Dim saved = (s.LoggedIn, s.Permissions)
+        Dim savedLoggedIn As Boolean = s.LoggedIn
+        Dim savedPermissions As IDictionary(Of String, Boolean) = s.Permissions
         Try
             s.LoggedIn = False
             Assert.Throws(Of AccessDeniedException)(Sub() PermissionLoader.Load(New ObjectInfo With {.Name = "Order"}))
@@ -90,8 +91,8 @@ Public Class EnterpriseCommonTests
             Assert.IsFalse(ro.CanUpdate OrElse ro.CanDeleteRow(Nothing) OrElse ro.CanUpdateRow(Nothing))
             Assert.Throws(Of AccessDeniedException)(Sub() PermissionLoader.Load(New ObjectInfo With {.Name = "Vendor"}))
         Finally
-            s.LoggedIn = saved.LoggedIn
-            s.Permissions = saved.Permissions
+            s.LoggedIn = savedLoggedIn
+            s.Permissions = savedPermissions
         End Try
     End Sub
 
@@ -102,7 +103,7 @@ Public Class EnterpriseCommonTests
         Dim v As IValidator = ValidatorLoader.Load(New ObjectInfo With {.Name = "Order"})
         v.Validate(t.Rows(0))
         Dim row As DataRow = t.NewRow()
-        Dim ex = Assert.Throws(Of ValidationException)(Sub() v.Validate(row))
+        Dim ex As ValidationException = Assert.Throws(Of ValidationException)(Sub() v.Validate(row))
         Assert.AreEqual(ProblemType.NullValue, ex.ProblemType)
         Assert.AreEqual("Orders", ex.TableName)
         Assert.AreEqual({"Name"}, ex.FieldNames)
@@ -110,7 +111,7 @@ Public Class EnterpriseCommonTests
 
     <Test>
     Public Sub SoapFaultsComeBackAsTheirOwnExceptions()
-        Dim v = ExceptionTransport.UnwrapException(ExceptionTransport.CreateSoapException(
+        Dim v As Exception = ExceptionTransport.UnwrapException(ExceptionTransport.CreateSoapException(
             New ValidationException("Value required", ProblemType.NullValue, "Orders", {New DataColumn("Name")})))
         Assert.IsInstanceOf(Of ValidationException)(v)
         Assert.AreEqual({"Name"}, CType(v, ValidationException).FieldNames)

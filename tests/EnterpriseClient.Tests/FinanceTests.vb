@@ -14,11 +14,18 @@ Public Class FinanceTests
     End Function
 
     Private Shared Function Amounts(ByVal row As DataRow, ByVal ParamArray columns() As String) As Decimal()
-        Return columns.Select(Function(c) Convert.ToDecimal(row(c))).ToArray()
+        Dim result As New List(Of Decimal)
+        For Each c As String In columns
+            result.Add(Convert.ToDecimal(row(c)))
+        Next
+        Return result.ToArray()
     End Function
 
     Private Shared Function Row(ByVal table As DataTable, ByVal column As String, ByVal value As Object) As DataRow
-        Return table.Rows.Cast(Of DataRow)().First(Function(r) Object.Equals(r(column), value))
+        For Each r As DataRow In table.Rows
+            If Object.Equals(r(column), value) Then Return r
+        Next
+        Return Nothing
     End Function
 
     <Test>
@@ -42,7 +49,9 @@ Public Class FinanceTests
         ' The cleared items and the charge are reconciled now; what stays open is the next period's.
         Assert.AreEqual({5435D, 800D, 125D}, Amounts(ds.Tables(0).Rows(0), "StartingBalance", "PeriodCredit", "PeriodDebit"))
         Assert.AreEqual(1, ds.Tables("BankReconciliationDetailDebits").Rows.Count)
-        Dim summary As DataRow = ds.Tables("BankReconciliationSummary").Select("SummaryType = 'Post'").Single()
+        Dim posted As DataRow() = ds.Tables("BankReconciliationSummary").Select("SummaryType = 'Post'")
+        Assert.AreEqual(1, posted.Length)
+        Dim summary As DataRow = posted(0)
         Assert.AreEqual({5435D, 0D, 6110D}, Amounts(summary, "BankRecEndingBalance", "BankRecDifference", "BankRecEndingBookBalance"))
     End Sub
 
@@ -57,7 +66,10 @@ Public Class FinanceTests
         Assert.AreEqual(#3/15/2024#, rec.RowView("BankRecEndDate"))
 
         Dim print As IAction = rec.PerformAction("PrintBankReconciliation")
-        Dim id As String = print.NavigateKey.Split("&"c).Single(Function(p) p.StartsWith("BankRecID=")).Substring(10)
+        Dim id As String = Nothing
+        For Each p As String In print.NavigateKey.Split("&"c)
+            If p.StartsWith("BankRecID=") Then id = p.Substring(10)
+        Next
         rec.BusinessObject.ReloadLookupTables()
         Dim printed As DataRow = Row(rec.BusinessObject.DataSet.Tables("BankReconciliationSummary"), "BankRecID", id)
         Assert.AreEqual("Print", printed("SummaryType"))
@@ -85,7 +97,11 @@ Public Class FinanceTests
         Assert.AreEqual(200D, pay.BusinessObject.DataSet.Tables("PaymentsDetail").Columns("AppliedAmount").DefaultValue)
         Dim saved As DataSet = LoadRecord("Payments", RecordKey("PaymentID", pay.Key.FilterSet("PaymentID"))).DataSet
         Assert.AreEqual(200D, saved.Tables(0).Rows(0)("Amount"))
-        Assert.AreEqual({"STEELCO/5000", "STEELCO/5000"}, saved.Tables("PaymentsDetail").Rows.Cast(Of DataRow)().Select(Function(r) r("PayedID") & "/" & r("GLExpenseAccount")).ToArray())
+        Dim lines As New List(Of String)
+        For Each r As DataRow In saved.Tables("PaymentsDetail").Rows
+            lines.Add(r("PayedID") & "/" & r("GLExpenseAccount"))
+        Next
+        Assert.AreEqual({"STEELCO/5000", "STEELCO/5000"}, lines.ToArray())
 
         ' The server's recalc sums the stored lines of payment 500001 (40 + 60).
         Dim other As IDataEditState = OpenRecord("Payments", "PaymentsHeader", RecordKey("PaymentID", "500001"))
@@ -166,7 +182,7 @@ Public Class FinanceTests
         group.Accept()
         Dim saved As DataSet = LoadRecord("TaxGroup", RecordKey("TaxGroupID", "STATE")).DataSet
         Assert.AreEqual(0.75, saved.Tables(0).Rows(0)("TotalPercent"))
-        Assert.AreEqual("COUNTY", saved.Tables("TaxGroupContent").Rows.Cast(Of DataRow)().Single()("TaxGroupDetailID"))
+        Assert.AreEqual({"COUNTY"}, ColumnValues(saved.Tables("TaxGroupContent").Rows, "TaxGroupDetailID"))
 
         Dim detail As IDataEditState = OpenRecord("TaxGroupDetail", "TaxGroupDetail", RecordKey("TaxGroupDetailID", "COUNTY"))
         Dim sangamon As FilterSet = RecordKey("TaxGroupDetailID", "COUNTY")
@@ -183,16 +199,15 @@ Public Class FinanceTests
 
     <Test>
     Public Sub MemorizeIsToggledAndStoredThroughSysExec()
-        Dim memorized As Func(Of Integer) = Function() DB.GetBusinessObject("MemorizedPayments", Nothing, DBTableType.List, DBTableMode.Existing).DataSet.Tables(0).Rows.Count
-        Assert.AreEqual(1, memorized())
+        Assert.AreEqual(1, DB.GetBusinessObject("MemorizedPayments", Nothing, DBTableType.List, DBTableMode.Existing).DataSet.Tables(0).Rows.Count)
         Dim pay As IDataEditState = OpenRecord("Payments", "PaymentsHeader", RecordKey("PaymentID", "500001"))
         Dim action As IAction = pay.PerformAction("MemorizeAction")
         Assert.AreEqual("Unmemorize", action.Title)
         Assert.IsTrue(pay.RowView("Memorize"))
-        Assert.AreEqual(2, memorized())
+        Assert.AreEqual(2, DB.GetBusinessObject("MemorizedPayments", Nothing, DBTableType.List, DBTableMode.Existing).DataSet.Tables(0).Rows.Count)
         pay.PerformAction("MemorizeAction")
         Assert.AreEqual("Memorize", action.Title)
-        Assert.AreEqual(1, memorized())
+        Assert.AreEqual(1, DB.GetBusinessObject("MemorizedPayments", Nothing, DBTableType.List, DBTableMode.Existing).DataSet.Tables(0).Rows.Count)
     End Sub
 
     <Test>
@@ -255,7 +270,7 @@ Public Class FinanceTests
         ' A customer without credit figures gets a new row; every customer ships to "Same".
         Dim acme As DataSet = LoadRecord("Customer", RecordKey("CustomerID", "ACME")).DataSet
         Assert.AreEqual(DataRowState.Added, acme.Tables("CustomerFinancials").Rows(0).RowState)
-        Assert.AreEqual({"Same", "DEPOT"}, acme.Tables("CustomerShipToLocations").Rows.Cast(Of DataRow)().Select(Function(r) r("ShipToID")).ToArray())
+        Assert.AreEqual({"Same", "DEPOT"}, ColumnValues(acme.Tables("CustomerShipToLocations").Rows, "ShipToID"))
 
         ' A joint payment's vendor, found in the vendor's own company, gives the defaults of new lines.
         Dim joint As IDataEditState = OpenRecord("JointPayments", "JointPaymentsHeader")

@@ -11,11 +11,16 @@ Public Class PurchasingTests
 
     Private Shared Function Stock(ByVal state As IDataEditState, ByVal item As String, ByVal warehouse As String, ByVal bin As String) As Double
         Dim row As DataRow = state.BusinessObject.DataSet.Tables("InventoryByWarehouse").Rows.Find({"DEMO", "DEFAULT", "DEFAULT", item, warehouse, bin})
-        Return If(row Is Nothing, 0.0, CDbl(row("QtyOnHand")))
+        If row Is Nothing Then Return 0.0
+        Return CDbl(row("QtyOnHand"))
     End Function
 
     Private Shared Function Values(ByVal row As DataRowView, ByVal ParamArray columns() As String) As Object()
-        Return columns.Select(Function(c) row(c)).ToArray()
+        Dim result As New List(Of Object)
+        For Each c As String In columns
+            result.Add(row(c))
+        Next
+        Return result.ToArray()
     End Function
 
     <Test>
@@ -110,8 +115,11 @@ Public Class PurchasingTests
         t("ItemID") = "FRAME"
         transfer.BusinessObject.Flush()
         Assert.AreEqual("Steel frame", t("ItemDescription"))
-        t("WarehouseID") = "MAIN" : t("WarehouseBinID") = "A1"
-        t("TransferWarehouseID") = "EAST" : t("TransferWarehouseBinID") = "B1" : t("TransferQty") = 2.0
+        t("WarehouseID") = "MAIN"
+        t("WarehouseBinID") = "A1"
+        t("TransferWarehouseID") = "EAST"
+        t("TransferWarehouseBinID") = "B1"
+        t("TransferQty") = 2.0
         transfer.PerformAction("TransferInventory")
         Assert.AreEqual({3.0, 2.0}, {Stock(transfer, "FRAME", "MAIN", "A1"), Stock(transfer, "FRAME", "EAST", "B1")})
         Assert.AreEqual(0.0, transfer.RowView("TransferQty"))

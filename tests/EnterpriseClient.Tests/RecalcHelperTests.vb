@@ -6,11 +6,13 @@ Public Class RecalcHelperTests
     ' A <doc>Header / <doc>Detail pair keyed by OrderNumber; the other named columns are Decimal.
     Private Shared Function Doc(ByVal name As String, ByVal headerCols As String, ByVal detailCols As String) As DataSet
         Dim ds As New DataSet()
-        For Each t In {New With {.Name = name & "Header", .Cols = headerCols}, New With {.Name = name & "Detail", .Cols = detailCols}}
-            Dim table As DataTable = ds.Tables.Add(t.Name)
+        Dim names As String() = {name & "Header", name & "Detail"}
+        Dim cols As String() = {headerCols, detailCols}
+        For i As Integer = 0 To 1
+            Dim table As DataTable = ds.Tables.Add(names(i))
             table.Columns.Add("OrderNumber", GetType(String))
-            For Each c In t.Cols.Split(","c)
-                table.Columns.Add(c, If(c = "Taxable", GetType(Boolean), GetType(Decimal)))
+            For Each c As String In cols(i).Split(","c)
+                table.Columns.Add(c, IIf(c = "Taxable", GetType(Boolean), GetType(Decimal)))
             Next
         Next
         ds.Tables(0).PrimaryKey = {ds.Tables(0).Columns(0)}
@@ -26,8 +28,8 @@ Public Class RecalcHelperTests
 
     <Test>
     Public Sub LineTotalIsQuantityTimesPriceLessDiscount()
-        Dim ds = Doc("Order", HeaderCols, LineCols)
-        Dim row = Line(ds, "Order", "1", 3, 10.5, 10, Nothing, Nothing, 1.25)
+        Dim ds As DataSet = Doc("Order", HeaderCols, LineCols)
+        Dim row As DataRow = Line(ds, "Order", "1", 3, 10.5, 10, Nothing, Nothing, 1.25)
         Dim total, basis As Double
         RecalcHelper.RecalcOrderDetail(row, total, basis, -1.0)
         Assert.AreEqual(28.35D, row("Total"))
@@ -38,9 +40,9 @@ Public Class RecalcHelperTests
 
     <Test>
     Public Sub TaxOnlyOnTaxableLines()
-        Dim ds = Doc("Purchase", HeaderCols, LineCols)
-        Dim taxed = Line(ds, "Purchase", "1", 2, 10, Nothing, True, 7.5)
-        Dim untaxed = Line(ds, "Purchase", "1", 2, 10, Nothing, Nothing, 7.5)
+        Dim ds As DataSet = Doc("Purchase", HeaderCols, LineCols)
+        Dim taxed As DataRow = Line(ds, "Purchase", "1", 2, 10, Nothing, True, 7.5)
+        Dim untaxed As DataRow = Line(ds, "Purchase", "1", 2, 10, Nothing, Nothing, 7.5)
         Dim pct, tax As Double
         RecalcHelper.RecalcPurchaseDetail(taxed, pct, tax)
         RecalcHelper.RecalcPurchaseDetail(untaxed, pct, tax)
@@ -50,8 +52,8 @@ Public Class RecalcHelperTests
 
     <Test>
     Public Sub HeaderRollsUpItsOwnLinesWithFreightNotHandling()
-        Dim ds = Doc("Invoice", HeaderCols, LineCols)
-        Dim h = ds.Tables("InvoiceHeader").Rows.Add("1", Nothing, Nothing, 5, Nothing, 12, 3)
+        Dim ds As DataSet = Doc("Invoice", HeaderCols, LineCols)
+        Dim h As DataRow = ds.Tables("InvoiceHeader").Rows.Add("1", Nothing, Nothing, 5, Nothing, 12, 3)
         ds.Tables("InvoiceHeader").Rows.Add("2")
         Line(ds, "Invoice", "1", 1, 100, Nothing, True, 10, 2)
         Line(ds, "Invoice", "1", 2, 20, 50, False, 10, 1)
@@ -63,9 +65,10 @@ Public Class RecalcHelperTests
 
     <Test>
     Public Sub BalanceDueIsTotalLessPaidAfterHeaderDiscountPercent()
-        Dim ds = Doc("Return", HeaderCols & ",DiscountPers", LineCols)
-        Dim h = ds.Tables("ReturnHeader").Rows.Add("1")
-        h("DiscountPers") = 10 : h("AmountPaid") = 50
+        Dim ds As DataSet = Doc("Return", HeaderCols & ",DiscountPers", LineCols)
+        Dim h As DataRow = ds.Tables("ReturnHeader").Rows.Add("1")
+        h("DiscountPers") = 10
+        h("AmountPaid") = 50
         Line(ds, "Return", "1", 4, 50)
         RecalcHelper.RecalcReturn(ds)
         Assert.AreEqual({20D, 180D, 130D}, {h("DiscountAmount"), h("Total"), h("BalanceDue")})
@@ -73,9 +76,9 @@ Public Class RecalcHelperTests
 
     <Test>
     Public Sub WorkOrderLineCostsQuantityTimesAllUnitCosts()
-        Dim ds = Doc("InventoryWorkOrder", "Total", "WorkOrderBOMQuantity,WorkOrderBOMUnitCost,WorkOrderBOMUnitLabor,WorkOrderBOMOtherCost,WorkOrderBOMTotalCost")
+        Dim ds As DataSet = Doc("InventoryWorkOrder", "Total", "WorkOrderBOMQuantity,WorkOrderBOMUnitCost,WorkOrderBOMUnitLabor,WorkOrderBOMOtherCost,WorkOrderBOMTotalCost")
         ds.Tables(0).Rows.Add("1")
-        Dim bom = Line(ds, "InventoryWorkOrder", "1", 3, 2, 1.5, Nothing)
+        Dim bom As DataRow = Line(ds, "InventoryWorkOrder", "1", 3, 2, 1.5, Nothing)
         Line(ds, "InventoryWorkOrder", "1", 1, 10, 0, 0)
         Dim result As Double
         RecalcHelper.RecalcInventoryWorkOrderDetail(bom, result)
@@ -86,11 +89,11 @@ Public Class RecalcHelperTests
 
     <Test>
     Public Sub SecondRecalcWritesNothing()
-        Dim ds = Doc("Order", HeaderCols, LineCols)
+        Dim ds As DataSet = Doc("Order", HeaderCols, LineCols)
         ds.Tables("OrderHeader").Rows.Add("1", Nothing, Nothing, 1.99, Nothing, 4.95)
         Line(ds, "Order", "1", 3, 3.33, 15, True, 8.25, 0.1)
         RecalcHelper.RecalcOrder(ds)
-        Dim total = ds.Tables("OrderHeader").Rows(0)("Total")
+        Dim total As Object = ds.Tables("OrderHeader").Rows(0)("Total")
         ds.AcceptChanges()
         RecalcHelper.RecalcOrder(ds)
         Assert.IsFalse(ds.HasChanges())

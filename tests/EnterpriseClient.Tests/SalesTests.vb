@@ -29,7 +29,7 @@ Public Class SalesTests
         Dim line As DataRow = doc.BusinessObject.DataSet.Tables(1).Rows(0)
         line("OrderQty") = 10
         doc.BusinessObject.Flush()
-        Assert.AreEqual(If(objectName = "CreditMemo", 50D, 125D), CDec(line("Total")))
+        Assert.AreEqual(IIf(objectName = "CreditMemo", 50D, 125D), CDec(line("Total")))
         Assert.IsTrue(ActionEnabled(doc.BusinessObject, recalc, doc.RowView.Row))
         doc.PerformAction(recalc)
         Assert.AreEqual(125D, CDec(line("Total")))
@@ -60,7 +60,7 @@ Public Class SalesTests
         Dim line As DataRow = doc.BusinessObject.DataSet.Tables(1).Rows(1)
         line("ItemID") = "GADGET"
         doc.BusinessObject.Flush()
-        Assert.AreEqual({"Gadget, large", 45D, "MAIN", If(bin, CObj(DBNull.Value)), "G-1001", 6.25, 90D, 5.63D, "4000"},
+        Assert.AreEqual({"Gadget, large", 45D, "MAIN", IIf(bin Is Nothing, DBNull.Value, bin), "G-1001", 6.25, 90D, 5.63D, "4000"},
                         {line("Description"), line("ItemUnitPrice"), line("WarehouseID"), line("WarehouseBinID"), line("SerialNumber"),
                          line("TaxPercent"), line("Total"), line("TaxAmount"), line("GLSalesAccount")})
         line("WarehouseID") = "EAST"

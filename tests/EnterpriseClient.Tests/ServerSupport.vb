@@ -36,7 +36,8 @@ Public Module TestServer
 
     ''' <summary>Opens an order for editing (a new one when number is Nothing).</summary>
     Public Function OpenOrder(Optional ByVal number As String = Nothing) As IDataEditState
-        Return OpenRecord("Order", "OrderHeader", If(number Is Nothing, Nothing, RecordKey("OrderNumber", number)))
+        If number Is Nothing Then Return OpenRecord("Order", "OrderHeader")
+        Return OpenRecord("Order", "OrderHeader", RecordKey("OrderNumber", number))
     End Function
 
     ''' <summary>Opens the list of an object, paged by the BlockSize of App.config.</summary>
@@ -60,11 +61,29 @@ Public Module TestServer
 
     ''' <summary>Whether the object's action would be enabled on the row (by default its first header row).</summary>
     Public Function ActionEnabled(ByVal bo As IBusinessObject, ByVal action As String, Optional ByVal row As DataRow = Nothing) As Boolean
-        Return bo.Actions.Single(Function(a) a.Name = action).ShouldEnable(bo, If(row, bo.DataSet.Tables(0).Rows(0)))
+        If row Is Nothing Then row = bo.DataSet.Tables(0).Rows(0)
+        Dim found As IAction = Nothing
+        For Each a As IAction In bo.Actions
+            If a.Name = action Then found = a
+        Next
+        Return found.ShouldEnable(bo, row)
     End Function
 
     Public Function OrderNumbers(ByVal rows As IEnumerable) As String()
-        Return rows.Cast(Of DataRowView)().Select(Function(r) CStr(r("OrderNumber"))).ToArray()
+        Dim numbers As New List(Of String)
+        For Each r As DataRowView In rows
+            numbers.Add(CStr(r("OrderNumber")))
+        Next
+        Return numbers.ToArray()
+    End Function
+
+    ''' <summary>The values of a column in rows (DataRows or DataRowViews), in their order.</summary>
+    Public Function ColumnValues(ByVal rows As IEnumerable, ByVal column As String) As Object()
+        Dim values As New List(Of Object)
+        For Each r As Object In rows
+            values.Add(r(column))
+        Next
+        Return values.ToArray()
     End Function
 
     Public Function FreePort() As Integer
@@ -92,11 +111,11 @@ Public Module TestServer
         For Each f As String In IO.Directory.GetFiles(TestContext.CurrentContext.TestDirectory, "*.dll")
             IO.File.Copy(f, IO.Path.Combine(folder, "bin", IO.Path.GetFileName(f)))
         Next
-        Dim config = <configuration><appSettings>
-                                        <add key="UseDirectDataAccessor" value="false"/>
-                                        <add key="WebServicesBase" value=<%= webServicesBase %>/>
-                                        <%= extra %>
-                                    </appSettings></configuration>
+        Dim config As Xml.Linq.XElement = <configuration><appSettings>
+                                                             <add key="UseDirectDataAccessor" value="false"/>
+                                                             <add key="WebServicesBase" value=<%= webServicesBase %>/>
+                                                             <%= extra %>
+                                                         </appSettings></configuration>
         config.Save(IO.Path.Combine(folder, "web.config"))
         Return CType(System.Web.Hosting.ApplicationHost.CreateApplicationHost(GetType(T), "/", folder), T)
     End Function

@@ -13,8 +13,19 @@ Public Class ViewsAndStatesTests
 
     Private Shared Function Rows(ByVal view As IView, ByVal column As String, Optional ByVal sort As String = Nothing) As Object()
         Dim approx As Integer
-        Return view.ExecuteSelect(sort, 0, 0, approx).Cast(Of DataRowView)().Select(Function(r) r(column)).ToArray()
+        Return ColumnValues(view.ExecuteSelect(sort, 0, 0, approx), column)
     End Function
+
+    ''' <summary>What PickedCustomerComesBackToTheOrder's states hand back (ReceiveResult's value, the Accepted state), in order.</summary>
+    Private m_Results As List(Of Object)
+
+    Private Sub ResultReceived(ByVal state As IDataEditState, ByVal value As Object)
+        m_Results.Add(value)
+    End Sub
+
+    Private Sub StateAccepted(ByVal state As IDataEditState)
+        m_Results.Add(state)
+    End Sub
 
     Private Shared Function No(ByVal number As String) As FilterSet
         Return RecordKey("OrderNumber", number)
@@ -22,7 +33,7 @@ Public Class ViewsAndStatesTests
 
     ''' <summary>An edit key; ExternalLookup keys name the relation "CustomerID".</summary>
     Private Shared Function Key(ByVal objectName As String, ByVal table As String, ByVal mode As EditMode, Optional ByVal filter As FilterSet = Nothing) As DBDataKey
-        Dim k As New DBDataKey(objectName, table, DBTableType.EditView, False, mode) With {.FilterSet = If(filter, New FilterSet)}
+        Dim k As New DBDataKey(objectName, table, DBTableType.EditView, False, mode) With {.FilterSet = IIf(filter Is Nothing, New FilterSet, filter)}
         If mode = EditMode.ExternalLookup Then k.LookupRelationName = "CustomerID"
         Return k
     End Function
@@ -30,8 +41,8 @@ Public Class ViewsAndStatesTests
     ' Session columns and document numbers stay disabled, keys only once stored; text takes the column's type.
     <Test>
     Public Sub DetailModeViewEditsTheHeaderRow()
-        Dim order = OpenOrder("100003")
-        Dim view = ViewFacade.CreateView(order, "OrderHeader")
+        Dim order As IDataEditState = OpenOrder("100003")
+        Dim view As IView = ViewFacade.CreateView(order, "OrderHeader")
         Assert.AreEqual({"100003"}, Rows(view, "OrderNumber"))
         Assert.AreEqual({False, True}, {view.ShouldEnableField("CompanyID"), view.ShouldEnableField("CustomerID")})
         Assert.IsFalse(ViewFacade.CreateView(OpenOrder(), "OrderHeader").ShouldEnableField("OrderNumber"))
@@ -46,8 +57,8 @@ Public Class ViewsAndStatesTests
     ' order's customer (header view filter). A value missing from the lookup table gets a row of its own.
     <Test>
     Public Sub LookupModeViewListsTheRowsOfTheRelation()
-        Dim order = OpenOrder("100002")
-        Dim customers = ViewFacade.CreateView(order, "OrderHeader.CustomerID")
+        Dim order As IDataEditState = OpenOrder("100002")
+        Dim customers As IView = ViewFacade.CreateView(order, "OrderHeader.CustomerID")
         Assert.AreEqual({DBNull.Value, "ACME", "GLOBEX", "INITECH"}, Rows(customers, "CustomerID", "CustomerID"))
         Assert.AreEqual({DBNull.Value, "HQ"}, Rows(ViewFacade.CreateView(order, "OrderHeader.ShipToID"), "ShipToID"))
         order.RowView("CustomerID") = "NEWCO"
@@ -57,32 +68,32 @@ Public Class ViewsAndStatesTests
     ' A lookup table named alone (header view filter "*CustomerInformation") or a "*TABLE" spec: the main row's one row.
     <Test>
     Public Sub EditableLookupModeViewEditsTheRowOfTheMainRow()
-        Dim order = OpenOrder("100002")
-        Dim customer = ViewFacade.CreateView(order, "CustomerInformation")
+        Dim order As IDataEditState = OpenOrder("100002")
+        Dim customer As IView = ViewFacade.CreateView(order, "CustomerInformation")
         Assert.AreEqual({"GLOBEX"}, Rows(customer, "CustomerID"))
         Assert.AreEqual({False, True}, {customer.ShouldEnableField("CustomerID"), customer.ShouldEnableField("CustomerName")})
         Assert.AreEqual(1, customer.ExecuteUpdate(RecordKey("CustomerID", "GLOBEX"), Pairs("CustomerName", "Globex Corp.")))
         order.Accept()
         Assert.AreEqual("Globex Corp.", LoadRecord("Customer", RecordKey("CustomerID", "GLOBEX")).DataSet.Tables(0).Rows(0)("CustomerName"))
-        Dim financials = ViewFacade.CreateView(OpenRecord("Customer", "CustomerInformation", RecordKey("CustomerID", "GLOBEX")), "*CustomerFinancials")
+        Dim financials As IView = ViewFacade.CreateView(OpenRecord("Customer", "CustomerInformation", RecordKey("CustomerID", "GLOBEX")), "*CustomerFinancials")
         Assert.AreEqual({5000D}, Rows(financials, "CreditLimit"))
     End Sub
 
     ' A list page's row is stored at once; a line of an order's (sorted) grid with the order.
     <Test>
     Public Sub GridRowsAreUpdatedInPlace()
-        Dim list = ViewFacade.CreateView(OpenList("Order", "OrderHeader"), "OrderHeader")
+        Dim list As IView = ViewFacade.CreateView(OpenList("Order", "OrderHeader"), "OrderHeader")
         Rows(list, "OrderNumber")
         Assert.AreEqual(1, list.ExecuteUpdate(No("100002"), Pairs("Notes", "rush")))
         Assert.AreEqual("rush", LoadRecord("Order", No("100002")).DataSet.Tables(0).Rows(0)("Notes"))
-        Dim order = OpenOrder("100003")
-        Dim lines = ViewFacade.CreateView(order, "OrderDetail")
+        Dim order As IDataEditState = OpenOrder("100003")
+        Dim lines As IView = ViewFacade.CreateView(order, "OrderDetail")
         Assert.AreEqual({"WIDGET", "SERVICE", "GADGET"}, Rows(lines, "ItemID", "ItemID DESC"))
-        Dim line = No("100003")
+        Dim line As FilterSet = No("100003")
         line("OrderLineNumber") = 3
         Assert.AreEqual(1, lines.ExecuteUpdate(line, Pairs("OrderQty", 5.0, "Description", Nothing)))
         order.Accept()
-        Dim saved = LoadRecord("Order", No("100003")).DataSet.Tables(1).Select("", "OrderLineNumber")
+        Dim saved As DataRow() = LoadRecord("Order", No("100003")).DataSet.Tables(1).Select("", "OrderLineNumber")
         Assert.AreEqual({3, 5.0, DBNull.Value}, {saved.Length, saved(2)("OrderQty"), saved(2)("Description")})
     End Sub
 
@@ -108,21 +119,21 @@ Public Class ViewsAndStatesTests
     ' A line opened from its order (detail-detail) shares the order's data and is saved with it, as is a new line.
     <Test>
     Public Sub LineOpenedFromItsOrderIsSavedWithIt()
-        Dim order = OpenOrder("100003")
-        Dim gadget = FilterSet.CreateFromPrimaryKey(order.BusinessObject.DataSet.Tables("OrderDetail").Rows(1))
-        Dim line = order.GetChildState(Key("Order", "OrderDetail", EditMode.Plain, gadget))
-        Dim view = ViewFacade.CreateView(line, "OrderDetail")
+        Dim order As IDataEditState = OpenOrder("100003")
+        Dim gadget As FilterSet = FilterSet.CreateFromPrimaryKey(order.BusinessObject.DataSet.Tables("OrderDetail").Rows(1))
+        Dim line As IDataEditState = order.GetChildState(Key("Order", "OrderDetail", EditMode.Plain, gadget))
+        Dim view As IView = ViewFacade.CreateView(line, "OrderDetail")
         Assert.AreEqual({"GADGET"}, Rows(view, "ItemID"))
         Assert.AreEqual({False, True}, {view.ShouldEnableField("OrderNumber"), view.ShouldEnableField("OrderQty")})
         view.ExecuteUpdate(New Hashtable, Pairs("OrderQty", "3"))
         Assert.Throws(Of InternalErrorException)(Sub() line.Flush())
         line.Accept()
-        Dim added = order.GetChildState(Key("Order", "OrderDetail", EditMode.Plain))
+        Dim added As IDataEditState = order.GetChildState(Key("Order", "OrderDetail", EditMode.Plain))
         added.RowView("ItemID") = "MANUAL"
         added.Accept()
         order.Accept()
-        Dim saved = LoadRecord("Order", No("100003")).DataSet.Tables(1).Select("", "OrderLineNumber")
-        Assert.AreEqual({"WIDGET", "GADGET", "SERVICE", "MANUAL"}, saved.Select(Function(r) r("ItemID")).ToArray())
+        Dim saved As DataRow() = LoadRecord("Order", No("100003")).DataSet.Tables(1).Select("", "OrderLineNumber")
+        Assert.AreEqual({"WIDGET", "GADGET", "SERVICE", "MANUAL"}, ColumnValues(saved, "ItemID"))
         Assert.AreEqual(3.0, saved(1)("OrderQty"))
     End Sub
 
@@ -130,16 +141,16 @@ Public Class ViewsAndStatesTests
     ' (ExternalLookup) as a ReturnedRow that sets the order's CustomerID, forced when unchanged.
     <Test>
     Public Sub PickedCustomerComesBackToTheOrder()
-        Dim order = OpenOrder("100003")
-        Dim results As New List(Of Object)
-        AddHandler order.ReceiveResult, Sub(s, v) results.Add(v)
-        Dim list = order.GetChildState(New DBDataKey("Customer", "CustomerInformation", DBTableType.List))
-        AddHandler list.Accepted, Sub(s) results.Add(s)
+        Dim order As IDataEditState = OpenOrder("100003")
+        m_Results = New List(Of Object)
+        AddHandler order.ReceiveResult, AddressOf ResultReceived
+        Dim list As IDataEditState = order.GetChildState(New DBDataKey("Customer", "CustomerInformation", DBTableType.List))
+        AddHandler list.Accepted, AddressOf StateAccepted
         list.Parent.ChildResult("GLOBEX")
         list.Accept()
-        Assert.AreEqual({"GLOBEX", list}, results)
+        Assert.AreEqual({"GLOBEX", list}, m_Results)
         Assert.IsEmpty(order.Children)
-        Dim created = order.GetChildState(Key("Customer", "CustomerInformation", EditMode.ExternalLookup))
+        Dim created As IDataEditState = order.GetChildState(Key("Customer", "CustomerInformation", EditMode.ExternalLookup))
         created.RowView("CustomerID") = "WAYNE"
         created.RowView("CustomerName") = "Wayne Enterprises"
         created.Accept()
@@ -152,14 +163,16 @@ Public Class ViewsAndStatesTests
     ' A ship-to added from its customer (ExternalChild) takes the customer's key, locked, and joins the customer's table.
     <Test>
     Public Sub NewShipToJoinsItsCustomer()
-        Dim cust = OpenRecord("Customer", "CustomerInformation", RecordKey("CustomerID", "ACME"))
-        Dim shipTo = cust.GetChildState(Key("CustomerShipTo", "CustomerShipToLocations", EditMode.ExternalChild))
-        Dim view = ViewFacade.CreateView(shipTo, "CustomerShipToLocations")
+        Dim cust As IDataEditState = OpenRecord("Customer", "CustomerInformation", RecordKey("CustomerID", "ACME"))
+        Dim shipTo As IDataEditState = cust.GetChildState(Key("CustomerShipTo", "CustomerShipToLocations", EditMode.ExternalChild))
+        Dim view As IView = ViewFacade.CreateView(shipTo, "CustomerShipToLocations")
         Assert.AreEqual({"ACME", False, True}, {shipTo.RowView("CustomerID"), view.ShouldEnableField("CustomerID"), view.ShouldEnableField("ShipToID")})
         shipTo.RowView("ShipToID") = "DOCK"
         shipTo.RowView("ShipToName") = "Acme dock"
         shipTo.Accept()
-        Dim row = cust.BusinessObject.DataSet.Tables("CustomerShipToLocations").Select("ShipToID = 'DOCK'").Single()
+        Dim docks As DataRow() = cust.BusinessObject.DataSet.Tables("CustomerShipToLocations").Select("ShipToID = 'DOCK'")
+        Assert.AreEqual(1, docks.Length)
+        Dim row As DataRow = docks(0)
         Assert.AreEqual({"Acme dock", DataRowState.Unchanged}, {row("ShipToName"), row.RowState})
         Assert.AreEqual(1, LoadRecord("Customer", RecordKey("CustomerID", "ACME")).DataSet.Tables(1).Select("ShipToID = 'DOCK'").Length)
     End Sub
@@ -167,13 +180,13 @@ Public Class ViewsAndStatesTests
     ' A list runs an action on the loaded rows it names (others are skipped), reloads, and flushes its open records.
     <Test>
     Public Sub ListRunsActionsOnItsRowsAndFlushesItsRecords()
-        Dim list = OpenList("Order", "OrderHeader")
+        Dim list As IDataEditState = OpenList("Order", "OrderHeader")
         Dim approx As Integer
         ViewFacade.CreateView(list, "OrderHeader").ExecuteSelect("OrderNumber DESC", 0, 3, approx)
         list.PerformAction("PostAction", {No("100005"), No("100007"), No("100003")})
-        Assert.AreEqual({True, False, True}, list.DataView.Cast(Of DataRowView)().Select(Function(r) r("Posted")).ToArray())
+        Assert.AreEqual({True, False, True}, ColumnValues(list.DataView, "Posted"))
         Assert.IsFalse(LoadRecord("Order", No("100003")).DataSet.Tables(0).Rows(0)("Posted"))
-        Dim order = list.GetChildState(New DBDataKey("Order", "OrderHeader", DBTableType.Extension) With {.FilterSet = No("100006")})
+        Dim order As IDataEditState = list.GetChildState(New DBDataKey("Order", "OrderHeader", DBTableType.Extension) With {.FilterSet = No("100006")})
         order.RowView("Notes") = "from the list"
         list.Flush()
         Assert.AreEqual("from the list", LoadRecord("Order", No("100006")).DataSet.Tables(0).Rows(0)("Notes"))
@@ -183,22 +196,23 @@ Public Class ViewsAndStatesTests
     ' Accept that misses a required column fails with the state, which stays open.
     <Test>
     Public Sub RejectPartialAcceptAndFailedAccept()
-        Dim order = OpenOrder("100003")
+        Dim order As IDataEditState = OpenOrder("100003")
         order.RowView("Notes") = "dropped"
         order.Reject()
         Assert.AreEqual({0, DBNull.Value}, {EditFacade.Root.Children.Length, order.RowView("Notes")})
         order = OpenOrder("100003")
         order.RowView("Notes") = "kept"
-        Dim line = order.GetChildState(Key("Order", "OrderDetail", EditMode.Plain, FilterSet.CreateFromPrimaryKey(order.BusinessObject.DataSet.Tables(1).Rows(0))))
+        Dim line As IDataEditState = order.GetChildState(Key("Order", "OrderDetail", EditMode.Plain, FilterSet.CreateFromPrimaryKey(order.BusinessObject.DataSet.Tables(1).Rows(0))))
         line.RowView("OrderQty") = 7.0
         order.PartialAccept()
         Assert.AreEqual({"kept", 7.0}, {LoadRecord("Order", No("100003")).DataSet.Tables(0).Rows(0)("Notes"), LoadRecord("Order", No("100003")).DataSet.Tables(1).Rows(0)("OrderQty")})
         Assert.AreSame(order, OpenOrder("100003"))
         Assert.AreEqual({line}, order.Children)
-        Dim cust = OpenRecord("Customer", "CustomerInformation")
+        Dim cust As IDataEditState = OpenRecord("Customer", "CustomerInformation")
         cust.RowView("CustomerName") = "Nameless"
-        Dim ex = Assert.Throws(Of StateValidationException)(Sub() cust.Accept())
-        Assert.AreEqual({"CustomerInformation", "CustomerID"}, {ex.TableName, ex.FieldNames.Single()})
+        Dim ex As StateValidationException = Assert.Throws(Of StateValidationException)(Sub() cust.Accept())
+        Assert.AreEqual(1, ex.FieldNames.Length)
+        Assert.AreEqual({"CustomerInformation", "CustomerID"}, {ex.TableName, ex.FieldNames(0)})
         Assert.AreSame(cust, ex.TargetState)
         Assert.AreEqual({order, cust}, EditFacade.Root.Children)
     End Sub
@@ -207,11 +221,11 @@ Public Class ViewsAndStatesTests
     ' opening a lasting state drops the transient ones.
     <Test>
     Public Sub EqualKeysFindTheSameState()
-        Dim order = OpenOrder("100003")
+        Dim order As IDataEditState = OpenOrder("100003")
         order.Flush()
         Assert.AreSame(order, OpenOrder("100003"))
         Assert.AreSame(order, EditFacade.GetStateByIndex(order.Index))
-        Dim peek = EditFacade.Root.GetChildState(New DBDataKey("Order", "OrderHeader", DBTableType.EditView, True) With {.FilterSet = No("100004")})
+        Dim peek As IDataEditState = EditFacade.Root.GetChildState(New DBDataKey("Order", "OrderHeader", DBTableType.EditView, True) With {.FilterSet = No("100004")})
         Assert.AreEqual(2, EditFacade.Root.Children.Length)
         OpenOrder("100005")
         Assert.IsNull(EditFacade.GetStateByIndex(peek.Index))

@@ -47,78 +47,88 @@ Public Class WebServiceTests
 
     <Test>
     Public Sub LogInHoldsForEveryServiceUntilLogOut()
-        m_Client.Run(Sub()
-                         Dim security As ISecurityManager = DB.DataAccessor.GetSecurityManager()
-                         Assert.AreEqual("WsSecurityManager", security.GetType().Name)
-                         Assert.IsTrue(SessionData.ActiveInstance.Permissions("Order"))
-                         Assert.IsTrue(security.AccessGranted)
-                         Assert.IsTrue(DB.IsAccessible("Order"))
-                         security.LogOut()
-                         Assert.IsFalse(security.AccessGranted)
-                         Assert.Throws(Of EnterpriseCommon.Security.AccessDeniedException)(Sub() OpenOrder("100003"))
-                         Assert.IsFalse(LogIn("ADMIN", "wrong"))
-                     End Sub)
+        m_Client.Run(AddressOf LogInHoldsForEveryServiceUntilLogOutInClient)
+    End Sub
+
+    Private Shared Sub LogInHoldsForEveryServiceUntilLogOutInClient()
+        Dim security As ISecurityManager = DB.DataAccessor.GetSecurityManager()
+        Assert.AreEqual("WsSecurityManager", security.GetType().Name)
+        Assert.IsTrue(SessionData.ActiveInstance.Permissions("Order"))
+        Assert.IsTrue(security.AccessGranted)
+        Assert.IsTrue(DB.IsAccessible("Order"))
+        security.LogOut()
+        Assert.IsFalse(security.AccessGranted)
+        Assert.Throws(Of EnterpriseCommon.Security.AccessDeniedException)(Sub() OpenOrder("100003"))
+        Assert.IsFalse(LogIn("ADMIN", "wrong"))
     End Sub
 
     <Test>
     Public Sub OrdersAreListedAndPaged()
-        m_Client.Run(Sub()
-                         Dim view As IView = ViewFacade.CreateView(OpenList("Order", "OrderHeader"), "OrderHeader")
-                         Dim approx As Integer
-                         Assert.AreEqual({"100001", "100002", "100003"}, OrderNumbers(view.ExecuteSelect("OrderNumber", 0, 3, approx)))
-                         Assert.AreEqual({"100004", "100005", "100006"}, OrderNumbers(view.ExecuteSelect("OrderNumber", 3, 3, approx)))
-                     End Sub)
+        m_Client.Run(AddressOf OrdersAreListedAndPagedInClient)
+    End Sub
+
+    Private Shared Sub OrdersAreListedAndPagedInClient()
+        Dim view As IView = ViewFacade.CreateView(OpenList("Order", "OrderHeader"), "OrderHeader")
+        Dim approx As Integer
+        Assert.AreEqual({"100001", "100002", "100003"}, OrderNumbers(view.ExecuteSelect("OrderNumber", 0, 3, approx)))
+        Assert.AreEqual({"100004", "100005", "100006"}, OrderNumbers(view.ExecuteSelect("OrderNumber", 3, 3, approx)))
     End Sub
 
     <Test>
     Public Sub OrdersAreEditedAndAdded()
-        m_Client.Run(Sub()
-                         Dim order As IDataEditState = OpenOrder("100003")
-                         Assert.AreEqual(3, order.BusinessObject.DataSet.Tables("OrderDetail").Rows.Count)
-                         order.RowView("Notes") = "sent by SOAP"
-                         order.Accept()
-                         Dim again As IBusinessObject = LoadRecord("Order", RecordKey("OrderNumber", "100003"))
-                         Assert.AreEqual("sent by SOAP", again.DataSet.Tables("OrderHeader").Rows(0)("Notes"))
+        m_Client.Run(AddressOf OrdersAreEditedAndAddedInClient)
+    End Sub
 
-                         Dim added As IDataEditState = OpenOrder()
-                         Assert.AreEqual("DEFAULT", added.RowView("OrderNumber"))
-                         Assert.AreEqual(DateTime.Today, added.RowView("OrderDate"))
-                         added.RowView("CustomerID") = "ACME"
-                         added.Flush()
-                         Dim number As String = CStr(added.Key.FilterSet("OrderNumber"))
-                         Assert.AreNotEqual("DEFAULT", number)
-                         Dim saved As IBusinessObject = LoadRecord("Order", RecordKey("OrderNumber", number))
-                         Assert.AreEqual("ACME", saved.DataSet.Tables("OrderHeader").Rows(0)("CustomerID"))
-                     End Sub)
+    Private Shared Sub OrdersAreEditedAndAddedInClient()
+        Dim order As IDataEditState = OpenOrder("100003")
+        Assert.AreEqual(3, order.BusinessObject.DataSet.Tables("OrderDetail").Rows.Count)
+        order.RowView("Notes") = "sent by SOAP"
+        order.Accept()
+        Dim again As IBusinessObject = LoadRecord("Order", RecordKey("OrderNumber", "100003"))
+        Assert.AreEqual("sent by SOAP", again.DataSet.Tables("OrderHeader").Rows(0)("Notes"))
+
+        Dim added As IDataEditState = OpenOrder()
+        Assert.AreEqual("DEFAULT", added.RowView("OrderNumber"))
+        Assert.AreEqual(DateTime.Today, added.RowView("OrderDate"))
+        added.RowView("CustomerID") = "ACME"
+        added.Flush()
+        Dim number As String = CStr(added.Key.FilterSet("OrderNumber"))
+        Assert.AreNotEqual("DEFAULT", number)
+        Dim saved As IBusinessObject = LoadRecord("Order", RecordKey("OrderNumber", number))
+        Assert.AreEqual("ACME", saved.DataSet.Tables("OrderHeader").Rows(0)("CustomerID"))
     End Sub
 
     <Test>
     Public Sub PostingActionsRunTheirProceduresOnTheServer()
-        m_Client.Run(Sub()
-                         Dim order As IDataEditState = OpenOrder("100003")
-                         order.PerformAction("PostAction")
-                         Assert.IsTrue(order.RowView("Posted"))
-                         StringAssert.EndsWith("100003 is already posted.", Assert.Throws(Of StoredProcedureException)(Sub() order.PerformAction("PostAction")).Message)
-                         order.PerformAction("UnPostOrder")
-                         Assert.IsFalse(order.RowView("Posted"))
-                     End Sub)
+        m_Client.Run(AddressOf PostingActionsRunTheirProceduresOnTheServerInClient)
+    End Sub
+
+    Private Shared Sub PostingActionsRunTheirProceduresOnTheServerInClient()
+        Dim order As IDataEditState = OpenOrder("100003")
+        order.PerformAction("PostAction")
+        Assert.IsTrue(order.RowView("Posted"))
+        StringAssert.EndsWith("100003 is already posted.", Assert.Throws(Of StoredProcedureException)(Sub() order.PerformAction("PostAction")).Message)
+        order.PerformAction("UnPostOrder")
+        Assert.IsFalse(order.RowView("Posted"))
     End Sub
 
     <Test>
     Public Sub LockAndTranslationGoThroughTheirServices()
-        m_Client.Run(Sub()
-                         Dim order As IDataEditState = OpenOrder("100003")
-                         Assert.IsTrue(order.Lock("ADMIN", "OrderHeader", True))
-                         Assert.IsFalse(order.Lock("CLERK", "OrderHeader", True))
-                         Assert.IsTrue(order.Lock("ADMIN", "OrderHeader", False))
+        m_Client.Run(AddressOf LockAndTranslationGoThroughTheirServicesInClient)
+    End Sub
 
-                         Dim t As ITranslator = DB.DataAccessor.GetTranslator()
-                         Assert.AreEqual("Sales Order", t.Translate("Order"))
-                         Assert.AreEqual("fallback", t.Translate("NoSuchText", "fallback"))
-                         Dim ds As New DataSet
-                         ds.Tables.Add("Translation").Columns.AddRange({New DataColumn("ObjectID"), New DataColumn("TranslatedText")})
-                         t.Translate(ds)
-                         Assert.AreEqual("Sales Order", ds.Tables("Translation").Select("ObjectID = 'Order'")(0)("TranslatedText"))
-                     End Sub)
+    Private Shared Sub LockAndTranslationGoThroughTheirServicesInClient()
+        Dim order As IDataEditState = OpenOrder("100003")
+        Assert.IsTrue(order.Lock("ADMIN", "OrderHeader", True))
+        Assert.IsFalse(order.Lock("CLERK", "OrderHeader", True))
+        Assert.IsTrue(order.Lock("ADMIN", "OrderHeader", False))
+
+        Dim t As ITranslator = DB.DataAccessor.GetTranslator()
+        Assert.AreEqual("Sales Order", t.Translate("Order"))
+        Assert.AreEqual("fallback", t.Translate("NoSuchText", "fallback"))
+        Dim ds As New DataSet
+        ds.Tables.Add("Translation").Columns.AddRange({New DataColumn("ObjectID"), New DataColumn("TranslatedText")})
+        t.Translate(ds)
+        Assert.AreEqual("Sales Order", ds.Tables("Translation").Select("ObjectID = 'Order'")(0)("TranslatedText"))
     End Sub
 End Class
