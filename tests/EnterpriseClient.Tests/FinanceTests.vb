@@ -13,14 +13,6 @@ Public Class FinanceTests
         Return CType(ViewFacade.CreateView(state, table).AddNew(Pairs(values)), DataRowView)
     End Function
 
-    Private Shared Function Amounts(ByVal row As DataRow, ByVal ParamArray columns() As String) As Decimal()
-        Dim result As New List(Of Decimal)
-        For Each c As String In columns
-            result.Add(Convert.ToDecimal(row(c)))
-        Next
-        Return result.ToArray()
-    End Function
-
     Private Shared Function Row(ByVal table As DataTable, ByVal column As String, ByVal value As Object) As DataRow
         For Each r As DataRow In table.Rows
             If Object.Equals(r(column), value) Then Return r
@@ -33,26 +25,26 @@ Public Class FinanceTests
         Dim rec As IDataEditState = OpenRecord("BankReconciliation", "BankReconciliation", RecordKey("BankID", "CHECKING"))
         Dim ds As DataSet = rec.BusinessObject.DataSet
         ' Prepare: 5000 reconciled; deposits of 2000 and checks of 875 open; nothing cleared yet.
-        Assert.AreEqual({5000D, 2000D, 875D, 6125D, 5000D}, Amounts(ds.Tables(0).Rows(0), "StartingBalance", "PeriodCredit", "PeriodDebit", "AdjBookBalance", "BankBalance"))
+        Assert.AreEqual({5000D, 2000D, 875D, 6125D, 5000D}, Values(ds.Tables(0).Rows(0), "StartingBalance", "PeriodCredit", "PeriodDebit", "AdjBookBalance", "BankBalance"))
         Row(ds.Tables("BankReconciliationDetailCredits"), "CreditNumber", "DEP-1001")("BankRecCleared") = True
         Row(ds.Tables("BankReconciliationDetailDebits"), "DebitNumber", "CHK-2001")("BankRecCleared") = True
         Row(ds.Tables("BankReconciliationDetailDebits"), "DebitNumber", "CHK-2002")("BankRecCleared") = True
         rec.PerformAction("RecalcBankReconciliation")
         rec.BusinessObject.Flush()
-        Assert.AreEqual({1200D, 800D, 750D, 125D, 5450D}, Amounts(rec.RowView.Row, "CreditsCleared", "CreditsOS", "DebitsCleared", "DebitsOS", "BankBalance"))
+        Assert.AreEqual({1200D, 800D, 750D, 125D, 5450D}, Values(rec.RowView.Row, "CreditsCleared", "CreditsOS", "DebitsCleared", "DebitsOS", "BankBalance"))
         rec.RowView("BankRecServiceCharge") = 15D
         rec.RowView("BankRecEndingBalance") = 5435D
         rec.BusinessObject.Flush()
-        Assert.AreEqual({6110D, 5435D, 0D}, Amounts(rec.RowView.Row, "AdjBookBalance", "BankBalance", "Unreconciled"))
+        Assert.AreEqual({6110D, 5435D, 0D}, Values(rec.RowView.Row, "AdjBookBalance", "BankBalance", "Unreconciled"))
 
         rec.PerformAction("PostBankReconciliation")
         ' The cleared items and the charge are reconciled now; what stays open is the next period's.
-        Assert.AreEqual({5435D, 800D, 125D}, Amounts(ds.Tables(0).Rows(0), "StartingBalance", "PeriodCredit", "PeriodDebit"))
+        Assert.AreEqual({5435D, 800D, 125D}, Values(ds.Tables(0).Rows(0), "StartingBalance", "PeriodCredit", "PeriodDebit"))
         Assert.AreEqual(1, ds.Tables("BankReconciliationDetailDebits").Rows.Count)
         Dim posted As DataRow() = ds.Tables("BankReconciliationSummary").Select("SummaryType = 'Post'")
         Assert.AreEqual(1, posted.Length)
         Dim summary As DataRow = posted(0)
-        Assert.AreEqual({5435D, 0D, 6110D}, Amounts(summary, "BankRecEndingBalance", "BankRecDifference", "BankRecEndingBookBalance"))
+        Assert.AreEqual({5435D, 0D, 6110D}, Values(summary, "BankRecEndingBalance", "BankRecDifference", "BankRecEndingBookBalance"))
     End Sub
 
     <Test>
@@ -62,7 +54,7 @@ Public Class FinanceTests
         rec.RowView("BankRecEndDate") = #3/15/2024#
         rec.Save()
         rec.BusinessObject.Flush()
-        Assert.AreEqual({1200D, 750D}, Amounts(rec.RowView.Row, "PeriodCredit", "PeriodDebit"))
+        Assert.AreEqual({1200D, 750D}, Values(rec.RowView.Row, "PeriodCredit", "PeriodDebit"))
         Assert.AreEqual(#3/15/2024#, rec.RowView("BankRecEndDate"))
 
         Dim print As IAction = rec.PerformAction("PrintBankReconciliation")
@@ -73,7 +65,7 @@ Public Class FinanceTests
         rec.BusinessObject.ReloadLookupTables()
         Dim printed As DataRow = Row(rec.BusinessObject.DataSet.Tables("BankReconciliationSummary"), "BankRecID", id)
         Assert.AreEqual("Print", printed("SummaryType"))
-        Assert.AreEqual({1200D, 750D}, Amounts(printed, "BankRecCreditOS", "BankRecDebitOS"))
+        Assert.AreEqual({1200D, 750D}, Values(printed, "BankRecCreditOS", "BankRecDebitOS"))
     End Sub
 
     ' A new reconciliation: the bank typed first reloads the record, which drops the account's pending change.
@@ -83,7 +75,7 @@ Public Class FinanceTests
         rec.RowView("BankID") = "CHECKING"
         rec.RowView("GLBankAccount") = "1000"
         rec.BusinessObject.Flush()
-        Assert.AreEqual({2000D, 875D}, Amounts(rec.BusinessObject.DataSet.Tables(0).Rows(0), "PeriodCredit", "PeriodDebit"))
+        Assert.AreEqual({2000D, 875D}, Values(rec.BusinessObject.DataSet.Tables(0).Rows(0), "PeriodCredit", "PeriodDebit"))
     End Sub
 
     <Test>
@@ -109,41 +101,31 @@ Public Class FinanceTests
         Assert.AreEqual(100D, other.RowView("Amount"))
     End Sub
 
+    ' SQLite keeps a whole amount as an integer; a sum of a later account must not lose its cents by that.
     <Test>
     Public Sub GLTransactionOutOfBalanceIsRefusedAndBalancedOneIsPosted()
         Dim gl As IDataEditState = OpenRecord("GLTransaction", "LedgerTransactions")
         gl.RowView("GLTransactionDescription") = "March rent"
-        AddLine(gl, "LedgerTransactionsDetail", "GLAccountNumber", "6400", "GLDebitAmount", 100D, "GLCreditAmount", 0D)
+        AddLine(gl, "LedgerTransactionsDetail", "GLAccountNumber", "6400", "GLDebitAmount", 5160.3D, "GLCreditAmount", 0D)
         gl.BusinessObject.Flush()
-        Assert.AreEqual(100D, gl.RowView("GLTransactionAmount"))
+        Assert.AreEqual(5160.3D, gl.RowView("GLTransactionAmount"))
         Dim credit As DataRowView = AddLine(gl, "LedgerTransactionsDetail", "GLAccountNumber", "1000", "GLDebitAmount", 0D)
-        Assert.AreEqual(100D, credit("GLCreditAmount"))
-        credit("GLCreditAmount") = 90D
+        Assert.AreEqual(5160.3D, credit("GLCreditAmount"))
+        credit("GLCreditAmount") = 5106.3D
 
         Dim result As FilterSet = Nothing
         Dim ex As Exception = Assert.Throws(Of StoredProcedureException)(Sub() gl.PerformAction("PostGLTransaction", Nothing, Nothing, result))
-        Assert.AreEqual("The transaction is out of balance by 10.00.", ex.Message)
-        Assert.AreEqual({10.0, 0.0}, {result("DisbalanceAmount"), result("IsValid")})
+        Assert.AreEqual("The transaction is out of balance by 54.00.", ex.Message)
+        Assert.AreEqual({54.0, 0.0}, {result("DisbalanceAmount"), result("IsValid")})
         Dim ds As DataSet = gl.BusinessObject.DataSet
         Assert.IsFalse(ds.Tables(0).Rows(0)("GLTransactionPostedYN"))
 
-        Row(ds.Tables("LedgerTransactionsDetail"), "GLAccountNumber", "1000")("GLCreditAmount") = 100D
+        Row(ds.Tables("LedgerTransactionsDetail"), "GLAccountNumber", "1000")("GLCreditAmount") = 5160.3D
         gl.PerformAction("PostGLTransaction", Nothing, Nothing, result)
         Assert.AreEqual(1, result("IsValid"))
         Assert.IsTrue(ds.Tables(0).Rows(0)("GLTransactionPostedYN"))
         Dim accounts As DataTable = ds.Tables("LedgerChartOfAccounts")
-        Assert.AreEqual({4900D, 100D}, {Row(accounts, "GLAccountNumber", "1000")("GLAccountBalance"), Row(accounts, "GLAccountNumber", "6400")("GLAccountBalance")})
-    End Sub
-
-    ' SQLite keeps a whole amount as an integer; a sum of a later account must not lose its cents by that.
-    <Test>
-    Public Sub GLTransactionWithCentsIsPosted()
-        Dim gl As IDataEditState = OpenRecord("GLTransaction", "LedgerTransactions")
-        AddLine(gl, "LedgerTransactionsDetail", "GLAccountNumber", "6400", "GLDebitAmount", 5160.3D, "GLCreditAmount", 0D)
-        AddLine(gl, "LedgerTransactionsDetail", "GLAccountNumber", "1000", "GLDebitAmount", 0D, "GLCreditAmount", 5160.3D)
-        Dim result As FilterSet = Nothing
-        gl.PerformAction("PostGLTransaction", Nothing, Nothing, result)
-        Assert.AreEqual(1, result("IsValid"))
+        Assert.AreEqual({-160.3D, 5160.3D}, {Row(accounts, "GLAccountNumber", "1000")("GLAccountBalance"), Row(accounts, "GLAccountNumber", "6400")("GLAccountBalance")})
     End Sub
 
     <Test>
@@ -287,6 +269,6 @@ Public Class FinanceTests
         For Each name As String In {"PrintCheck", "EmailRemittance", "Close"}
             pay.PerformAction(name)
         Next
-        Assert.AreEqual({250D}, Amounts(pay.RowView.Row, "Amount"))
+        Assert.AreEqual({250D}, Values(pay.RowView.Row, "Amount"))
     End Sub
 End Class

@@ -15,14 +15,6 @@ Public Class PurchasingTests
         Return CDbl(row("QtyOnHand"))
     End Function
 
-    Private Shared Function Values(ByVal row As DataRowView, ByVal ParamArray columns() As String) As Object()
-        Dim result As New List(Of Object)
-        For Each c As String In columns
-            result.Add(row(c))
-        Next
-        Return result.ToArray()
-    End Function
-
     <Test>
     Public Sub VendorFillsANewPurchaseHeader()
         Dim purchase As IDataEditState = OpenRecord("Purchase", "PurchaseHeader")
@@ -58,26 +50,19 @@ Public Class PurchasingTests
         Assert.IsFalse(ActionEnabled(completed, "RecalcInventoryWorkOrder"))
     End Sub
 
-    ' Purchase 200001 (posted) brings 10 frames and 20 wheels to MAIN/A1, which holds 5 and 12.
+    ' Purchase 200001 (posted) brings 10 frames and 20 wheels to MAIN/A1, which holds 5 and 12. Only 2 frames came; the
+    ' wheels' quantity is left empty and so received in full.
     <Test>
     Public Sub ReceivingAPurchaseRaisesTheStock()
         Dim purchase As IDataEditState = OpenRecord("Purchase", "PurchaseHeader", RecordKey("PurchaseNumber", "200001"))
-        purchase.PerformAction("ReceivePurchase")
-        Assert.IsTrue(purchase.RowView("Received"))
-        Assert.AreEqual({15.0, 32.0}, {Stock(purchase, "FRAME", "MAIN", "A1"), Stock(purchase, "WHEEL", "MAIN", "A1")})
-        Assert.Throws(Of StoredProcedureException)(Sub() purchase.PerformAction("ReceivePurchase"))
-        Assert.AreEqual(15.0, Stock(purchase, "FRAME", "MAIN", "A1"))
-        Dim unposted As IDataEditState = OpenRecord("Purchase", "PurchaseHeader", RecordKey("PurchaseNumber", "200003"))
-        Assert.That(Sub() unposted.PerformAction("ReceivePurchase"), Throws.TypeOf(Of StoredProcedureException).With.Message.Contains("not posted"))
-    End Sub
-
-    ' Only 2 of the 10 frames of 200001 came; the wheels' quantity is left empty and so received in full.
-    <Test>
-    Public Sub PartialReceiptKeepsTheTypedQuantity()
-        Dim purchase As IDataEditState = OpenRecord("Purchase", "PurchaseHeader", RecordKey("PurchaseNumber", "200001"))
         purchase.BusinessObject.DataSet.Tables("PurchaseDetail").Rows(0)("ReceivedQty") = 2.0
         purchase.PerformAction("ReceivePurchase")
+        Assert.IsTrue(purchase.RowView("Received"))
         Assert.AreEqual({7.0, 32.0}, {Stock(purchase, "FRAME", "MAIN", "A1"), Stock(purchase, "WHEEL", "MAIN", "A1")})
+        Assert.Throws(Of StoredProcedureException)(Sub() purchase.PerformAction("ReceivePurchase"))
+        Assert.AreEqual(7.0, Stock(purchase, "FRAME", "MAIN", "A1"))
+        Dim unposted As IDataEditState = OpenRecord("Purchase", "PurchaseHeader", RecordKey("PurchaseNumber", "200003"))
+        Assert.That(Sub() unposted.PerformAction("ReceivePurchase"), Throws.TypeOf(Of StoredProcedureException).With.Message.Contains("not posted"))
     End Sub
 
     <Test>

@@ -69,14 +69,6 @@ Public Module TestServer
         Return found.ShouldEnable(bo, row)
     End Function
 
-    Public Function OrderNumbers(ByVal rows As IEnumerable) As String()
-        Dim numbers As New List(Of String)
-        For Each r As DataRowView In rows
-            numbers.Add(CStr(r("OrderNumber")))
-        Next
-        Return numbers.ToArray()
-    End Function
-
     ''' <summary>The values of a column in rows (DataRows or DataRowViews), in their order.</summary>
     Public Function ColumnValues(ByVal rows As IEnumerable, ByVal column As String) As Object()
         Dim values As New List(Of Object)
@@ -84,6 +76,15 @@ Public Module TestServer
             values.Add(r(column))
         Next
         Return values.ToArray()
+    End Function
+
+    ''' <summary>The values of columns in a row (a DataRow or DataRowView), in their order.</summary>
+    Public Function Values(ByVal row As Object, ByVal ParamArray columns() As String) As Object()
+        Dim result As New List(Of Object)
+        For Each c As String In columns
+            result.Add(row(c))
+        Next
+        Return result.ToArray()
     End Function
 
     Public Function FreePort() As Integer

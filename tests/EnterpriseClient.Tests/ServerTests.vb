@@ -26,9 +26,9 @@ Public Class ServerTests
         Dim list As IDataEditState = OpenList("Order", "OrderHeader")
         Dim view As IView = ViewFacade.CreateView(list, "OrderHeader")
         Dim approx As Integer
-        Assert.AreEqual({"100007", "100006", "100005"}, OrderNumbers(view.ExecuteSelect("OrderNumber DESC", 0, 3, approx)))
-        Assert.AreEqual({"100004", "100003", "100002"}, OrderNumbers(view.ExecuteSelect("OrderNumber DESC", 3, 3, approx)))
-        Assert.AreEqual({"100001", "100002", "100003"}, OrderNumbers(view.ExecuteSelect("OrderNumber", 0, 3, approx)))
+        Assert.AreEqual({"100007", "100006", "100005"}, ColumnValues(view.ExecuteSelect("OrderNumber DESC", 0, 3, approx), "OrderNumber"))
+        Assert.AreEqual({"100004", "100003", "100002"}, ColumnValues(view.ExecuteSelect("OrderNumber DESC", 3, 3, approx), "OrderNumber"))
+        Assert.AreEqual({"100001", "100002", "100003"}, ColumnValues(view.ExecuteSelect("OrderNumber", 0, 3, approx), "OrderNumber"))
         Assert.AreEqual(7, list.BusinessObject.DataPump.GetPositionInfo("OrderHeader").ApproxRecords)
     End Sub
 
@@ -64,7 +64,7 @@ Public Class ServerTests
         Dim approx As Integer
         view.ExecuteSelect("OrderNumber", 0, 3, approx)
         Assert.AreEqual(1, view.ExecuteDelete(RecordKey("OrderNumber", "100001")))
-        Assert.AreEqual({"100002", "100003", "100004"}, OrderNumbers(view.ExecuteSelect("OrderNumber", 0, 3, approx)))
+        Assert.AreEqual({"100002", "100003", "100004"}, ColumnValues(view.ExecuteSelect("OrderNumber", 0, 3, approx), "OrderNumber"))
         Assert.Throws(Of DataException)(Sub() OpenOrder("100001"))
     End Sub
 

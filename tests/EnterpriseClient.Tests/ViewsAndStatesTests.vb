@@ -79,7 +79,8 @@ Public Class ViewsAndStatesTests
         Assert.AreEqual({5000D}, Rows(financials, "CreditLimit"))
     End Sub
 
-    ' A list page's row is stored at once; a line of an order's (sorted) grid with the order.
+    ' A list page's row is stored at once; lines of an order's (sorted) grid with the order, while a new line is pending
+    ' (last in the view, so a search that matches nothing before reaches it).
     <Test>
     Public Sub GridRowsAreUpdatedInPlace()
         Dim list As IView = ViewFacade.CreateView(OpenList("Order", "OrderHeader"), "OrderHeader")
@@ -89,31 +90,17 @@ Public Class ViewsAndStatesTests
         Dim order As IDataEditState = OpenOrder("100003")
         Dim lines As IView = ViewFacade.CreateView(order, "OrderDetail")
         Assert.AreEqual({"WIDGET", "SERVICE", "GADGET"}, Rows(lines, "ItemID", "ItemID DESC"))
-        Dim line As FilterSet = No("100003")
-        line("OrderLineNumber") = 3
-        Assert.AreEqual(1, lines.ExecuteUpdate(line, Pairs("OrderQty", 5.0, "Description", Nothing)))
-        order.Accept()
-        Dim saved As DataRow() = LoadRecord("Order", No("100003")).DataSet.Tables(1).Select("", "OrderLineNumber")
-        Assert.AreEqual({3, 5.0, DBNull.Value}, {saved.Length, saved(2)("OrderQty"), saved(2)("Description")})
-    End Sub
-
-    ' While a new line is pending in an order's grid (last in the view, so a search that matches nothing before reaches
-    ' it), a line is deleted, then not found again, and another line is updated; all is saved with the order.
-    <Test>
-    Public Sub GridRowsAreFoundWhileANewRowIsPending()
-        Dim order As IDataEditState = OpenOrder("100003")
-        Dim lines As IView = ViewFacade.CreateView(order, "OrderDetail")
         lines.AddNew(Pairs("ItemID", "MANUAL"))
         Dim line As FilterSet = No("100003")
         line("OrderLineNumber") = 2
         Assert.AreEqual(1, lines.ExecuteDelete(line))
         Assert.AreEqual(0, lines.ExecuteDelete(line))
         line("OrderLineNumber") = 3
-        Assert.AreEqual(1, lines.ExecuteUpdate(line, Pairs("OrderQty", 5.0)))
+        Assert.AreEqual(1, lines.ExecuteUpdate(line, Pairs("OrderQty", 5.0, "Description", Nothing)))
         order.Accept()
-        Dim saved() As DataRow = LoadRecord("Order", No("100003")).DataSet.Tables(1).Select("", "OrderLineNumber")
-        Assert.AreEqual({"WIDGET", "SERVICE", "MANUAL"}, {saved(0)("ItemID"), saved(1)("ItemID"), saved(2)("ItemID")})
-        Assert.AreEqual(5.0, saved(1)("OrderQty"))
+        Dim saved As DataRow() = LoadRecord("Order", No("100003")).DataSet.Tables(1).Select("", "OrderLineNumber")
+        Assert.AreEqual({"WIDGET", "SERVICE", "MANUAL"}, ColumnValues(saved, "ItemID"))
+        Assert.AreEqual({5.0, DBNull.Value}, {saved(1)("OrderQty"), saved(1)("Description")})
     End Sub
 
     ' A line opened from its order (detail-detail) shares the order's data and is saved with it, as is a new line.

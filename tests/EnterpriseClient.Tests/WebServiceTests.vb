@@ -1,7 +1,9 @@
 ' The web-service data path: the client's WS classes call the web-service stand-in (stubs/EnterpriseWS) over SOAP,
 ' served by its host on a free localhost port, in front of the server stand-in (same data as ServerTests; the site
 ' keeps its own database, made anew here). The client runs as web pages run it, in an ASP.NET application domain
-' whose web.config sets UseDirectDataAccessor "false" and WebServicesBase (see WsProxyTests for why not here).
+' whose web.config sets UseDirectDataAccessor "false" and WebServicesBase. Not in NUnit's own domain: under Mono the
+' first web-service proxy in any domain but the process's first swaps its configuration for machine.config, so the
+' AppSettings of the test's App.config vanish for the rest of the run.
 Imports System.IO
 Imports EnterpriseClient.Core
 Imports EnterpriseClient.Edit
@@ -70,8 +72,8 @@ Public Class WebServiceTests
     Private Shared Sub OrdersAreListedAndPagedInClient()
         Dim view As IView = ViewFacade.CreateView(OpenList("Order", "OrderHeader"), "OrderHeader")
         Dim approx As Integer
-        Assert.AreEqual({"100001", "100002", "100003"}, OrderNumbers(view.ExecuteSelect("OrderNumber", 0, 3, approx)))
-        Assert.AreEqual({"100004", "100005", "100006"}, OrderNumbers(view.ExecuteSelect("OrderNumber", 3, 3, approx)))
+        Assert.AreEqual({"100001", "100002", "100003"}, ColumnValues(view.ExecuteSelect("OrderNumber", 0, 3, approx), "OrderNumber"))
+        Assert.AreEqual({"100004", "100005", "100006"}, ColumnValues(view.ExecuteSelect("OrderNumber", 3, 3, approx), "OrderNumber"))
     End Sub
 
     <Test>
