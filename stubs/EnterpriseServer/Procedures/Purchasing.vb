@@ -82,16 +82,12 @@ Namespace Procedures
 
         ''' <summary>Sets Posted of a saved, unposted document that has lines.</summary>
         Private Shared Sub Post(ByVal ctx As ProcedureContext, ByVal table As String, ByVal detailTable As String)
-            Dim k As Object() = Key(ctx, ctx.Input("PurchaseNumber"))
-            Dim header As DataTable = ctx.Query("SELECT Posted FROM [" & table & "]" & KeyWhere & " AND PurchaseNumber = @p3", k)
-            If header.Rows.Count = 0 OrElse "DEFAULT".Equals(ctx.Input("PurchaseNumber")) Then
+            If "DEFAULT".Equals(ctx.Input("PurchaseNumber")) Then
                 ctx.Message = "The document is not saved."
-            ElseIf IsTrue(header.Rows(0)("Posted")) Then
-                ctx.Message = "The document is already posted."
-            ElseIf ctx.Query("SELECT 1 FROM [" & detailTable & "]" & KeyWhere & " AND PurchaseNumber = @p3", k).Rows.Count = 0 Then
+            ElseIf ctx.Query("SELECT 1 FROM [" & detailTable & "]" & KeyWhere & " AND PurchaseNumber = @p3", Key(ctx, ctx.Input("PurchaseNumber"))).Rows.Count = 0 Then
                 ctx.Message = "A document without lines cannot be posted."
             Else
-                ctx.Execute("UPDATE [" & table & "] SET Posted = 1" & KeyWhere & " AND PurchaseNumber = @p3", k)
+                SetFlag(ctx, table, "Posted", True, "is already posted")
             End If
         End Sub
 

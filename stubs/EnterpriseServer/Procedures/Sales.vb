@@ -2,7 +2,6 @@
 ' document header, an item's defaults for a document line, posting, unposting, releasing an order on hold, and
 ' receiving an RMA into stock.
 Imports EnterpriseCommon.Core
-Imports EnterpriseServer.Core
 
 Namespace Procedures
     Public Class SalesProcedures
@@ -159,26 +158,6 @@ Namespace Procedures
             SetFlag(ctx, "RMAHeader", "Posted", False, "is not posted", "Received")
         End Sub
 
-        ''' <summary>
-        ''' Sets a flag of the document the key names, refusing (message "&lt;Doc&gt; &lt;number&gt; &lt;refusal&gt;.")
-        ''' when it already has that value, or when one of the blocking flags is set.
-        ''' </summary>
-        Private Shared Sub SetFlag(ByVal ctx As ProcedureContext, ByVal table As String, ByVal column As String, ByVal value As Boolean,
-                                   ByVal refusal As String, ByVal ParamArray blockers() As String)
-            Dim doc As Document = Document.Find(ctx, table)
-            If doc Is Nothing Then Return
-            If IsTrue(doc.Row(column)) = value Then
-                ctx.Message = doc.Label & " " & refusal & "."
-                Return
-            End If
-            For Each blocker As String In blockers
-                If IsTrue(doc.Row(blocker)) Then
-                    ctx.Message = doc.Label & " is " & blocker.ToLowerInvariant() & " and cannot be unposted."
-                    Return
-                End If
-            Next
-            doc.Execute(ctx, "UPDATE [" & table & "] SET [" & column & "] = @p0", "", value)
-        End Sub
 
 #End Region
 
@@ -222,42 +201,5 @@ Namespace Procedures
         End Sub
 
 #End Region
-
-        ''' <summary>A document header found by the key columns of its table among the procedure's inputs.</summary>
-        Private Class Document
-            Public Keys As List(Of String)
-            Public Input As FilterSet
-            Public Row As DataRow
-            Public Label As String
-
-            ''' <summary>The document, or Nothing with ctx.Message set when there is none.</summary>
-            Public Shared Function Find(ByVal ctx As ProcedureContext, ByVal table As String) As Document
-                Dim doc As New Document With {.Input = ctx.Input}
-                doc.Keys = Database.KeyColumns(ctx.Connection, table)
-                For Each k As String In doc.Keys
-                    If Not ctx.Input.ContainsKey(k) Then Throw New StoredProcedureException("incomplete key of " & table)
-                Next
-                doc.Label = table.Replace("Header", "") & " " & CStr(ctx.Input(doc.Keys(doc.Keys.Count - 1)))
-                Dim args As New List(Of Object)
-                Dim rows As DataTable = ctx.Query("SELECT * FROM [" & table & "]" & doc.Where(args), args.ToArray())
-                If rows.Rows.Count = 0 Then
-                    ctx.Message = doc.Label & " does not exist."
-                    Return Nothing
-                End If
-                doc.Row = rows.Rows(0)
-                Return doc
-            End Function
-
-            ''' <summary>" WHERE key = ..." (the key's values added to args), for the header or its lines.</summary>
-            Public Function Where(ByVal args As List(Of Object)) As String
-                Return Database.Where(Keys, args, Input)
-            End Function
-
-            ''' <summary>Runs sql &amp; Where &amp; tail; the values (@p0 ...) come before the key's.</summary>
-            Public Sub Execute(ByVal ctx As ProcedureContext, ByVal sql As String, ByVal tail As String, ByVal ParamArray values() As Object)
-                Dim args As New List(Of Object)(values)
-                ctx.Execute(sql & Where(args) & tail, args.ToArray())
-            End Sub
-        End Class
     End Class
 End Namespace
