@@ -210,9 +210,11 @@ Friend Class BusinessObject
         End If
 
         ' fill the specified table
-        m_DataSet.Clear()
-        ' False with a table name reloads only that table, and Nothing reloads all of them. The
-        ' Clear above empties every table either way.
+        If tableToFill Is Nothing Then
+            m_DataSet.Clear()
+        End If
+        ' False with a table name reloads only that table, and Nothing reloads all of them. Only a
+        ' whole fill empties every table first; a single table is left to the pump.
         m_DataPump.Fill(m_DataSet, False, tableToFill)
 
         ' assert all post processing needed after filling the bo

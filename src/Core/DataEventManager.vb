@@ -97,7 +97,9 @@ Public Class DataEventManager
     Public Sub Flush()
         Diag.Trace()
 
-        ' record that we are flushing, to stop event processing while we process a Flush
+        ' record that we are flushing, to stop event processing while we process a Flush. A Flush
+        ' called from inside another keeps the flag set for the outer one.
+        Dim wasFlushing As Boolean = m_Flushing
         m_Flushing = True
 
         ' While m_Flushing is set, ColumnChanging queues nothing, so edits made by handlers are
@@ -120,8 +122,9 @@ Public Class DataEventManager
                         changedFieldHandler.GetType(), _
                         changedFieldHandler.TargetTable)
 
-                    ' A handler that reloaded the record (Fill clears the queue) dropped this
-                    ' handler's pending change, so it is not run.
+                    ' A handler that saved (a Flush inside it runs the queue) or reloaded the
+                    ' record (Fill clears the queue) took this handler's pending change, so it is
+                    ' not run here.
                     If Not m_Changes.ContainsKey(changedFieldHandler) Then Continue For
 
                     ' get the pending change
@@ -157,7 +160,7 @@ Public Class DataEventManager
             End If
         Finally
             ' stop recording an pending flush operation (ensure this is called even if we catch an exception during flush)
-            m_Flushing = False
+            m_Flushing = wasFlushing
 
             ' we've processed the lookup tables now, so erase the table from our list of tables needing refresh
             m_TablesToRefresh.Clear()

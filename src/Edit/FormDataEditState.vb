@@ -153,13 +153,12 @@ Namespace Edit
             For Each drv As DataRowView In dview
                 rows.Add(drv)
             Next
-            ' With validation suppressed, EndEdit is skipped as well, so pending edits stay open.
-            If m_BusinessObject.SupressValidation Then
-                Return
-            End If
+            ' With validation suppressed, pending edits are ended without being validated.
             For Each drv As DataRowView In rows
                 If drv.IsEdit OrElse drv.IsNew Then
-                    ValidateRow(drv.Row)
+                    If Not m_BusinessObject.SupressValidation Then
+                        ValidateRow(drv.Row)
+                    End If
                     drv.EndEdit()
                 End If
             Next

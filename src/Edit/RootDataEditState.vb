@@ -100,9 +100,11 @@ Namespace Edit
         End Function
 
         Private Shared Function GetStaticActiveInstance() As RootDataEditState
-            If s_ActiveInstance Is Nothing Then
-                s_ActiveInstance = New RootDataEditState
-            End If
+            SyncLock GetType(RootDataEditState)
+                If s_ActiveInstance Is Nothing Then
+                    s_ActiveInstance = New RootDataEditState
+                End If
+            End SyncLock
 
             Return s_ActiveInstance
         End Function
@@ -110,7 +112,7 @@ Namespace Edit
         Public Shared ReadOnly Property ActiveInstance() As RootDataEditState
             Get
                 If System.Web.HttpContext.Current Is Nothing Then
-                    ' The shared instance is created lazily without locking.
+                    ' The shared instance is created lazily, under a lock.
                     Return GetStaticActiveInstance()
                 End If
 

@@ -31,6 +31,7 @@ Namespace Extenders
 
 
             'set.EnforceConstraint to false to copy key value with the next command
+            Dim enforceConstraints As Boolean = Me.m_BussinessObject.DataSet.EnforceConstraints
             Me.m_BussinessObject.DataSet.EnforceConstraints = False
 
             For Each Col As DataColumn In Me.m_BussinessObject.DataSet.Tables(Me.TargetTable).PrimaryKey
@@ -47,6 +48,10 @@ Namespace Extenders
             Catch ex As Exception
                 NewChild.Delete()
             End Try
+            ' A new main row is not in its table yet and has no key, so constraints stay off for it.
+            If e.Row.RowState <> DataRowState.Detached Then
+                Me.m_BussinessObject.DataSet.EnforceConstraints = enforceConstraints
+            End If
         End Sub
 
         Private Sub PrimaryKeyChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)

@@ -144,8 +144,8 @@ Namespace Handlers
                 BusinessObject.DataEventManager.Cascade(row, "TaxGroupID")
                 BusinessObject.DataEventManager.Cascade(row, "ShipMethodID")
                 BusinessObject.DataEventManager.Cascade(row, "TermsID")
-                BusinessObject.DataEventManager.Cascade(row, "OrderDate")
-                BusinessObject.DataEventManager.Cascade(row, "OrderDueDate")
+                BusinessObject.DataEventManager.Cascade(row, ObjectSpecificFieldName("TransactionDate"))
+                BusinessObject.DataEventManager.Cascade(row, ObjectSpecificFieldName("TransactionDueDate"))
 
                 BusinessObject.DataEventManager.Cascade(row, "ShipToID")
                 BusinessObject.DataEventManager.Cascade(row, "ShipForID")

@@ -244,8 +244,8 @@ Namespace Handlers
 				BusinessObject.DataEventManager.Cascade(row, "ShippingCity")
 				BusinessObject.DataEventManager.Cascade(row, "ShippingState")
 				BusinessObject.DataEventManager.Cascade(row, "ShippingZip")
-				BusinessObject.DataEventManager.Cascade(row, "PurchaseDate")
-				BusinessObject.DataEventManager.Cascade(row, "PurchaseDueDate")
+				BusinessObject.DataEventManager.Cascade(row, ObjectSpecificFieldName("TransactionDate"))
+				BusinessObject.DataEventManager.Cascade(row, ObjectSpecificFieldName("TransactionDueDate"))
 
 			End If
 
@@ -317,9 +317,8 @@ Namespace Handlers
 
 			Dim results() As DataRow
 
-			' Unlike the vendor handler, null is not read as false here, because CBool raises on
-			' DBNull.
-			Dim shipToWarehouse As Boolean = CBool(row("ShipToWarehouse"))
+			' As in the vendor handler, a null ShipToWarehouse counts as false.
+			Dim shipToWarehouse As Boolean = Not Convert.IsDBNull(row("ShipToWarehouse")) AndAlso CBool(row("ShipToWarehouse"))
 
 			If shipToWarehouse Then
 				' Single quotes are doubled so a value like A'B stays inside its quoted literal in

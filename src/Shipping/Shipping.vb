@@ -511,12 +511,13 @@ SetErrors:
         End Sub
         Private Sub GetDocShippingInfo(ByVal ds As DataSet)
             Dim dr As DataRow
-            Weight = 0
+            Dim totalWeight As Double = 0
             For Each dr In ds.Tables(tableBase & "Detail").Rows
-                ' Each row is rounded to whole units before summing, with banker's rounding: 2.5
-                ' becomes 2 and 3.5 becomes 4.
-                Weight += CInt(CDbl(dr.Item("TotalWeight")))
+                totalWeight += CDbl(dr.Item("TotalWeight"))
             Next
+            ' The sum is rounded to whole units, with banker's rounding: 2.5 becomes 2 and 3.5
+            ' becomes 4.
+            Weight = CInt(totalWeight)
             Amount = CType(ds.Tables(tableBase & "Header").Rows(0).Item("Subtotal"), Decimal)
             CountryTo = ds.Tables(tableBase & "Header").Rows(0).Item("ShippingCountry").ToString
             ZipTo = ds.Tables(tableBase & "Header").Rows(0).Item("ShippingZip").ToString
@@ -552,9 +553,9 @@ SetErrors:
             ds.Tables(tableBase & "Header").Rows(0).Item("Handling") = Handling
         End Sub
         Public Sub Recalc(ByVal ds As DataSet)
-            If tableBase = "Order" Then
+            If tableBase.ToLower = "order" Then
                 RecalcHelper.RecalcOrder(ds)
-            ElseIf tableBase = "Invoice" Then
+            ElseIf tableBase.ToLower = "invoice" Then
                 RecalcHelper.RecalcInvoice(ds)
             End If
         End Sub

@@ -195,9 +195,9 @@ Namespace Views
             End If
 
             Dim delta As Integer
-            ' The approximate total is the block start plus the rows loaded, so it only grows as
-            ' far as data has been fetched. Example: start 100 with 100 loaded rows gives 200.
-            approxRecords = posInfo.StartRecord + State.DataView.Count
+            ' The approximate total is the pump's count of all matching rows, not only the loaded
+            ' block, so the pager can reach later pages.
+            approxRecords = posInfo.ApproxRecords
 
             ' ...calculating the delta (startRecord might an absolute position in the recordset).
             delta = startRecord - posInfo.StartRecord
@@ -252,15 +252,15 @@ Namespace Views
             Diag.Dbg("*** start rec - {0}, max recs - {1}", startRecord, maxRecords)
 
             ' Any value of startRecord below zero is treated as zero.
-            ' A value of maxRecords not greater than 1 is replaced with
+            ' A value of maxRecords below 1 is replaced with
             ' Integer.MaxValue, so that all available records are requested.
 
             If startRecord < 0 Then
                 ' Negative start positions are clamped to the first record.
                 startRecord = 0
             End If
-            If maxRecords <= 1 Then
-                ' A maxRecords of 0 or 1 becomes Integer.MaxValue, meaning all records. With that
+            If maxRecords < 1 Then
+                ' A maxRecords of 0 becomes Integer.MaxValue, meaning all records. With that
                 ' value the range test in ShouldChangeBlock always triggers, so every such select
                 ' refetches.
                 maxRecords = Integer.MaxValue

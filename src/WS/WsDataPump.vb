@@ -116,9 +116,9 @@ Namespace WS
 
             ApplyDefaultValues(dataSet, defValues)
 
-            ' A single-table fill leaves row states as they are, so pending edits elsewhere in the
-            ' data set are still picked up by a later Update.
-            If tableToFill Is Nothing Then
+            ' A single-table or lookup-only fill leaves row states as they are, so pending edits
+            ' elsewhere in the data set are still picked up by a later Update.
+            If tableToFill Is Nothing AndAlso Not lookupOnly Then
                 dataSet.AcceptChanges()
             End If
         End Sub

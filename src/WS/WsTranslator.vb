@@ -55,7 +55,11 @@ Namespace WS
 
         Public Function Translate(ByVal ObjID As String, ByVal DefValue As String) As String Implements ITranslator.Translate
             WsHelper.InitSession(m_WS)
-            Return m_WS.Translate(m_Language.ToString(), ObjID, DefValue)
+            Try
+                Return m_WS.Translate(m_Language.ToString(), ObjID, DefValue)
+            Catch ex As SoapException
+                Throw ExceptionTransport.UnwrapException(ex)
+            End Try
         End Function
 
         Public Function GetLanguageList() As System.Data.DataSet Implements ITranslator.GetLanguageList

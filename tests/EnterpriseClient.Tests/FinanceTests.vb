@@ -252,6 +252,7 @@ Public Class FinanceTests
         ' A customer without credit figures gets a new row; every customer ships to "Same".
         Dim acme As DataSet = LoadRecord("Customer", RecordKey("CustomerID", "ACME")).DataSet
         Assert.AreEqual(DataRowState.Added, acme.Tables("CustomerFinancials").Rows(0).RowState)
+        Assert.IsTrue(acme.EnforceConstraints)
         Assert.AreEqual({"Same", "DEPOT"}, ColumnValues(acme.Tables("CustomerShipToLocations").Rows, "ShipToID"))
 
         ' A joint payment's vendor, found in the vendor's own company, gives the defaults of new lines.

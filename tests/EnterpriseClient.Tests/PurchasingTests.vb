@@ -19,6 +19,11 @@ Public Class PurchasingTests
     Public Sub VendorFillsANewPurchaseHeader()
         Dim purchase As IDataEditState = OpenRecord("Purchase", "PurchaseHeader")
         Dim h As DataRowView = purchase.RowView
+        ' A warehouse picked while ShipToWarehouse is still empty leaves the shipping address alone.
+        h("ShipToWarehouse") = DBNull.Value
+        h("WarehouseID") = "EAST"
+        purchase.BusinessObject.Flush()
+        Assert.AreEqual(DBNull.Value, h("ShippingName"))
         h("VendorID") = "STEELCO"
         purchase.BusinessObject.Flush()
         Assert.AreEqual({"NET30", "USD", 2.0, "NONE", "MAIN", "25-1234567", "GROUND"},

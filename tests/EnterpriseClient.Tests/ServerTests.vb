@@ -29,17 +29,27 @@ Public Class ServerTests
         Assert.AreEqual({"100007", "100006", "100005"}, ColumnValues(view.ExecuteSelect("OrderNumber DESC", 0, 3, approx), "OrderNumber"))
         Assert.AreEqual({"100004", "100003", "100002"}, ColumnValues(view.ExecuteSelect("OrderNumber DESC", 3, 3, approx), "OrderNumber"))
         Assert.AreEqual({"100001", "100002", "100003"}, ColumnValues(view.ExecuteSelect("OrderNumber", 0, 3, approx), "OrderNumber"))
-        Assert.AreEqual(7, list.BusinessObject.DataPump.GetPositionInfo("OrderHeader").ApproxRecords)
+        Assert.AreEqual(7, approx)
+        Assert.AreEqual({"100001"}, ColumnValues(view.ExecuteSelect("OrderNumber", 0, 1, approx), "OrderNumber"))
     End Sub
 
     <Test>
     Public Sub EditedOrderIsSavedAndReadBack()
         Dim order As IDataEditState = OpenOrder("100003")
-        Assert.AreEqual(3, order.BusinessObject.DataSet.Tables("OrderDetail").Rows.Count)
+        Dim tables As DataTableCollection = order.BusinessObject.DataSet.Tables
+        ' Reloading the lines alone keeps the header.
+        order.BusinessObject.Fill("OrderDetail")
+        Assert.AreEqual({1, 3}, {tables("OrderHeader").Rows.Count, tables("OrderDetail").Rows.Count})
         order.RowView("Notes") = "call before delivery"
+        ' With validation suppressed, a line's pending edit is still saved.
+        order.BusinessObject.SupressValidation = True
+        Dim line As DataRowView = tables("OrderDetail").DefaultView(0)
+        line.BeginEdit()
+        line("Description") = "Blue widget, boxed"
         order.Accept()
         Dim again As IBusinessObject = LoadRecord("Order", RecordKey("OrderNumber", "100003"))
         Assert.AreEqual("call before delivery", again.DataSet.Tables("OrderHeader").Rows(0)("Notes"))
+        Assert.AreEqual("Blue widget, boxed", again.DataSet.Tables("OrderDetail").Select("OrderLineNumber = 1")(0)("Description"))
     End Sub
 
     <Test>

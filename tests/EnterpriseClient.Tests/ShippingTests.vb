@@ -66,5 +66,14 @@ Public Class ShippingTests
         Assert.AreEqual(carrier + 5D, CDec(header("Freight")))
         Assert.AreEqual(5D, CDec(header("Handling")))
         Assert.AreEqual(total, CDec(header("Total")))
+
+        ' The type in lower case, on lines that weigh under half a pound each (1 lb in all).
+        Dim ds As DataSet = LoadRecord(objectName, RecordKey(numberColumn, number)).DataSet
+        For Each line As DataRow In ds.Tables(objectName & "Detail").Rows
+            line("ItemWeight") = 0.1
+        Next
+        Assert.IsTrue(New TransactionShippingRate(objectName.ToLower()).Calculate(ds))
+        ShippingRate.GetRate("US", "62701", "US", CStr(header("ShippingZip")), 1, CDec(ds.Tables(table).Rows(0)("SubTotal")), False, False, 0D, "UPS Ground", carrier, handling, err)
+        Assert.AreEqual(carrier + 5D, CDec(ds.Tables(table).Rows(0)("Freight")))
     End Sub
 End Class

@@ -109,6 +109,7 @@ Public Class ViewsAndStatesTests
         Dim order As IDataEditState = OpenOrder("100003")
         Dim gadget As FilterSet = FilterSet.CreateFromPrimaryKey(order.BusinessObject.DataSet.Tables("OrderDetail").Rows(1))
         Dim line As IDataEditState = order.GetChildState(Key("Order", "OrderDetail", EditMode.Plain, gadget))
+        Assert.AreSame(line, order.GetChildState(Key("Order", "OrderDetail", EditMode.ExternalChild, gadget)))
         Dim view As IView = ViewFacade.CreateView(line, "OrderDetail")
         Assert.AreEqual({"GADGET"}, Rows(view, "ItemID"))
         Assert.AreEqual({False, True}, {view.ShouldEnableField("OrderNumber"), view.ShouldEnableField("OrderQty")})

@@ -85,6 +85,7 @@ Public Class WebServiceTests
         Dim order As IDataEditState = OpenOrder("100003")
         Assert.AreEqual(3, order.BusinessObject.DataSet.Tables("OrderDetail").Rows.Count)
         order.RowView("Notes") = "sent by SOAP"
+        order.BusinessObject.ReloadLookupTables()
         order.Accept()
         Dim again As IBusinessObject = LoadRecord("Order", RecordKey("OrderNumber", "100003"))
         Assert.AreEqual("sent by SOAP", again.DataSet.Tables("OrderHeader").Rows(0)("Notes"))
