@@ -24,7 +24,7 @@ Namespace Edit
         Private Const MaxSessionHours As Double = 3
 
         Private m_IndexMap As IDictionary(Of Integer, IDataEditState)
-        Private m_Index As Integer
+        Private m_NextIndex As Integer
 
         Private Sub New()
             MyBase.New(Nothing)
@@ -35,7 +35,7 @@ Namespace Edit
             m_IndexMap = New Generic.Dictionary(Of Integer, IDataEditState)
             ' The root always maps to index 0, so AssignIndex starts at 1.
             m_IndexMap(0) = Me
-            m_Index = 1
+            m_NextIndex = 1
         End Sub
 
         Public Overrides ReadOnly Property RowView() As System.Data.DataRowView
@@ -138,9 +138,9 @@ Namespace Edit
         Public Overrides Sub AssignIndex(ByVal state As IDataEditState)
             ' Indexes only grow. Indexes freed by UnregisterState are not reused until Reset
             ' restarts numbering at 1.
-            state.Index = m_Index
-            m_IndexMap(m_Index) = state
-            m_Index += 1
+            state.Index = m_NextIndex
+            m_IndexMap(m_NextIndex) = state
+            m_NextIndex += 1
         End Sub
 
         Public Sub UnregisterState(ByVal state As IDataEditState)
@@ -163,7 +163,7 @@ Namespace Edit
             m_IndexMap.Clear()
             ' After Reset, only the root is in the map.
             m_IndexMap(0) = Me
-            m_Index = 1
+            m_NextIndex = 1
         End Sub
 
     End Class
