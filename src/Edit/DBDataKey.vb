@@ -106,7 +106,7 @@ Public Class DBDataKey
             Get
                 Return m_LookupRelationName
             End Get
-            Set(value As String)
+            Set(ByVal value As String)
                 m_LookupRelationName = value
             End Set
         End Property
