@@ -180,7 +180,7 @@ Public Class ExtraFilterExtender
             businessObject.DataPump.ExtraFilters = New FilterSet
         End If
 
-        Dim f As FilterSet = CType(businessObject.DataPump.ExtraFilters, FilterSet)
+        Dim f As FilterSet = businessObject.DataPump.ExtraFilters
         f(m_Name) = v
 
     End Sub

@@ -59,7 +59,7 @@ Public Class TaxGroupContentFieldHandler
         Next
 
         ' Writes to the first row of the TaxGroups default view, which must hold at least one row.
-        GroupTable.DefaultView(CType(0, Integer)).Item("TotalPercent") = TotalPerc
+        GroupTable.DefaultView(0).Item("TotalPercent") = TotalPerc
 
 
     End Sub
