@@ -21,8 +21,7 @@ Public Class ApplyAmountHandler
         ' A null amount makes CDbl throw.
         Dim currentAmount As Double = 0
         For Each childView As DataRowView In row.Table.DefaultView
-            Dim value As Double = CDbl(childView("AppliedAmount"))
-            currentAmount += value
+            currentAmount += CDbl(childView("AppliedAmount"))
         Next
 
         ' does no checking

@@ -24,8 +24,7 @@ Public Class ApplyGLTransactionAmountHandler
         ' makes CDbl throw.
         Dim currentAmount As Double = 0
         For Each childView As DataRowView In row.Table.DefaultView
-            Dim value As Double = CDbl(childView("GLDebitAmount"))
-            currentAmount += value
+            currentAmount += CDbl(childView("GLDebitAmount"))
         Next
 
         ' does no checking

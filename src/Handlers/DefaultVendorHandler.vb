@@ -42,14 +42,12 @@ Namespace Handlers
             vendorFilters("VendorAddress") = 0
 
             Dim rDS As DataSet = Me.BusinessObject.DataPump.ExecuteStoredProcReturningDataSet("enterprise.Vendor_PopulateVendorInfo", Nothing, Nothing, vendorFilters, Nothing, Nothing, True)
-            Dim dt As DataTable = Nothing
             Dim r As DataRow
 
             If (Not rDS Is Nothing AndAlso rDS.Tables.Count > 0 AndAlso rDS.Tables(0).Rows.Count > 0) Then
                 r = rDS.Tables(0).Rows(0)
                 If (Not r Is Nothing) Then
-                    Dim column1 As DataColumn = dtDetail.Columns("GLExpenseAccount")
-                    column1.DefaultValue = r("GLPurchaseAccount")
+                    dtDetail.Columns("GLExpenseAccount").DefaultValue = r("GLPurchaseAccount")
                 End If
             End If
 

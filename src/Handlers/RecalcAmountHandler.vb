@@ -22,8 +22,7 @@ Public Class RecalcAmountHandler
         Dim table As DataTable = BusinessObject.DataSet.Tables(DetailTable)
         Dim column As DataColumn = table.Columns("AppliedAmount")
 
-        Dim value As Object = row("Amount")
-        column.DefaultValue = value
+        column.DefaultValue = row("Amount")
     End Sub
 
     Private m_DetailTable As String = "PaymentsDetail"
