@@ -91,7 +91,7 @@ Public Class BankRecPrepareExtender
                 ReturnFilters.Add("BankRecStartDate", BankRecStartDate)
                 ReturnFilters.Add("BankRecEndDate", BankRecEndDate)
 
-                Dim CustomFilter = New FilterSet
+                Dim CustomFilter As New FilterSet
 
                 ' These values are read back after the call. The zeros give each one its type and
                 ' its value if nothing is returned.

@@ -25,7 +25,7 @@ Public Class ApplyAmountHandler
         Next
 
         ' does no checking
-        Dim appliedRow = row.GetParentRow(row.Table.ParentRelations(0))
+        Dim appliedRow As DataRow = row.GetParentRow(row.Table.ParentRelations(0))
         appliedRow("Amount") = currentAmount
         ' Cascade runs after the assignment, so it sees the new total.
         BusinessObject.DataEventManager.Cascade(appliedRow, "Amount")

@@ -28,7 +28,7 @@ Public Class ApplyGLTransactionAmountHandler
         Next
 
         ' does no checking
-        Dim appliedRow = row.GetParentRow(row.Table.ParentRelations(0))
+        Dim appliedRow As DataRow = row.GetParentRow(row.Table.ParentRelations(0))
         appliedRow("GLTransactionAmount") = currentAmount
         ' Cascade runs after the assignment, so it sees the new total.
         BusinessObject.DataEventManager.Cascade(appliedRow, "GLTransactionAmount")
