@@ -20,7 +20,7 @@ Public Class TaxGroupDetailExtender
     ''' </summary>
     Private Sub ContentChanged(ByVal sender As Object, ByVal e As ListChangedEventArgs)
         Dim inView As DataView = CType(sender, DataView)
-        Dim viewTable As DataTable = inView.Table.DataSet.Tables("TaxGroupDetail")
+        Dim detailTable As DataTable = inView.Table.DataSet.Tables("TaxGroupDetail")
         Dim value As Double
 
         value = 0
@@ -31,7 +31,7 @@ Public Class TaxGroupDetailExtender
             End If
         Next
 
-        viewTable.DefaultView(0)("TotalPercent") = value
+        detailTable.DefaultView(0)("TotalPercent") = value
     End Sub
 
     Public Overrides Sub Filled(ByVal businessObject As IBusinessObject)

@@ -21,7 +21,7 @@ Public Class TaxGroupExtender
     ''' </summary>
     Private Sub ContentChanged(ByVal sender As Object, ByVal e As ListChangedEventArgs)
         Dim inView As DataView = CType(sender, DataView)
-        Dim viewTable As DataTable = inView.Table.DataSet.Tables("TaxGroups")
+        Dim groupTable As DataTable = inView.Table.DataSet.Tables("TaxGroups")
         Dim value As Double
 
         value = 0
@@ -32,7 +32,7 @@ Public Class TaxGroupExtender
             End If
         Next
 
-        viewTable.DefaultView(0)("TotalPercent") = value
+        groupTable.DefaultView(0)("TotalPercent") = value
     End Sub
 
     Public Overrides Sub Filled(ByVal businessObject As IBusinessObject)
