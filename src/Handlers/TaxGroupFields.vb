@@ -18,7 +18,7 @@ Namespace Handlers
 
 		Public Overrides Sub Handle(ByVal row As System.Data.DataRow, ByVal oldValue As Object)
 
-			Dim taxTable As DataTable = BusinessObject.DataSet.Tables("TaxGroupDetail")
+			Dim detailTable As DataTable = BusinessObject.DataSet.Tables("TaxGroupDetail")
 			Dim contentTable As DataTable = BusinessObject.DataSet.Tables("TaxGroupDetailContent")
 			Dim taxesTable As DataTable = BusinessObject.DataSet.Tables("Taxes")
 			If IsDBNull(row("TaxID")) Then
@@ -49,7 +49,7 @@ Namespace Handlers
 			Next
 			' Writes the sum to the first row of the TaxGroupDetail view, so that view must hold
 			' at least one row or the indexer throws.
-			taxTable.DefaultView(0)("TotalPercent") = total
+			detailTable.DefaultView(0)("TotalPercent") = total
 		End Sub
 	End Class
 	<FieldHandlerAttribute("TaxGroup")> _
@@ -70,12 +70,12 @@ Namespace Handlers
 				' Find the corresponding tax group's/department's percent total
 				'  in the Taxes table
 				Dim taxGroupTable As DataTable = BusinessObject.DataSet.Tables("TaxGroups")
-				Dim taxGroupRowFind As DataRow
+				Dim taxGroupRow As DataRow
 				' Rows.Find needs TaxGroups to have a primary key on these four columns, in this
 				' order.
-				taxGroupRowFind = taxGroupTable.Rows.Find(New Object() {row("CompanyID"), row("DivisionID"), row("DepartmentID"), row("TaxGroupID")})
-				If Not taxGroupRowFind Is Nothing Then
-					row("TaxPercent") = taxGroupRowFind("TotalPercent")
+				taxGroupRow = taxGroupTable.Rows.Find(New Object() {row("CompanyID"), row("DivisionID"), row("DepartmentID"), row("TaxGroupID")})
+				If Not taxGroupRow Is Nothing Then
+					row("TaxPercent") = taxGroupRow("TotalPercent")
 				Else
 					' An unknown group gives 0, while a null group above gives DBNull, so
 					' dependents can tell "none chosen" from "not found".
