@@ -87,14 +87,14 @@ Namespace Handlers
             Dim CustomerInfo As DataSet = BusinessObject.DataPump.ExecuteStoredProcReturningDataSet("enterprise.Customer_PopulateCustomerInfo", Nothing, Nothing, filters, Nothing, Nothing, True)
             ' A missing or empty result leaves the row untouched and cascades nothing.
             If Not CustomerInfo Is Nothing AndAlso CustomerInfo.Tables.Count > 0 AndAlso CustomerInfo.Tables(0).Rows.Count > 0 Then
-                Dim classRow As DataRow = CustomerInfo.Tables(0).Rows(0)
+                Dim customerRow As DataRow = CustomerInfo.Tables(0).Rows(0)
                 ' These columns are written unconditionally, so every table using this handler
                 ' must have them. The optional ones below are checked first.
-                row("CurrencyID") = classRow("CurrencyID")
-                row("WarehouseID") = classRow("WarehouseID")
-                row("TaxGroupID") = classRow("TaxGroupID")
-                row("ShipMethodID") = classRow("ShipMethodID")
-                row("TermsID") = classRow("TermsID")
+                row("CurrencyID") = customerRow("CurrencyID")
+                row("WarehouseID") = customerRow("WarehouseID")
+                row("TaxGroupID") = customerRow("TaxGroupID")
+                row("ShipMethodID") = customerRow("ShipMethodID")
+                row("TermsID") = customerRow("TermsID")
 
                 Dim transactionDate As DateTime
                 ' A null or unconvertible date falls back to now and is written back, so the due
@@ -107,35 +107,35 @@ Namespace Handlers
                 End Try
                 ' The due date is the transaction date plus the customer's net days; 1 March with
                 ' 30 net days gives 31 March.
-                transactionDate = transactionDate.AddDays(CInt(classRow("NetDays")))
+                transactionDate = transactionDate.AddDays(CInt(customerRow("NetDays")))
                 row(ObjectSpecificFieldName("TransactionDueDate")) = transactionDate
                 ' ShipToID, ShipForID, EmployeeID, TaxExemptID and AllowanceDiscountPerc are
                 ' copied only where the table has the column.
                 If row.Table.Columns.Contains("ShipToID") Then
-                    row("ShipToID") = classRow("CustomerShipToID")
+                    row("ShipToID") = customerRow("CustomerShipToID")
                 End If
                 If row.Table.Columns.Contains("ShipForID") Then
-                    row("ShipForID") = classRow("CustomerShipForID")
+                    row("ShipForID") = customerRow("CustomerShipForID")
                 End If
 
                 If row.Table.Columns.Contains("EmployeeID") Then
-                    row("EmployeeID") = classRow("EmployeeID")
+                    row("EmployeeID") = customerRow("EmployeeID")
                 End If
                 If row.Table.Columns.Contains("TaxExemptID") Then
-                    row("TaxExemptID") = classRow("TaxIDNo")
+                    row("TaxExemptID") = customerRow("TaxIDNo")
                 End If
                 If row.Table.Columns.Contains("AllowanceDiscountPerc") Then
-                    row("AllowanceDiscountPerc") = classRow("AllowanceDiscountPerc")
+                    row("AllowanceDiscountPerc") = customerRow("AllowanceDiscountPerc")
                 End If
 
-                row("ShippingName") = classRow("ShippingName")
-                row("ShippingAddress1") = classRow("ShippingAddress1")
-                row("ShippingAddress2") = classRow("ShippingAddress2")
-                row("ShippingAddress3") = classRow("ShippingAddress3")
-                row("ShippingCity") = classRow("ShippingCity")
-                row("ShippingState") = classRow("ShippingState")
-                row("ShippingZip") = classRow("ShippingZip")
-                row("ShippingCountry") = classRow("ShippingCountry")
+                row("ShippingName") = customerRow("ShippingName")
+                row("ShippingAddress1") = customerRow("ShippingAddress1")
+                row("ShippingAddress2") = customerRow("ShippingAddress2")
+                row("ShippingAddress3") = customerRow("ShippingAddress3")
+                row("ShippingCity") = customerRow("ShippingCity")
+                row("ShippingState") = customerRow("ShippingState")
+                row("ShippingZip") = customerRow("ShippingZip")
+                row("ShippingCountry") = customerRow("ShippingCountry")
 
                 ' The cascades start after every customer default is written, so triggered
                 ' handlers see the full set.
