@@ -22,7 +22,7 @@ Public Class SerialNumberCheckHandler
     Public Overrides Sub Handle(ByVal row As DataRow, ByVal oldValue As Object)
 
         Dim NewItemCriteria As New FilterSet
-        Dim MyCriteria As New FilterSet
+        Dim outParams As New FilterSet
 
         ' This handler used in all detail tables that have 
         ' serial numbers. So setting the criteria variables accordingly
@@ -54,28 +54,28 @@ Public Class SerialNumberCheckHandler
         End If
         NewItemCriteria("Qty") = row("OrderQty")
 
-        ' MyCriteria is read back after the call, so each entry is primed with a value of the
+        ' outParams is read back after the call, so each entry is primed with a value of the
         ' expected type. Only Result and SerialNumber are used here.
-        MyCriteria("Result") = 0
-        MyCriteria("Description") = ""
-        MyCriteria("ItemUOM") = ""
-        MyCriteria("ItemWeight") = 0R
-        MyCriteria("DiscountPercent") = 0R
-        MyCriteria("WarehouseID") = row("WarehouseID")
-        MyCriteria("WarehouseBinID") = row("WarehouseBinID")
-        MyCriteria("GLAccount") = ""
-        MyCriteria("ItemCost") = 0R
-        MyCriteria("ItemPrice") = 0R
-        MyCriteria("Serialized") = False
-        MyCriteria("SerialNumber") = ""
-        MyCriteria("Taxable") = False
-        MyCriteria("TaxGroupID") = ""
+        outParams("Result") = 0
+        outParams("Description") = ""
+        outParams("ItemUOM") = ""
+        outParams("ItemWeight") = 0R
+        outParams("DiscountPercent") = 0R
+        outParams("WarehouseID") = row("WarehouseID")
+        outParams("WarehouseBinID") = row("WarehouseBinID")
+        outParams("GLAccount") = ""
+        outParams("ItemCost") = 0R
+        outParams("ItemPrice") = 0R
+        outParams("Serialized") = False
+        outParams("SerialNumber") = ""
+        outParams("Taxable") = False
+        outParams("TaxGroupID") = ""
 
         Try
             BusinessObject.PerformAction("PopulateItem", _
                 row, _
                 NewItemCriteria, _
-                MyCriteria, _
+                outParams, _
                 True)
         Catch ex As StoredProcedureException
             Diag.Dbg("WARNING: unable to populate inventory item: {0}", ex.Message)
@@ -86,8 +86,8 @@ Public Class SerialNumberCheckHandler
 
         ' A Result of zero leaves SerialNumber unchanged. Otherwise, the new value is set and the
         ' change cascaded.
-        If CInt(MyCriteria("Result")) <> 0 Then
-            row("SerialNumber") = MyCriteria("SerialNumber")
+        If CInt(outParams("Result")) <> 0 Then
+            row("SerialNumber") = outParams("SerialNumber")
             BusinessObject.DataEventManager.Cascade(row, "SerialNumber")
         End If
     End Sub
