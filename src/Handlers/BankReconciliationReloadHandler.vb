@@ -19,19 +19,19 @@ Namespace Handlers
             ' Nothing is reloaded until a bank is chosen.
             If IsDBNull(row("BankID")) Then Exit Sub
 
-            Dim rowDetached As Boolean = False
+            Dim rowIsNew As Boolean = False
             Dim bankId As String = row("BankID").ToString()
 
             ' The row state is read before Update runs, so the filter choice below reflects the
             ' row as the user left it.
             If row.RowState = DataRowState.Added OrElse row.RowState = DataRowState.Detached Then
-                rowDetached = True
+                rowIsNew = True
             End If
 
             BusinessObject.Update()
 
             ' The session filters plus the chosen bank decide what Fill loads.
-            If rowDetached OrElse BusinessObject.DataPump.FormFilters.Count = 0 Then
+            If rowIsNew OrElse BusinessObject.DataPump.FormFilters.Count = 0 Then
                 BusinessObject.DataPump.FormFilters = BusinessObject.DataPump.SessionFilters.Clone()
                 BusinessObject.DataPump.FormFilters.Add("BankID", bankId)
             End If
