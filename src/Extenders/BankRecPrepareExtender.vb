@@ -126,54 +126,54 @@ Public Class BankRecPrepareExtender
             MyBase.Filled(businessObject)
 
             If businessObject.DataSet.Tables(0).Rows.Count > 0 Then
-                Dim RawData As DataRow = businessObject.DataSet.Tables(0).Rows(0)
+                Dim row As DataRow = businessObject.DataSet.Tables(0).Rows(0)
 
-                RawData.BeginEdit()
+                row.BeginEdit()
 
-                RawData.Item("StartingBalance") = StartingBookBalance
-                RawData.Item("StartingBookBalance") = StartingBookBalance
-                RawData.Item("AdjBookBalance") = AdjBookBalance
-                RawData.Item("BookBalance") = AdjBookBalance
-                RawData.Item("PeriodBalance") = PeriodBalance
+                row.Item("StartingBalance") = StartingBookBalance
+                row.Item("StartingBookBalance") = StartingBookBalance
+                row.Item("AdjBookBalance") = AdjBookBalance
+                row.Item("BookBalance") = AdjBookBalance
+                row.Item("PeriodBalance") = PeriodBalance
 
-                RawData.Item("TotalCredits") = TotalCredits
-                RawData.Item("TotalDebits") = TotalDebits
-                RawData.Item("PeriodCredit") = TotalCredits
-                RawData.Item("PeriodDebit") = TotalDebits
+                row.Item("TotalCredits") = TotalCredits
+                row.Item("TotalDebits") = TotalDebits
+                row.Item("PeriodCredit") = TotalCredits
+                row.Item("PeriodDebit") = TotalDebits
 
-                RawData.Item("BankRecStartDate") = BankRecStartDate
-                RawData.Item("BankRecEndDate") = BankRecEndDate
-                RawData.EndEdit()
+                row.Item("BankRecStartDate") = BankRecStartDate
+                row.Item("BankRecEndDate") = BankRecEndDate
+                row.EndEdit()
                 ' Accepting here keeps the written balances from marking the record as modified.
                 businessObject.DataSet.AcceptChanges()
 
 
                 'Simulate the event fired at startup to calculate the value of StatementBalance (Statement Balance)
                 businessObject.DataEventManager.Clear()
-                businessObject.ForceChange(RawData, "BankRecEndingBalance")
-                businessObject.DataEventManager.FieldHandlers("BankReconciliation.BankRecEndingBalance").Handle(RawData, Nothing)
+                businessObject.ForceChange(row, "BankRecEndingBalance")
+                businessObject.DataEventManager.FieldHandlers("BankReconciliation.BankRecEndingBalance").Handle(row, Nothing)
             Else
                 ' With no record yet, these defaults let a row added later start with the computed
                 ' balances. Cleared amounts start at 0, and outstanding amounts equal the period
                 ' totals.
-                Dim DataTable As DataTable = businessObject.DataSet.Tables(0)
-                DataTable.Columns("StartingBookBalance").DefaultValue = StartingBookBalance
-                DataTable.Columns("AdjBookBalance").DefaultValue = AdjBookBalance
-                DataTable.Columns("PeriodBalance").DefaultValue = PeriodBalance
+                Dim table As DataTable = businessObject.DataSet.Tables(0)
+                table.Columns("StartingBookBalance").DefaultValue = StartingBookBalance
+                table.Columns("AdjBookBalance").DefaultValue = AdjBookBalance
+                table.Columns("PeriodBalance").DefaultValue = PeriodBalance
 
-                DataTable.Columns("TotalCredits").DefaultValue = TotalCredits
-                DataTable.Columns("TotalDebits").DefaultValue = TotalDebits
+                table.Columns("TotalCredits").DefaultValue = TotalCredits
+                table.Columns("TotalDebits").DefaultValue = TotalDebits
 
-                DataTable.Columns("CreditsCleared").DefaultValue = 0.0
-                DataTable.Columns("CreditsOS").DefaultValue = TotalCredits
-                DataTable.Columns("DebitsCleared").DefaultValue = 0.0
-                DataTable.Columns("DebitsOS").DefaultValue = TotalDebits
+                table.Columns("CreditsCleared").DefaultValue = 0.0
+                table.Columns("CreditsOS").DefaultValue = TotalCredits
+                table.Columns("DebitsCleared").DefaultValue = 0.0
+                table.Columns("DebitsOS").DefaultValue = TotalDebits
 
-                DataTable.Columns("PeriodCredit").DefaultValue = TotalCredits
-                DataTable.Columns("PeriodDebit").DefaultValue = TotalDebits
+                table.Columns("PeriodCredit").DefaultValue = TotalCredits
+                table.Columns("PeriodDebit").DefaultValue = TotalDebits
 
-                DataTable.Columns("BankRecStartDate").DefaultValue = BankRecStartDate
-                DataTable.Columns("BankRecEndDate").DefaultValue = BankRecEndDate
+                table.Columns("BankRecStartDate").DefaultValue = BankRecStartDate
+                table.Columns("BankRecEndDate").DefaultValue = BankRecEndDate
 
             End If
 

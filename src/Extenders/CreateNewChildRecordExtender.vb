@@ -79,17 +79,17 @@ Namespace Extenders
             'set m_Bussinessobject, gets filled just once
             Me.m_BussinessObject = businessObject
             ' The main record is taken to be the first table of the data set.
-            Dim RawData As DataTable = businessObject.DataSet.Tables(0)
-            If (RawData.Rows.Count > 0) Then
+            Dim mainTable As DataTable = businessObject.DataSet.Tables(0)
+            If (mainTable.Rows.Count > 0) Then
                 Dim Table As DataTable = Me.m_BussinessObject.DataSet.Tables(Me.TargetTable)
                 If Table.Rows.Count = 0 Then
-                    Me.CreateChildRow(RawData, New DataTableNewRowEventArgs(RawData.Rows(0)))
+                    Me.CreateChildRow(mainTable, New DataTableNewRowEventArgs(mainTable.Rows(0)))
                 End If
             Else
                 ' Handlers are attached only when the main table is empty at load, and they are
                 ' never removed. Each such Filled call adds another pair.
-                AddHandler RawData.TableNewRow, New DataTableNewRowEventHandler(AddressOf Me.CreateChildRow)
-                AddHandler RawData.ColumnChanged, New DataColumnChangeEventHandler(AddressOf Me.PrimaryKeyChanged)
+                AddHandler mainTable.TableNewRow, New DataTableNewRowEventHandler(AddressOf Me.CreateChildRow)
+                AddHandler mainTable.ColumnChanged, New DataColumnChangeEventHandler(AddressOf Me.PrimaryKeyChanged)
 
             End If
 
