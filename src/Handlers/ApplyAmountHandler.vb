@@ -21,12 +21,11 @@ Public Class ApplyAmountHandler
         ' A null amount makes CDbl throw.
         Dim currentAmount As Double = 0
         For Each childView As DataRowView In row.Table.DefaultView
-            Dim value As Double = CDbl(childView("AppliedAmount"))
-            currentAmount += value
+            currentAmount += CDbl(childView("AppliedAmount"))
         Next
 
         ' does no checking
-        Dim appliedRow = row.GetParentRow(row.Table.ParentRelations(0))
+        Dim appliedRow As DataRow = row.GetParentRow(row.Table.ParentRelations(0))
         appliedRow("Amount") = currentAmount
         ' Cascade runs after the assignment, so it sees the new total.
         BusinessObject.DataEventManager.Cascade(appliedRow, "Amount")

@@ -24,12 +24,11 @@ Public Class ApplyGLTransactionAmountHandler
         ' makes CDbl throw.
         Dim currentAmount As Double = 0
         For Each childView As DataRowView In row.Table.DefaultView
-            Dim value As Double = CDbl(childView("GLDebitAmount"))
-            currentAmount += value
+            currentAmount += CDbl(childView("GLDebitAmount"))
         Next
 
         ' does no checking
-        Dim appliedRow = row.GetParentRow(row.Table.ParentRelations(0))
+        Dim appliedRow As DataRow = row.GetParentRow(row.Table.ParentRelations(0))
         appliedRow("GLTransactionAmount") = currentAmount
         ' Cascade runs after the assignment, so it sees the new total.
         BusinessObject.DataEventManager.Cascade(appliedRow, "GLTransactionAmount")
