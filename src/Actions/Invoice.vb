@@ -95,8 +95,8 @@ Namespace Actions
 
             ' The "Invoice" argument selects the transaction type, and the order action passes
             ' "Order" to the same class.
-            Dim srTransDefAttr As New Shipping.TransactionShippingRate("Invoice")
-            srTransDefAttr.Calculate(businessObject.DataSet)
+            Dim shippingCalculator As New Shipping.TransactionShippingRate("Invoice")
+            shippingCalculator.Calculate(businessObject.DataSet)
             ' Saved here, because the edit state reloads the document after this database action.
             businessObject.Update()
 

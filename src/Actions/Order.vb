@@ -93,8 +93,8 @@ Namespace Actions
         Public Overrides Sub Perform(ByVal businessObject As EnterpriseClient.Core.IBusinessObject, ByVal row As System.Data.DataRow, Optional ByVal additionalParams As EnterpriseCommon.Core.FilterSet = Nothing, Optional ByRef outputParams As EnterpriseCommon.Core.FilterSet = Nothing)
             ' The "Order" argument selects the transaction type, and the invoice action passes
             ' "Invoice".
-            Dim srTransDefAttr As New Shipping.TransactionShippingRate("Order")
-            srTransDefAttr.Calculate(businessObject.DataSet)
+            Dim shippingCalculator As New Shipping.TransactionShippingRate("Order")
+            shippingCalculator.Calculate(businessObject.DataSet)
             ' Saved here, because the edit state reloads the document after this database action.
             businessObject.Update()
         End Sub
