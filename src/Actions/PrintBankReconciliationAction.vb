@@ -50,12 +50,12 @@ Namespace Actions
             End If
             ' The command key combines the session filters with the new ID, so navigation targets
             ' this print run.
-            Dim bankReconciliationID As FilterSet = businessObject.DataPump.SessionFilters.Clone()
+            Dim bankRecKeyFilters As FilterSet = businessObject.DataPump.SessionFilters.Clone()
             ' A new GUID is generated on every call, so each print run gets its own ID.
-            bankReconciliationID.Add("BankRecID", System.Guid.NewGuid.ToString())
-            m_NavigateKey = bankReconciliationID.ToCommandKey()
+            bankRecKeyFilters.Add("BankRecID", System.Guid.NewGuid.ToString())
+            m_NavigateKey = bankRecKeyFilters.ToCommandKey()
             ' The procedure receives the same ID that is in NavigateKey.
-            additionalParams.Add("BankRecID", bankReconciliationID("BankRecID").ToString())
+            additionalParams.Add("BankRecID", bankRecKeyFilters("BankRecID").ToString())
             additionalParams.Add("GLBankAccount", row("GLBankAccount"))
             additionalParams.Add("CurrencyID", row("CurrencyID"))
             additionalParams.Add("CurrencyExchangeRate", row("CurrencyExchangeRate"))
