@@ -101,11 +101,11 @@ Namespace Shipping
                 ByVal ParamArray methods() As String)
 
                 Dim url As String = EnterpriseCommon.Configuration.Config.GetSetting("FedExRateUrl", "http://www.fedex.com/ratefinder/shipInfo")
-                Dim res As String
+                Dim postData As String
                 Dim response As String
 
                 Dim attempt As Integer = 0
-                Dim nt As String = "query error"
+                Dim groupError As String = "query error"
                 ' Requests the ship-info form until the reply contains the "groundCOD" field of
                 ' the second form. After the 4th failure the group is abandoned with its rates
                 ' left at the 0 set by FedExCalcRates.
@@ -120,8 +120,8 @@ Namespace Shipping
                     Catch ex As Exception
                         ' ReadUrl error
                         DebugPrint("FedEx: ReadUrl: {0}", ex.Message)
-                        ' A transport failure marks every method of this group with nt, which is
-                        ' still "query error" here.
+                        ' A transport failure marks every method of this group with groupError, which
+                        ' is still "query error" here.
                         GoTo SetErrors
                     End Try
                     If InStr(response, """groundCOD""") > 0 Then
@@ -145,7 +145,7 @@ Namespace Shipping
 
                 ' Package dimensions are fixed at 0.1 in. The declared value uses invariant
                 ' culture so the decimal separator is always ".".
-                res = String.Format("cc=US&language=en&locId=&groundCOD=false" + _
+                postData = String.Format("cc=US&language=en&locId=&groundCOD=false" + _
                     "&isExpress={0}&isGround={1}&packageForm.packageList" + _
                     "%5B0%5D.weight={2}&packageForm.packageList%5B0%5D.weightUnit=lbs" + _
                     "&packageForm.packageList%5B0%5D.packageType=1&packageForm.packageList" + _
@@ -157,10 +157,10 @@ Namespace Shipping
                     ".optionCode=4&optionsList%5B2%5D.optionCode=14&submitGetRates=Continue+%3E%3E", _
                     CStr(IsExpressSelected).ToLower, CStr(IsGroundSelected).ToLower, _
                     ShipInfo.Weight, ShipInfo.Amount.ToString(CultureInfo.InvariantCulture))
-                DebugPrint("PostData: {0}", res)
+                DebugPrint("PostData: {0}", postData)
 
                 Try
-                    response = Me.ReadUrl(url, Cookie, res)
+                    response = Me.ReadUrl(url, Cookie, postData)
                 Catch ex As Exception
                     ' ReadUrl error
                     DebugPrint("FedEx: ReadUrl: {0}", ex.Message)
@@ -170,7 +170,7 @@ Namespace Shipping
                 ' error".
                 If response.IndexOf("for packages exceeding") >= 0 Then
                     DebugPrint("FedEx: overweight")
-                    nt = "overweight"
+                    groupError = "overweight"
                 Else
 
                     For i As Integer = 0 To methods.Length - 1
@@ -208,7 +208,7 @@ SetErrors:
                 For i As Integer = 0 To methods.Length - 1
                     Dim m As String = methods(i)
                     Rates(m) = 0
-                    Errors(m) = nt
+                    Errors(m) = groupError
                 Next
             End Sub
 
@@ -243,7 +243,7 @@ SetErrors:
                 Errors(Method) = Nothing
                 Dim response As String
                 Dim result As String
-                Dim IncomeStrings() As String
+                Dim responseFields() As String
 
                 ' UPS needs no session; the cookie is local and discarded.
                 Dim cookie As String = ""
@@ -266,17 +266,17 @@ SetErrors:
                 ' 3 or 4 put the price in field 10, and 5 or 6 put a message in field 1. A
                 ' non-digit status or too few fields throws, and UPSCalcRates then stops querying
                 ' the remaining methods.
-                IncomeStrings = Split(response, "%")
-                Select Case CShort(Right(IncomeStrings(0), 1))
+                responseFields = Split(response, "%")
+                Select Case CShort(Right(responseFields(0), 1))
                     Case 3
-                        result = IncomeStrings(10)
+                        result = responseFields(10)
                     Case 4
-                        result = IncomeStrings(10)
+                        result = responseFields(10)
                     Case 5
-                        Errors(Method) = IncomeStrings(1)
+                        Errors(Method) = responseFields(1)
                         result = "0"
                     Case 6
-                        Errors(Method) = IncomeStrings(1)
+                        Errors(Method) = responseFields(1)
                         result = "0"
                     Case Else
                         Errors(Method) = "query error"
