@@ -549,7 +549,7 @@ SetErrors:
             End If
         End Sub
         Public Sub UpdateDoc(ByVal ds As DataSet)
-            ds.Tables(tableBase & "Header").Rows(0).Item("Freight") = CType(Shipping, Decimal)
+            ds.Tables(tableBase & "Header").Rows(0).Item("Freight") = Shipping
             ds.Tables(tableBase & "Header").Rows(0).Item("Handling") = Handling
         End Sub
         Public Sub Recalc(ByVal ds As DataSet)
