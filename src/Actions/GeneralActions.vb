@@ -102,7 +102,7 @@ Public Class StoredProcedureCall
         Diag.Assert(Not StringHelper.Nihil(StoredProcedureName), "StoredProcedureName not specified")
         ' The procedure parameters come from this row, but the call goes through businessObject's
         ' data pump, so both must share one DataSet.
-        Diag.Assert(CObj(row.Table.DataSet) Is CObj(businessObject.DataSet), "row from a table not from businessObject's DataSet")
+        Diag.Assert(row.Table.DataSet Is businessObject.DataSet, "row from a table not from businessObject's DataSet")
 
         Dim newData As DataSet = Nothing
 
@@ -145,7 +145,7 @@ Public Class StoredProcedureCall
 
                             Case Else
                                 If SessionData.ActiveInstance.SessionFilters.ContainsKey(key) Then
-                                    value = CType(SessionData.ActiveInstance.SessionFilters, Dictionary(Of String, Object))(key)
+                                    value = SessionData.ActiveInstance.SessionFilters(key)
                                 Else
                                     ' An unknown session field is sent as NULL instead of stopping
                                     ' the call.
