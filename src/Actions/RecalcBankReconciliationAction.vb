@@ -49,7 +49,7 @@ Namespace Actions
             ' The action must have a name, and the row must belong to the business object's
             ' DataSet, since the change is forced through that object.
             Diag.Assert((Not StringHelper.Nihil(Name, False)), "Name not specified")
-            Diag.Assert(If(row.Table.DataSet Is businessObject.DataSet, True, False), "row from a table not from businessObject's DataSet")
+            Diag.Assert(row.Table.DataSet Is businessObject.DataSet, "row from a table not from businessObject's DataSet")
             ' The recalculation is driven by flagging BankRecEndingBalance as changed; no stored
             ' procedure is called here.
             businessObject.ForceChange(row, "BankRecEndingBalance")
