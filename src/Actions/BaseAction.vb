@@ -488,7 +488,6 @@ Namespace Actions
             Diag.Assert(row.Table.DataSet Is businessObject.DataSet, "row from a table not from businessObject's DataSet")
             Diag.Assert(row.Table.Columns.Contains("Memorize"), "object doesn't contain Memorize field")
 
-            Dim key As FilterSet = FilterSet.CreateFromPrimaryKey(row)
             Dim memorized As Boolean = (Not IsDBNull(row("Memorize")) AndAlso CBool(row.Item("Memorize")))
             ' The Memorize handler toggles the flag (DBNull becomes True) and stores it.
             businessObject.ForceChange(row, "Memorize")
