@@ -34,7 +34,7 @@ Namespace Actions
         End Sub
 
         Private Sub SaveReconciliationSummary(ByVal businessObject As EnterpriseClient.Core.IBusinessObject, ByVal row As System.Data.DataRow)
-            Dim parameterDictionary As FilterSet = New FilterSet
+            Dim parameterDictionary As FilterSet
             ' Parameters start from the session filters' Clone, and the row values are added on
             ' top.
             parameterDictionary = businessObject.DataPump.SessionFilters.Clone
