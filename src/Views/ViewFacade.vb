@@ -57,10 +57,10 @@ Namespace Views
             ' table entries
             If dotPos > 0 Then
                 Diag.Dbg("returning LookupModeView for data member {0} for {1}", dataMember, editState.Key)
-                ' Splits at the first dot, so "AB.C.D" gives dataSet "AB" and lookupField "C.D".
-                Dim dataSet As String = dataMember.Substring(0, dotPos)
+                ' Splits at the first dot, so "AB.C.D" gives masterName "AB" and lookupField "C.D".
+                Dim masterName As String = dataMember.Substring(0, dotPos)
                 Dim lookupField As String = dataMember.Substring(dotPos + 1)
-                Return New LookupModeView(editState, dataSet, lookupField)
+                Return New LookupModeView(editState, masterName, lookupField)
             End If
 
 
