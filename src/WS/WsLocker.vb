@@ -16,7 +16,7 @@ Namespace WS
             m_WS = New WsLockNS.LockService()
             WsHelper.PrepareWebService(m_WS)
             m_Key = key.ToJaggedArray()
-            m_ObjectNAme = objectName
+            m_ObjectName = objectName
             m_TableName = tableName
             m_UserName = userName
         End Sub
@@ -24,7 +24,7 @@ Namespace WS
 
         Private m_Key As String()()
 
-        Private m_ObjectNAme As String
+        Private m_ObjectName As String
 
         Private m_TableName As String
 
@@ -37,7 +37,7 @@ Namespace WS
             Try
                 ' bLock is passed on as given, and the service's Boolean answer is returned
                 ' unchanged.
-                Return m_WS.Lock(m_Key, m_ObjectNAme, m_TableName, m_UserName, bLock)
+                Return m_WS.Lock(m_Key, m_ObjectName, m_TableName, m_UserName, bLock)
             Catch ex As SoapException
                 Throw ExceptionTransport.UnwrapException(ex)
             End Try
