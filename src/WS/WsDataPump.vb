@@ -88,7 +88,7 @@ Namespace WS
             ' first row of table 0 in view order, and its column defaults are cleared.
             If tableToFill IsNot Nothing OrElse lookupOnly Then
                 deltaDS = dataSet.Copy()
-                FrobRootRow(deltaDS, dataSet)
+                CopyFirstRootRow(deltaDS, dataSet)
                 EliminateDefaultValues(deltaDS)
             End If
 
@@ -297,7 +297,7 @@ Namespace WS
         ''' the first row of the source's DefaultView. For example, three visible source rows give
         ''' one target row. An empty view leaves the target untouched.
         ''' </summary>
-        Private Sub FrobRootRow(ByVal targetDS As System.Data.DataSet, ByVal sourceDS As System.Data.DataSet)
+        Private Sub CopyFirstRootRow(ByVal targetDS As System.Data.DataSet, ByVal sourceDS As System.Data.DataSet)
             Dim targetTable As System.Data.DataTable = targetDS.Tables(0)
             Dim sourceTable As System.Data.DataTable = sourceDS.Tables(0)
             If sourceTable.DefaultView.Count = 0 Then
