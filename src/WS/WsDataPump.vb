@@ -92,7 +92,7 @@ Namespace WS
                 EliminateDefaultValues(deltaDS)
             End If
 
-            Dim positionHeaderArg = PositionHelper.ToJaggedArray(PositionHelper.GrabPositionInfos(Me, dataSet))
+            Dim positionHeaderArg As String()() = PositionHelper.ToJaggedArray(PositionHelper.GrabPositionInfos(Me, dataSet))
 
             Dim ds As System.Data.DataSet
             Try
