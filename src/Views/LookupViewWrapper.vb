@@ -89,7 +89,6 @@ Namespace Views
                 For Each masterRowView As DataRowView In masterView
 
                     Dim row As New Dictionary(Of String, Object)
-                    Dim skipTheRow As Boolean = False
                     For i As Integer = 0 To masterColumns.Length - 1
                         Dim masterColumn As String = masterColumns(i)
                         Dim lookupColumn As String = lookupColumns(i)
@@ -111,8 +110,7 @@ Namespace Views
 
                     ' A placeholder is added only when no copied or added row matches all lookup
                     ' column values of this master row.
-                    If Not skipTheRow AndAlso _
-                        EnterpriseCommon.Util.DataHelper.FindRowView(table.DefaultView, row, False) Is Nothing Then
+                    If EnterpriseCommon.Util.DataHelper.FindRowView(table.DefaultView, row, False) Is Nothing Then
 
                         ' The placeholder fills only the lookup columns; every other column stays
                         ' DBNull.
